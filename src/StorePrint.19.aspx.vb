@@ -464,6 +464,32 @@ Partial Class Store_StorePrint
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Prints the delivery challan of a store issue as a PDF shown in place: DeliveryChellan.html
+    ''' with the hospital header, filled by GetDeliveryChellan.
+    ''' </summary>
+    Public Sub StoreIssueDeliveryChellan(ByVal SicSlNo As String, ByVal type As String, ByVal sbalance As String)
+        Try
+            Dim objText As System.IO.StreamReader = New System.IO.FileInfo(Server.MapPath("~") & "/PharmacyStore/html/DeliveryChellan.html").OpenText()
+            Dim sFileData As String = Server.HtmlDecode(objText.ReadToEnd())
+            objText.Close()
+            HospitalInformationIncReport(sFileData, "P")
+            GetDeliveryChellan(sFileData, SicSlNo, type, sbalance)
+
+            Dim iPdfGen As New PDFGenerator()
+            iPdfGen.SourceHtmlString = sFileData
+            Response.ContentType = "application/pdf"
+            Response.AddHeader("content-disposition", "inline;filename=" + "RES_" & DateTime.Now.ToString("dd_MM_yy_HH_mm_ss") & ".pdf")
+            Response.Write(iPdfGen.GeneratePdfDocument(True))
+            If iPdfGen.ErrorString <> "" Then
+                objGenFun.AddToLogFile("StoreIssueDeliveryChellan ; Method Name : " & MethodBase.GetCurrentMethod().Name & ", Exception Name: " & iPdfGen.ErrorString, Nothing, "", "")
+            End If
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " + MethodBase.GetCurrentMethod.Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
+            objGenFun.RunScript(Me, "ShowError('Error','Print Failed ');", True)
+        End Try
+    End Sub
+
 #End Region
 
 End Class

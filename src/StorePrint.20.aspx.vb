@@ -172,7 +172,7 @@ Partial Class Store_StorePrint
             gen.RunScript(Me, "$('.TitleDisplay').hide();", True)
             dtPo = Items.LoadpurchaseforPrint(Request("sucode"), Request("counter"))
             If dtPo.Rows.Count > 0 Then
-                gen.HospitalInformation(strcontent, "")
+                HospitalInformationIncReport(strcontent, "")
 
                 sb.AppendLine("<table style='width:100%;'>")
                 If Not IsDBNull(dtPo.Rows(0)("SUC_NAME")) Then
@@ -301,7 +301,7 @@ Partial Class Store_StorePrint
             End If
             Details = Items.LoadDamageEntryforPrint(Request("slno"), Request("counter"))
             If Details.Rows.Count > 0 Then
-                gen.HospitalInformation(strcontent, "")
+                HospitalInformationIncReport(strcontent, "")
 
                 If Not IsDBNull(Details.Rows(0)("STC_DESC")) Then
                     strcontent = strcontent.Replace("[store]", HttpUtility.HtmlEncode(StrConv(Details.Rows(0)("STC_DESC"), VbStrConv.ProperCase)))

@@ -77,7 +77,7 @@ Partial Class Store_StorePrint
             ' With no rows, [Details] becomes empty and the hospital, [Date] and [Supplier1]
             ' placeholders stay as written in the template.
             If objDtCus.Rows.Count > 0 Then
-                objGenFun.HospitalInformation(Constr, "")
+                HospitalInformationIncReport(Constr, "")
                 Constr = Constr.Replace("[Date]", "")
                 Constr = Constr.Replace("[Supplier1]", "")
                 ' Concatenating a Date converts it with the current culture, so the heading format

@@ -89,7 +89,7 @@ Partial Class Store_StorePrint
             ''--Get Hospital Information ----
             Dim TaxAmtbln As Boolean
             TaxAmtbln = HospitalInformationIncReport(strReadHTML, "P")
-            gf.HospitalInformation(strReadHTML, "")
+            HospitalInformationIncReport(strReadHTML, "")
 
             Dim dtInvSettings As DataTable
             Dim iQtyDecimal As Integer

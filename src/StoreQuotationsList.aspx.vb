@@ -31,7 +31,7 @@ Partial Class Store_StorePrint
                 ' becomes O''B.
                 wherestr &= "      AND quotenquirymast.QEC_SLNO  = '" + qtcode.Trim().Replace("'", "''") + "' "
             End If
-            QuotationDetlDt = New Cylaza.Sysatro.CAS.Domain.PharmacyStoreBLL().GetEnquiryDetails(wherestr)
+            QuotationDetlDt = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetEnquiryDetails(wherestr)
             ' With no rows, no placeholder is replaced and the template keeps its bracketed
             ' tokens.
             If QuotationDetlDt.Rows.Count > 0 Then

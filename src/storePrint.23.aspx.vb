@@ -295,13 +295,6 @@ Partial Class Store_StorePrint
             objfunc.AddToLogFile("Method : " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string. Encoding makes characters
-    ''' such as &lt; and &amp; show as text instead of markup.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return Server.HtmlEncode(Convert.ToString(value))
-    End Function
 
     ''' <summary>
     ''' Maps a type code to its label: "D" gives Damage and "E" gives Expiry. Any other code,

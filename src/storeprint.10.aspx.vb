@@ -359,15 +359,5 @@ Partial Class Store_StorePrint
         End Try
     End Function
 
-    ''' <summary>
-    ''' Returns an empty string for Nothing or DBNull. Anything else is HTML-encoded from its
-    ''' ToString value, so database text cannot inject markup.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then
-            Return ""
-        End If
-        Return Server.HtmlEncode(value.ToString())
-    End Function
 
 End Class

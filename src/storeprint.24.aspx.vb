@@ -54,9 +54,9 @@ Partial Class Store_StorePrint
             hsr.Close()
             Dim blnheader As Boolean = HospitalInformationIncReport(str101, "P")
             dtPurchaseOrderData = PharmBal.GetPurchaseOrderMasterData(POrderSno.Trim)
-            dtPOparam = New Cylaza.Sysatro.CAS.Domain.PharmacyStoreBLL().GetGRNbasedParameters(Trim(HttpContext.Current.Session("StoreCounter")))
+            dtPOparam = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetGRNbasedParameters(Trim(HttpContext.Current.Session("StoreCounter")))
             '17Nov2015 (Software usage)
-            Dim dtInventory = New Cylaza.Sysatro.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
+            Dim dtInventory = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
             If SupAddress = "Y" Then
                 ' Rows(0) assumes the order master row exists. With no row the exception is caught
                 ' and the function returns Nothing.

@@ -1,0 +1,67 @@
+Imports System.IO
+Imports PdfSharp.Fonts
+
+Namespace Cylaza.Mediware.PdfGenerator
+    ''' <summary>Turns the filled HTML of a print into a PDF (HtmlRenderer.PdfSharp) and sends it.</summary>
+    Public Class PDFGenerator
+        Public Property SourceHtmlString As String = ""
+        Public Property ErrorString As String = ""
+        Public Property DebugMode As Boolean
+
+        Shared Sub New()
+            If GlobalFontSettings.FontResolver Is Nothing Then GlobalFontSettings.FontResolver = New DejaVuFontResolver()
+        End Sub
+
+        ''' <summary>The PDF of SourceHtmlString; Nothing, with ErrorString set, when it cannot be made.</summary>
+        Public Function GeneratePdfDocumentAsByte(ByVal landscapeA4 As Boolean) As Byte()
+            Try
+                Using doc = Global.TheArtOfDev.HtmlRenderer.PdfSharp.PdfGenerator.GeneratePdf(SourceHtmlString, PdfSharp.PageSize.A4), ms As New MemoryStream()
+                    doc.Save(ms, False)
+                    Return ms.ToArray()
+                End Using
+            Catch ex As Exception
+                ErrorString = ex.ToString()
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>Makes the PDF the whole response, shown in place; returns "" so that the caller's Response.Write adds nothing.</summary>
+        Public Function GeneratePdfDocument(ByVal a4 As Boolean) As String
+            SendPdf(GeneratePdfDocumentAsByte(a4), Nothing)
+            Return ""
+        End Function
+
+        ''' <summary>Makes the PDF the whole response, as a download under the given file name.</summary>
+        Public Sub GenerateAndDownloadPdf(ByVal fileName As String, ByVal landscape As Boolean, ByVal openInline As Boolean)
+            SendPdf(GeneratePdfDocumentAsByte(True), fileName)
+        End Sub
+
+        Private Sub SendPdf(ByVal bytes As Byte(), ByVal downloadName As String)
+            If bytes Is Nothing Then Return
+            Dim ctx As HttpContext = HttpContext.Current
+            ctx.Response.Clear()
+            ctx.Response.ContentType = "application/pdf"
+            If downloadName IsNot Nothing Then ctx.Response.AddHeader("content-disposition", "attachment;filename=" & downloadName)
+            ctx.Response.BinaryWrite(bytes)
+            ctx.Response.Flush()
+            ctx.Response.SuppressContent = True
+            ctx.ApplicationInstance.CompleteRequest()
+        End Sub
+    End Class
+
+    ''' <summary>Gives PDFsharp the TTF files of Debian's DejaVu fonts for every font family the HTML names.</summary>
+    Friend Class DejaVuFontResolver
+        Implements IFontResolver
+
+        Private Const Folder As String = "/usr/share/fonts/truetype/dejavu/"
+
+        Public Function ResolveTypeface(ByVal familyName As String, ByVal isBold As Boolean, ByVal isItalic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
+            Dim face As String = If(familyName.ToLower().Contains("mono") OrElse familyName.ToLower().Contains("courier"), "DejaVuSansMono", "DejaVuSans")
+            Return New FontResolverInfo(face & If(isBold, "-Bold", ""))
+        End Function
+
+        Public Function GetFont(ByVal faceName As String) As Byte() Implements IFontResolver.GetFont
+            Return File.ReadAllBytes(Folder & faceName & ".ttf")
+        End Function
+    End Class
+End Namespace
