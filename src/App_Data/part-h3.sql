@@ -91,5 +91,12 @@ CREATE TABLE IF NOT EXISTS poapproval (
   PRIMARY KEY (POC_SLNO, PAN_LEVEL)
 );
 
--- The currency symbol that the Type4 print puts before the grand total.
-ALTER TABLE currency ADD COLUMN IF NOT EXISTS CURRENCYNOTATION VARCHAR(10) NULL;
+-- Item category, printed as MCC_ALIAS on the Type1 and Type4 prints. The same definition as
+-- helper h4's (part-h4.sql), so that whichever file runs first makes the same table.
+CREATE TABLE IF NOT EXISTS medcategory (
+  MC_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
+  MCC_DESC VARCHAR(100),
+  MCC_ALIAS VARCHAR(50)
+);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS MC_CODE VARCHAR(20);
+

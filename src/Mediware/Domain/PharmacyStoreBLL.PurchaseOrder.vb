@@ -38,7 +38,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetPurchaseOrderDetailData(ByVal POrderSno As String, ByVal mode As Char, ByVal withGstSplit As Boolean) As DataTable
             Return StoreDb.Query(
                 "SELECT d.PDN_SLNO AS Sl, d.IT_CODE AS it_code, i.ITC_DESC, i.ITC_ALIAS, i.ITC_HSNCODE AS HSNCode," &
-                " f.MFC_NAME AS MCC_ALIAS, u.UNC_DESC, u.UNC_ALIAS, u.UNC_DESC AS qtyType, u.UNC_DESC AS FreeType," &
+                " c.MCC_ALIAS, u.UNC_DESC, u.UNC_ALIAS, u.UNC_DESC AS qtyType, u.UNC_DESC AS FreeType," &
                 " d.PDN_QOH AS ITN_QOH, d.PDN_QTY AS pdn_qty, d.PDN_FREE AS pdn_free, d.PDN_RATE AS pdn_rate," &
                 " d.PDN_ORIGINALMRP AS pdn_originalmrp, d.PDN_DISPER AS pdn_disper, d.PDN_DISAMT AS pdn_disamt," &
                 " COALESCE(d.TX_CODE, '') AS Tx_Code, t.TXC_DESC, COALESCE(t.TXN_PURPER, 0) AS taxper," &
@@ -55,7 +55,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " JOIN pomaster m ON m.POC_SLNO = d.POC_SLNO" &
                 " LEFT JOIN item i ON i.IT_CODE = d.IT_CODE" &
                 " LEFT JOIN unit u ON u.UN_CODE = i.UN_CODE" &
-                " LEFT JOIN manufacturer f ON f.MF_CODE = i.MF_CODE" &
+                " LEFT JOIN medcategory c ON c.MC_CODE = i.MC_CODE" &
                 " LEFT JOIN tax t ON t.TX_CODE = d.TX_CODE" &
                 " WHERE d.POC_SLNO = TRIM(@p0)" &
                 " ORDER BY d.PDN_SLNO", POrderSno)
