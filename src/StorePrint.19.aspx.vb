@@ -466,7 +466,9 @@ Partial Class Store_StorePrint
 
     ''' <summary>
     ''' Prints the delivery challan of a store issue as a PDF shown in place: DeliveryChellan.html
-    ''' with the hospital header, filled by GetDeliveryChellan.
+    ''' with the hospital header, the items and totals of GetDeliveryChellan, then the issue's
+    ''' store, outlet, numbers and licences (FillStoreIssueMaster, GetLicNumAndTinNum) as on the
+    ''' issue slips. A department issue has its number and date filled by GetDeliveryChellan first.
     ''' </summary>
     Public Sub StoreIssueDeliveryChellan(ByVal SicSlNo As String, ByVal type As String, ByVal sbalance As String)
         Try
@@ -475,6 +477,8 @@ Partial Class Store_StorePrint
             objText.Close()
             HospitalInformationIncReport(sFileData, "P")
             GetDeliveryChellan(sFileData, SicSlNo, type, sbalance)
+            FillStoreIssueMaster(sFileData, SicSlNo, type)
+            GetLicNumAndTinNum(sFileData)
 
             Dim iPdfGen As New PDFGenerator()
             iPdfGen.SourceHtmlString = sFileData
