@@ -27,9 +27,6 @@ CREATE TABLE IF NOT EXISTS rack (
 ALTER TABLE item ADD COLUMN IF NOT EXISTS MC_CODE VARCHAR(20);
 ALTER TABLE item ADD COLUMN IF NOT EXISTS RK_CODE VARCHAR(20);
 
--- What the parameter row of a store says about issue amounts: 'M' = at MRP, else at the purchase rate.
-ALTER TABLE storecounter ADD COLUMN IF NOT EXISTS PSC_SIAMT CHAR(1);
-
 -- Requisitions (indents) of an outlet to a store. Unit types: N numbers, S strips/packs, B boxes.
 CREATE TABLE IF NOT EXISTS storerequisition (
     SRC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
