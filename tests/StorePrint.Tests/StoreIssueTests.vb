@@ -68,13 +68,9 @@ Public Class StoreIssueTests
                     slno, line, reqLine, item, batch, expiry, uom, uomQty, qty, reqQty, rate, mrp, discount, If(item = "H5-IT3", Nothing, "H5-G12"))
     End Sub
 
-    Private Shared ReadOnly Lock As New Object
-
     Private Shared Function Pdf(query As String) As String
-        SyncLock Lock
-            SeedIssues()
-            Return New PrintClient().GetPdfText(query)
-        End SyncLock
+        SeedIssues()
+        Return New PrintClient().GetPdfText(query)
     End Function
 
     ' ---- one test per job ----
@@ -82,79 +78,78 @@ Public Class StoreIssueTests
     <Fact>
     Public Sub StoreIssuePrintsTheIssuedBatchesOfTheRequisition()
         Dim text As String = Pdf("Page=StoreIssue&SicSlNo=H5-S1")
-        Assert.Contains("MAIN STORE", text)
-        Assert.Contains("Iss-H5-1", text)
-        Assert.Contains("WARD ONE", text)
-        Assert.Contains("Req-H5-1", text)
-        Assert.Contains("10/12/2026 10:30 AM", text)
-        Assert.Contains("DR RAO", text)
-        For Each word In {"PARACETAMOL", "AMOXICILLIN", "COTTON", "B100", "B101", "A55", "30/06/2027"}
-            Assert.Contains(word, text)
+        For Each part In {"STORE ISSUE", "Store : MAIN STORE", "Issue No. : Iss-H5-1", "Outlet : WARD ONE", "WD-11,WD-12", "Issue Date : 11/12/2026 02:05 PM",
+                          "Indent No. : Req-H5-1", "Indent Date : 10/12/2026 10:30 AM", "Requested By : DR RAO", "RAVI", "MALA"}
+            Assert.Contains(part, text)
         Next
-        ' Quantities in numbers 12 + 8 + 10 + 5; amounts at MRP 30 + 20 + 60 + 60.
-        Assert.Matches("Total 35 170\.00", text)
+        ' Sorted by item; the second batch of Paracetamol carries no number or name; Cotton has no batch or expiry.
+        Assert.Contains("1 H5AMX AMOXICILLIN 250 A55 31/03/2027 Pack 2 Pack 1.00 10.00 10.00 6.00 60.00", text)
+        Assert.Contains("2 H5COT COTTON ROLL No. 5 No. 5.00 5.00 0.00 12.00 60.00", text)
+        Assert.Contains("3 H5PCM PARACETAMOL 500 B100 30/06/2027 No. 20 No. 12.00 12.00 0.00 2.50 30.00 B101 31/08/2027 8.00 8.00 0.00 2.50 20.00", text)
+        Assert.Contains("Total 35 170.00", text)
         Assert.DoesNotContain("[", text)
-    End Sub
-
-    <Fact>
-    Public Sub StoreIssueWithBalancePrintsOnlyTheItemStillOwed()
-        Dim text As String = Pdf("Page=StoreIssue&SicSlNo=H5-S1&Balance=Y")
-        Assert.Contains("AMOXICILLIN", text)
-        Assert.DoesNotContain("PARACETAMOL", text)
-        Assert.DoesNotContain("COTTON", text)
-        Assert.Matches("Pack 2 .*10\.00", text)
     End Sub
 
     <Fact>
     Public Sub DirectStoreIssuePrintsItsLinesAndTotals()
         Dim text As String = Pdf("Page=DirectStoreIssue&SicSlNo=H5-D1")
-        For Each word In {"MAIN STORE", "Dis-H5-1", "WARD ONE", "Ind-7", "11/12/2026 02:05 PM", "RAVI", "MALA", "PARACETAMOL", "COTTON", "AMOXICILLIN"}
-            Assert.Contains(word, text)
+        For Each part In {"DIRECT STORE ISSUE", "Store : MAIN STORE", "Issue No. : Dis-H5-1", "Outlet : WARD ONE", "Indent No. : Ind-7"}
+            Assert.Contains(part, text)
         Next
-        ' Numbers 10 + 4 + 100; amounts at the purchase rate 20 + 40 + 500 (PSC_SIAMT of ST1 is not "M").
-        Assert.Matches("Total 114 560\.00", text)
+        ' Amounts at the purchase rate, since ST1's PSC_SIAMT is not "M".
+        Assert.Contains("1 H5pcm PARACETAMOL 500 Zenlab B100 30/06/2027 15 No. 10.00 10.00 5.00 2.00 20.00", text)
+        Assert.Contains("2 H5cot COTTON ROLL Zenlab 4 No. 4.00 4.00 0.00 10.00 40.00", text)
+        Assert.Contains("3 H5amx AMOXICILLIN 250 Zenlab A55 31/03/2027 100 Box 1.00 100.00 0.00 5.00 500.00", text)
+        Assert.Contains("Total 114 560.00", text)
         Assert.DoesNotContain("[", text)
     End Sub
 
     <Fact>
     Public Sub StoreToStoreIssuePrintsBothStores()
         Dim text As String = Pdf("Page=StoreToStoreIssue&SicSlNo=H5-SS1")
-        Assert.Contains("Ssi-H5-1", text)
-        Assert.Contains("AMOXICILLIN", text)
-        Assert.Contains("COTTON", text)
-        Assert.Matches("Total 32 170\.00", text)
+        For Each part In {"Issue No. : Ssi-H5-1", "From Store : MAIN STORE", "To Store : SUB STORE", "Hospital : TEST GENERAL HOSPITAL UNIT ONE",
+                          "1 H5amx AMOXICILLIN 250 TABLETS SHELF Q7 A55 31/03/2027 Pack: 3.00 30.00 5.00 150.00",
+                          "2 H5cot COTTON ROLL SURGICALS SHELF Q7 No. 2.00 2.00 10.00 20.00", "Total 32 170.00"}
+            Assert.Contains(part, text)
+        Next
         Assert.DoesNotContain("[", text)
     End Sub
 
     <Fact>
     Public Sub DeliveryChallanPrintsGstTotalsAndAmountInWords()
         Dim text As String = Pdf("Page=StoreIssueDeliveryChellan&SicSlNo=H5-S1")
-        For Each word In {"DELIVERY", "Iss-H5-1", "WARD ONE", "2026-2027", "300490", "B101"}
-            Assert.Contains(word, text)
+        For Each part In {"DELIVERY CHALLAN", "Challan No. : Iss-H5-1", "To : WARD ONE", "Financial Year : 2026-2027",
+                          "1 AMOXICILLIN 250 300410 A55 31/03/2027 10.00 5.00 5.00 45.00 2.70 2.70 5.40 50.40 @6% @6% @12%",
+                          "2 COTTON ROLL 560122 5.00 10.00 0.00 50.00 0.00 0.00 0.00 50.00",
+                          "3 PARACETAMOL 500 300490 B100 30/06/2027 12.00 2.00 0.00 24.00 1.44 1.44 2.88 26.88",
+                          "Total 135.00 10.20 145.20", "Taxable Amount 135.00 GST 10.20 Total Amount 145.20",
+                          "One Hundred Forty Five Rupees and Twenty Paise Only"}
+            Assert.Contains(part, text)
         Next
-        ' Amoxicillin 10 x 5.00 less 10% = 45.00 + 12% = 50.40; Paracetamol 24.00 + 2.88, 16.00 + 1.92; Cotton 50.00 untaxed.
-        Assert.Contains("45.00 2.70 @6% 2.70 @6% 5.40 @12% 50.40", text)
-        Assert.Contains("135.00", text)
-        Assert.Contains("10.20", text)
-        Assert.Contains("145.20", text)
-        Assert.Contains("One Hundred Forty Five Rupees and Twenty Paise Only", text)
         Assert.DoesNotContain("[", text)
     End Sub
 
     <Fact>
     Public Sub PendingRequisitionListsTheRequisitionLines()
-        Dim html As String
-        SyncLock Lock
-            SeedIssues()
-            html = New PrintClient().GetHtml("Page=PendingReqPrint&slno=H5-R1&Fdate=01/12/2026&tdate=10/12/2026")
-        End SyncLock
-        For Each word In {"REQ-H5-1", "Dr Rao", "Ward One", "10/12/2026", "Main Store", "H5-IT2", "Amoxicillin 250", "Pack", "Cotton Roll"}
-            Assert.Contains(word, html)
+        SeedIssues()
+        Dim html As String = New PrintClient().GetHtml("Page=PendingReqPrint&slno=H5-R1&Fdate=01/12/2026&tdate=10/12/2026")
+        For Each part In {": REQ-H5-1", ": Dr Rao", ": Ward One", ": 10/12/2026", ": Main Store", "Cotton Roll",
+                          "<td style='text-align:left'>H5-IT2</td><td style='text-align:left'>Amoxicillin 250</td><td style='text-align:left'>Pack</td><td style='text-align:right'>2</td>"}
+            Assert.Contains(part, html.Replace(vbCr, "").Replace(vbLf, ""))
         Next
         Assert.DoesNotContain("[TbodyDEtails]", html)
     End Sub
 
     ' ---- the rules the prints rest on ----
+
+    ''' <summary>With Balance=Y the requisition issue prints the lines still owed (Issued 'N') and their balance only.</summary>
+    <Fact>
+    Public Sub StoreIssueWithBalancePrintsOnlyTheItemStillOwed()
+        Dim text As String = Pdf("Page=StoreIssue&SicSlNo=H5-S1&Balance=Y")
+        Assert.Contains("1 H5AMX AMOXICILLIN 250 Pack 2 0.00 10.00 Total 0 0.00", text)
+        Assert.DoesNotContain("PARACETAMOL", text)
+        Assert.DoesNotContain("COTTON", text)
+    End Sub
 
     ''' <summary>A print table shows the fields marked visible and leaves out the hidden ones, per template.</summary>
     <Theory>
@@ -166,39 +161,36 @@ Public Class StoreIssueTests
         Assert.DoesNotContain(hidden, text)
     End Sub
 
-    ''' <summary>The unit code of an issue line: N numbers, S packs, B boxes; the request print spells them its own way.</summary>
-    <Theory>
-    <InlineData("DirectStoreIssue", "N", "No.")>
-    <InlineData("DirectStoreIssue", "S", "Pack:")>
-    <InlineData("DirectStoreIssue", "B", "Box")>
-    <InlineData("StoreIssue", "S", "Pack")>
-    <InlineData("StoreIssue", "X", "Box")>
-    Public Sub UnitCodeIsPrintedAsItsName(page As String, code As String, expected As String)
-        Dim text As String
-        SyncLock Lock
-            SeedIssues()
-            TestDb.Exec("UPDATE storeissuedetail SET SIC_UOMTYPE = @p0 WHERE SIC_SLNO IN ('H5-S1', 'H5-D1') AND IT_CODE = 'H5-IT3'", code)
-            text = New PrintClient().GetPdfText("Page=" & page & "&SicSlNo=" & If(page = "StoreIssue", "H5-S1", "H5-D1"))
-        End SyncLock
-        Assert.Matches("COTTON ROLL .*" & Text.RegularExpressions.Regex.Escape(expected) & " [0-9]", text)
-    End Sub
-
     ''' <summary>
-    ''' The batch and expiry print only for an item whose category keeps batches; on the requisition
-    ''' issue a category without the flag counts as not kept by batch.
+    ''' The unit code of an issue line: N numbers, S packs, B boxes. The direct slip leaves another code
+    ''' blank, the requisition slip prints it as Box.
     ''' </summary>
     <Theory>
-    <InlineData("Y", True)>
-    <InlineData("N", False)>
-    <InlineData(Nothing, False)>
-    Public Sub BatchIsShownOnlyWhenTheCategoryKeepsBatches(flag As String, shown As Boolean)
-        Dim text As String
-        SyncLock Lock
-            SeedIssues()
-            TestDb.Exec("UPDATE medcategory SET MCC_BATCHRQD = @p0 WHERE MC_CODE = 'H5-TAB'", flag)
-            text = New PrintClient().GetPdfText("Page=StoreIssue&SicSlNo=H5-S1")
-        End SyncLock
+    <InlineData("DirectStoreIssue", "N", "COTTON ROLL Zenlab 4 No. 4.00")>
+    <InlineData("DirectStoreIssue", "S", "COTTON ROLL Zenlab 4 Pack: 4.00")>
+    <InlineData("DirectStoreIssue", "B", "COTTON ROLL Zenlab 4 Box 4.00")>
+    <InlineData("DirectStoreIssue", "X", "COTTON ROLL Zenlab 4 4.00")>
+    <InlineData("StoreIssue", "S", "COTTON ROLL No. 5 Pack 5.00")>
+    <InlineData("StoreIssue", "X", "COTTON ROLL No. 5 Box 5.00")>
+    Public Sub UnitCodeIsPrintedAsItsName(page As String, code As String, expected As String)
+        SeedIssues()
+        TestDb.Exec("UPDATE storeissuedetail SET SIC_UOMTYPE = @p0 WHERE SIC_SLNO IN ('H5-S1', 'H5-D1') AND IT_CODE = 'H5-IT3'", code)
+        Dim text As String = New PrintClient().GetPdfText("Page=" & page & "&SicSlNo=" & If(page = "StoreIssue", "H5-S1", "H5-D1"))
+        Assert.Contains(expected, text)
+    End Sub
+
+    ''' <summary>The batch (and on the requisition slip the expiry) print only when the item's category keeps batches.</summary>
+    <Theory>
+    <InlineData("StoreIssue", "Y", True)>
+    <InlineData("StoreIssue", "N", False)>
+    <InlineData("StoreIssue", Nothing, False)>
+    <InlineData("DirectStoreIssue", Nothing, False)>
+    Public Sub BatchIsShownOnlyWhenTheCategoryKeepsBatches(page As String, flag As String, shown As Boolean)
+        SeedIssues()
+        TestDb.Exec("UPDATE medcategory SET MCC_BATCHRQD = @p0 WHERE MC_CODE = 'H5-TAB'", flag)
+        Dim text As String = New PrintClient().GetPdfText("Page=" & page & "&SicSlNo=" & If(page = "StoreIssue", "H5-S1", "H5-D1"))
+        Assert.Contains("PARACETAMOL 500", text)
         Assert.Equal(shown, text.Contains("B100"))
-        Assert.Equal(shown, text.Contains("30/06/2027"))
+        If page = "StoreIssue" Then Assert.Equal(shown, text.Contains("30/06/2027"))
     End Sub
 End Class

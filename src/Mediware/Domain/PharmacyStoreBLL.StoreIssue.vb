@@ -15,10 +15,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ' Row set of a direct or store-to-store issue line (StorePrint.17). {0} is the parameter that
         ' holds the price flag: "M" prices the amount at MRP, anything else at the purchase rate.
-        ' A line whose category has no batch flag counts as kept by batch.
+        ' A line whose category has no batch flag counts as not kept by batch, as on the request prints.
         Private Const DirectLineColumns As String =
             " d.SIN_QTY AS ISSUEDQTY, iit.ITC_ALIAS, mc.MCC_DESC AS MEDCAT, iit.ITC_DESC AS ITEMNAME, mf.MFC_NAME AS MFC_DESC," &
-            " d.ITD_BATCHNO AS BATCHNO, COALESCE(mc.MCC_BATCHRQD, 'Y') AS BATCHRQD, d.ITD_EXPDATE AS EXPDATE," &
+            " d.ITD_BATCHNO AS BATCHNO, COALESCE(mc.MCC_BATCHRQD, 'N') AS BATCHRQD, d.ITD_EXPDATE AS EXPDATE," &
             " d.SIN_REQQTY + 0e0 AS REQQTY, d.SIC_UOMTYPE, rk.RKC_DESC, d.SIN_UOMQTY, d.SIN_REQQTY - d.SIN_QTY AS BALQTY," &
             " d.ITN_MRP AS MRP, d.ITN_PRATE, d.ITN_ORIGINALMRP," &
             " d.SIN_QTY * IF({0} = 'M', d.ITN_MRP, d.ITN_PRATE) AS AMOUNT, si.SIC_INDENTNO AS INDENTNO"
@@ -104,7 +104,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetStoreIssueItemDetails(ByVal SicSlNo As String) As DataTable
             Return StoreDb.Query(
                 "SELECT d.SIN_QTY AS ISSUEDQTY, iit.ITC_ALIAS, mc.MCC_DESC AS MEDCAT, iit.ITC_DESC AS ITEMNAME, mf.MFC_NAME AS MFC_DESC," &
-                " d.ITD_BATCHNO AS BATCHNO, COALESCE(mc.MCC_BATCHRQD, 'Y') AS BATCHRQD, d.ITD_EXPDATE AS EXPDATE," &
+                " d.ITD_BATCHNO AS BATCHNO, COALESCE(mc.MCC_BATCHRQD, 'N') AS BATCHRQD, d.ITD_EXPDATE AS EXPDATE," &
                 " rl.SRN_QTY + 0e0 AS REQQTY, d.SIC_UOMTYPE, rk.RKC_DESC, d.SIN_UOMQTY, rl.SRN_QTY - " & LineIssuedSoFar & " AS BALQTY," &
                 " d.ITN_MRP AS MRP, d.ITN_PRATE, d.ITN_ORIGINALMRP, d.SIN_QTY * d.ITN_MRP AS AMOUNT," &
                 " rq.SR_NO AS INDENTNO, rq.SRD_DATE AS REQDATE" &
