@@ -1,0 +1,5 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    ''' <summary>Constructed by the hospital-information fillers; no member is called.</summary>
+    Public Class OpConsultBLL
+    End Class
+End Namespace
