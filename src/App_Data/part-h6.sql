@@ -1,0 +1,152 @@
+-- part-h6: quotations, quotation enquiries, purchase claims, purchase-order marking (and the
+-- supplier-wise pending order report read from it), item master enquiry.
+-- Tables and columns are named as the print code and its SQL fragments read them.
+
+-- Quotation received from a supplier (SU_CODE) or a manufacturer (QUC_MFCODE).
+-- QUC_TYPE: 'T' temporary, 'P' permanent. QUC_DESC: the supplier's representative.
+CREATE TABLE IF NOT EXISTS quotationmast (
+  QU_SLNO     VARCHAR(20) NOT NULL PRIMARY KEY,
+  QU_NO       VARCHAR(30) NOT NULL,
+  QUD_DATE    DATETIME NOT NULL,
+  PSC_CODE    VARCHAR(20),
+  SU_CODE     VARCHAR(20),
+  QUC_MFCODE  VARCHAR(20),
+  QUC_TYPE    CHAR(1) NOT NULL DEFAULT 'T',
+  QUC_DESC    VARCHAR(100),
+  QUD_EXPIRY  DATETIME
+);
+
+-- One line per quoted item; QUN_LINE gives the print order.
+CREATE TABLE IF NOT EXISTS quotationdetl (
+  QU_SLNO          VARCHAR(20) NOT NULL,
+  QUN_LINE         INT NOT NULL,
+  IT_CODE          VARCHAR(20) NOT NULL,
+  QUN_QTY          DECIMAL(12,2),
+  QUN_FREEQTY      DECIMAL(12,2),
+  QUN_RATE         DECIMAL(14,4),
+  QUN_MRP          DECIMAL(14,2),
+  TX_CODE          VARCHAR(20),
+  QUN_TAXAMT       DECIMAL(14,2),
+  QUN_DISPER       DECIMAL(6,2),
+  QUN_DISAMT       DECIMAL(14,2),
+  QUN_NETUNITRATE  DECIMAL(14,4),
+  PRIMARY KEY (QU_SLNO, QUN_LINE)
+);
+
+-- Enquiry sent to a supplier asking for a quotation (the code's fragment names quotenquirymast.QEC_SLNO).
+CREATE TABLE IF NOT EXISTS quotenquirymast (
+  QEC_SLNO  VARCHAR(20) NOT NULL PRIMARY KEY,
+  QE_NO     VARCHAR(30) NOT NULL,
+  QED_DATE  DATETIME NOT NULL,
+  PSC_CODE  VARCHAR(20),
+  SU_CODE   VARCHAR(20)
+);
+
+CREATE TABLE IF NOT EXISTS quotenquirydetl (
+  QEC_SLNO  VARCHAR(20) NOT NULL,
+  QEN_LINE  INT NOT NULL,
+  IT_CODE   VARCHAR(20) NOT NULL,
+  QEN_QTY   DECIMAL(12,2),
+  PRIMARY KEY (QEC_SLNO, QEN_LINE)
+);
+
+-- Purchase claim raised on a supplier. PCC_CACR: 'C' cash, else credit.
+CREATE TABLE IF NOT EXISTS purchaseclaimmast (
+  PC_SLNO   VARCHAR(20) NOT NULL PRIMARY KEY,
+  PC_NO     VARCHAR(30),
+  PCD_DATE  DATETIME,
+  PSC_CODE  VARCHAR(20),
+  SU_CODE   VARCHAR(20),
+  PCC_CACR  CHAR(1)
+);
+
+-- PCC_RETTYPE: 'O' others, 'D' damage, 'E' expiry, 'R' rejected.
+CREATE TABLE IF NOT EXISTS purchaseclaimdetl (
+  PC_SLNO      VARCHAR(20) NOT NULL,
+  PCN_LINE     INT NOT NULL,
+  IT_CODE      VARCHAR(20) NOT NULL,
+  PCC_RETTYPE  CHAR(1),
+  PCN_QTY      DECIMAL(12,2),
+  ITC_BATCHNO  VARCHAR(30),
+  ITD_EXPDATE  DATE,
+  PCN_RATE     DECIMAL(14,4),
+  PCN_TAXAMT   DECIMAL(14,2),
+  ITN_MRP      DECIMAL(14,2),
+  PCN_AMOUNT   DECIMAL(14,2),
+  PRIMARY KEY (PC_SLNO, PCN_LINE)
+);
+
+-- Outlets (pharmacies/departments) that the store supplies.
+CREATE TABLE IF NOT EXISTS outlet (
+  OU_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  OUC_DESC  VARCHAR(100)
+);
+
+-- Item categories (MCC_ALIAS is the short name printed as the item's type).
+CREATE TABLE IF NOT EXISTS itemcategory (
+  MCC_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  MCC_DESC   VARCHAR(100),
+  MCC_ALIAS  VARCHAR(20)
+);
+
+-- Purchase-order marking: the items a store marks for ordering from a supplier, one line per
+-- outlet and item, with the stock seen when marking (ORN_QOH store, ORN_PHQOH outlet), the
+-- quantity to order, the free quantity and the rate. PO_SLNO stays NULL until a purchase order
+-- is made from the line: until then the line is a pending order.
+CREATE TABLE IF NOT EXISTS pordermarking (
+  OR_SLNO     VARCHAR(20) NOT NULL,
+  ORN_LINE    INT NOT NULL,
+  OR_DATE     DATETIME NOT NULL,
+  PSC_CODE    VARCHAR(20) NOT NULL,
+  SU_CODE     VARCHAR(20) NOT NULL,
+  OU_CODE     VARCHAR(20) NOT NULL,
+  IT_CODE     VARCHAR(20) NOT NULL,
+  ORN_QOH     DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_PHQOH   DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_MANUAL  DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_FREE    DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_RATE    DECIMAL(14,4) NOT NULL DEFAULT 0,
+  PO_SLNO     VARCHAR(20),
+  PRIMARY KEY (OR_SLNO, ORN_LINE)
+);
+
+-- Item master enquiry: item type, major and minor groups, generic names.
+CREATE TABLE IF NOT EXISTS itemtype (
+  IY_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  IYC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS itemmajorgroup (
+  MJ_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  MJC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS itemminorgroup (
+  MN_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  MNC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS genericname (
+  CM_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  CMC_DESC  VARCHAR(200)
+);
+
+-- Columns of the common tables that these prints read.
+ALTER TABLE item ADD COLUMN IF NOT EXISTS MCC_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS IY_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS MJ_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS MN_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS CM_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_NARCOTIC CHAR(1);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_BATCHREQ CHAR(1);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_VED CHAR(1);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_ACTIVE CHAR(1);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_STOCKABLE CHAR(1);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITN_SELLPRICE DECIMAL(14,4);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITN_PURPRICE DECIMAL(14,4);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITN_SALESTAX DECIMAL(6,2);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS ITC_PRIMARYSTORE VARCHAR(20);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_ADD1 VARCHAR(100);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_ADD2 VARCHAR(100);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_ADD3 VARCHAR(100);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_ADD4 VARCHAR(100);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_EMAIL VARCHAR(100);
+ALTER TABLE manufacturer ADD COLUMN IF NOT EXISTS MFC_PHONE VARCHAR(50);
+ALTER TABLE tax ADD COLUMN IF NOT EXISTS TXC_ALIAS VARCHAR(20);
