@@ -82,17 +82,19 @@ CREATE TABLE IF NOT EXISTS outlet (
   OUC_DESC  VARCHAR(100)
 );
 
--- Item categories (MCC_ALIAS is the short name printed as the item's type).
-CREATE TABLE IF NOT EXISTS itemcategory (
-  MCC_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+-- Item categories, as helpers h4 and h5 name them (items name theirs by MC_CODE); MCC_ALIAS is
+-- the short name printed as the item's type.
+CREATE TABLE IF NOT EXISTS medcategory (
+  MC_CODE    VARCHAR(20) NOT NULL PRIMARY KEY,
   MCC_DESC   VARCHAR(100),
-  MCC_ALIAS  VARCHAR(20)
+  MCC_ALIAS  VARCHAR(50)
 );
+ALTER TABLE medcategory ADD COLUMN IF NOT EXISTS MCC_ALIAS VARCHAR(50);
 
 -- Purchase-order marking: the items a store marks for ordering from a supplier, one line per
 -- outlet and item, with the stock seen when marking (ORN_QOH store, ORN_PHQOH outlet), the
--- quantity to order, the free quantity and the rate. PO_SLNO stays NULL until a purchase order
--- is made from the line: until then the line is a pending order.
+-- quantity to order, the free quantity and the rate. POC_SLNO stays NULL until a purchase order
+-- (pomaster.POC_SLNO) is made from the line: until then the line is a pending order.
 CREATE TABLE IF NOT EXISTS pordermarking (
   OR_SLNO     VARCHAR(20) NOT NULL,
   ORN_LINE    INT NOT NULL,
@@ -106,7 +108,7 @@ CREATE TABLE IF NOT EXISTS pordermarking (
   ORN_MANUAL  DECIMAL(12,2) NOT NULL DEFAULT 0,
   ORN_FREE    DECIMAL(12,2) NOT NULL DEFAULT 0,
   ORN_RATE    DECIMAL(14,4) NOT NULL DEFAULT 0,
-  PO_SLNO     VARCHAR(20),
+  POC_SLNO    VARCHAR(20),
   PRIMARY KEY (OR_SLNO, ORN_LINE)
 );
 
@@ -129,7 +131,7 @@ CREATE TABLE IF NOT EXISTS genericname (
 );
 
 -- Columns of the common tables that these prints read.
-ALTER TABLE item ADD COLUMN IF NOT EXISTS MCC_CODE VARCHAR(20);
+ALTER TABLE item ADD COLUMN IF NOT EXISTS MC_CODE VARCHAR(20);
 ALTER TABLE item ADD COLUMN IF NOT EXISTS IY_CODE VARCHAR(20);
 ALTER TABLE item ADD COLUMN IF NOT EXISTS MJ_CODE VARCHAR(20);
 ALTER TABLE item ADD COLUMN IF NOT EXISTS MN_CODE VARCHAR(20);

@@ -15,7 +15,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "LEFT JOIN supplier s ON s.SU_CODE = m.SU_CODE " &
                 "LEFT JOIN outlet o ON o.OU_CODE = m.OU_CODE " &
                 "LEFT JOIN item i ON i.IT_CODE = m.IT_CODE " &
-                "WHERE m.SU_CODE = @p0 AND m.PSC_CODE = @p1 AND m.PO_SLNO IS NULL " &
+                "WHERE m.SU_CODE = @p0 AND m.PSC_CODE = @p1 AND m.POC_SLNO IS NULL " &
                 "ORDER BY m.OU_CODE, m.OR_DATE, m.OR_SLNO, m.ORN_LINE", sucode, counter)
         End Function
 
@@ -30,8 +30,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "FROM pordermarking m " &
                 "LEFT JOIN supplier s ON s.SU_CODE = m.SU_CODE " &
                 "LEFT JOIN item i ON i.IT_CODE = m.IT_CODE " &
-                "LEFT JOIN itemcategory c ON c.MCC_CODE = i.MCC_CODE " &
-                "WHERE m.PO_SLNO IS NULL AND m.OR_DATE >= @p0 AND m.OR_DATE < @p1 + INTERVAL 1 DAY " &
+                "LEFT JOIN medcategory c ON c.MC_CODE = i.MC_CODE " &
+                "WHERE m.POC_SLNO IS NULL AND m.OR_DATE >= @p0 AND m.OR_DATE < @p1 + INTERVAL 1 DAY " &
                 "AND (COALESCE(@p2, '') = '' OR m.SU_CODE = @p2) " &
                 "ORDER BY COALESCE(s.SUC_NAME, m.SU_CODE), m.SU_CODE, m.OR_DATE, i.ITC_DESC", fdate.Date, tdate.Date, val)
         End Function

@@ -17,7 +17,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "FROM quotationdetl d " &
                 "LEFT JOIN item i ON i.IT_CODE = d.IT_CODE " &
                 "LEFT JOIN manufacturer m ON m.MF_CODE = i.MF_CODE " &
-                "LEFT JOIN itemcategory c ON c.MCC_CODE = i.MCC_CODE " &
+                "LEFT JOIN medcategory c ON c.MC_CODE = i.MC_CODE " &
                 "LEFT JOIN tax t ON t.TX_CODE = d.TX_CODE " &
                 "WHERE d.QU_SLNO = @p0 ORDER BY d.QUN_LINE", qtcode)
         End Function
