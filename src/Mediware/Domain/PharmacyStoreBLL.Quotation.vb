@@ -29,7 +29,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function GetEnquiryDetails(ByVal wherestr As String) As DataTable
             Return StoreDb.Query(
-                "SELECT quotenquirymast.QEC_SLNO, quotenquirymast.QE_NO, quotenquirymast.QED_DATE, s.SUC_NAME, quotenquirymast.SU_CODE, " &
+                "SELECT quotenquirymast.QE_NO, quotenquirymast.QED_DATE, s.SUC_NAME, quotenquirymast.SU_CODE, " &
                 "i.ITC_DESC, d.QEN_QTY AS QTY, u.UNC_DESC AS qtyType " &
                 "FROM quotenquirymast " &
                 "JOIN quotenquirydetl d ON d.QEC_SLNO = quotenquirymast.QEC_SLNO " &
