@@ -69,8 +69,8 @@ Partial Class Store_StorePrint
             strUserName = ""
             objGenFun = New GenFunction
 
-            objGenFun.ConvertToDate(fdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture), fcdate, "dd/MM/yyyy")
-            objGenFun.ConvertToDate(tdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture), tcdate, "dd/MM/yyyy")
+            objGenFun.ConvertToDate(fdate, fcdate, "dd/MM/yyyy")
+            objGenFun.ConvertToDate(tdate, tcdate, "dd/MM/yyyy")
             objDtCus = objPharBLL.GetSupplierwiseDetails(fdate, tdate, val)
 
 

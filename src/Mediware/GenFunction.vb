@@ -32,8 +32,9 @@ Public Class GenFunction
         Return CDate(value).ToString(format, CultureInfo.InvariantCulture)
     End Function
 
-    ''' <summary>Parses text in the given format into the date; False when it is not such a date.</summary>
-    Public Function ConvertToDate(ByVal value As String, ByRef result As Date, ByVal format As String) As Boolean
+    ''' <summary>Parses text in the given format into the date (a date is taken as it is); False when it is not such a date.</summary>
+    Public Function ConvertToDate(ByVal value As Object, ByRef result As Date, ByVal format As String) As Boolean
+        If TypeOf value Is Date Then result = CDate(value) : Return True
         Return Date.TryParseExact(value, format, CultureInfo.InvariantCulture, DateTimeStyles.None, result)
     End Function
 
