@@ -41,7 +41,7 @@ Partial Class Store_StorePrint
         Dim str1to9() As String = {"", "One ", "Two ", "Three ", "Four ", "Five ", "Six ", "Seven ", "Eight ", "Nine "}
         Dim str10to19() As String = {"Ten ", "Eleven ", "Twelve ", "Thirteen ", "Fourteen ", "Fifteen ", "Sixteen ", "Seventeen ", "Eighteen ", "Nineteen "}
         ' 20-30-40-50-60-70-80-90 
-        Dim strGroup20to99() As String = {"Twenty ", "Thirty ", "Fourty ", "Fifty ", "Sixty ", "Seventy ", "Eighty ", "Ninety "}
+        Dim strGroup20to99() As String = {"Twenty ", "Thirty ", "Forty ", "Fifty ", "Sixty ", "Seventy ", "Eighty ", "Ninety "}
         ' Thousand, Lakh and Crore groups from right 
         Dim strGroup3() As String = {"Thousand ", "Lakh ", "Crore "}
         Dim GroupCount As Int32() = New Int32(4) {}

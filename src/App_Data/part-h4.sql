@@ -8,6 +8,7 @@ CREATE TABLE IF NOT EXISTS medcategory (
   MCC_DESC VARCHAR(100),
   MCC_ALIAS VARCHAR(50)
 );
+ALTER TABLE medcategory ADD COLUMN IF NOT EXISTS MCC_ALIAS VARCHAR(50);
 ALTER TABLE item ADD COLUMN IF NOT EXISTS MC_CODE VARCHAR(20);
 
 -- Supplier's drug licence and state, printed on the GST purchase return.
