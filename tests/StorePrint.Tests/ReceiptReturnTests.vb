@@ -46,8 +46,8 @@ Public Class ReceiptReturnTests
         Next
         Put("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H4-UN1", "Strip of 10", "STRIP")
         Put("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H4-CAT1", "Tablets", "TAB")
-        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT1", "PARACETAMOL 500MG TAB", "PCM500", "30049011", "H4-UN1", "H4-CAT1")
-        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT2", "AMOXICILLIN 250MG CAP", "AMX250", "30041010", "H4-UN1", "H4-CAT1")
+        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT1", "PARACETAMOL 500 MG TAB", "PCM500", "30049011", "H4-UN1", "H4-CAT1")
+        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT2", "AMOXICILLIN 250 MG CAP", "AMX250", "30041010", "H4-UN1", "H4-CAT1")
         Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT3", "ORS SACHET", "ORS01", "30049099", Nothing, Nothing)
         Put("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_GSTIN, SUC_DLNO, SUC_STATENAME, SUC_STATECODE",
             "H4-SUP1", "MEDLINE DISTRIBUTORS", "12 MG ROAD", "KOCHI", "32ABCDE1234F1Z5", "KL-EKM-20B-1234", "Kerala", "32")
@@ -112,7 +112,7 @@ Public Class ReceiptReturnTests
     Public Sub Grn_PrintsSupplierLinesCgstSgstTotalsAndWords()
         Dim pdf = New PrintClient().GetPdfText("Page=Grn&PucSlno=H4-GRN1")
         ContainsAll(pdf, "Medline Distributors", "32ABCDE1234F1Z5", "42001", "INV-5521", "01/12/2026", "Credit",
-                    "Paracetamol 500mg Tab", "Amoxicillin 250mg Cap", "Ors Sachet", "B101", "30/06/2027",
+                    "Paracetamol 500 Mg Tab", "Amoxicillin 250 Mg Cap", "Ors Sachet", "B101", "30/06/2027",
                     "PO-4101", "41001-25/11/2026", "PO-4101-20/11/2026",
                     "450.00", "250.00", "100.00", "CGST", "SGST", "42.25", "84.50", "800.00", "945.50",
                     "Nine Hundred and Forty Five Rupees and Fifty Paise Only", "Anita Varghese")
@@ -123,7 +123,7 @@ Public Class ReceiptReturnTests
     Public Sub TempGR_PrintsDeliveryLinesCgstSgstTotalsAndWords()
         Dim pdf = New PrintClient().GetPdfText("Page=TempGR&GrnSlnoCode=H4-TG1")
         ContainsAll(pdf, "41001", "25/11/2026", "Dc-881", "24/11/2026", "MEDLINE DISTRIBUTORS", "32ABCDE1234F1Z5",
-                    "Paracetamol 500mg Tab", "Amoxicillin 250mg Cap", "T101", "31/05/2027", "PO-4101",
+                    "Paracetamol 500 Mg Tab", "Amoxicillin 250 Mg Cap", "T101", "31/05/2027", "PO-4101",
                     "450.00", "250.00", "33.25", "66.50", "700.00", "766.50",
                     "Seven Hundred and Sixty Six Rupees and Fifty Paise Only", "Anita Varghese")
         Assert.DoesNotContain("[", pdf)
@@ -133,7 +133,7 @@ Public Class ReceiptReturnTests
     Public Sub StorePurchaseReturn_OnGstStore_PrintsGstDebitNotePdf()
         Dim pdf = New PrintClient("ST1").GetPdfText("Page=StorePurchaseReturn&Purslno=H4-PR1")
         ContainsAll(pdf, "43001", "03/12/2026", "INV-5521", "29/11/2026", "MEDLINE DISTRIBUTORS", "12 MG ROAD",
-                    "KL-EKM-20B-1234", "Kerala", "32ABCDE1234F1Z5", "Paracetamol 500mg Tab", "Ors Sachet", "B101", "30/06/2027",
+                    "KL-EKM-20B-1234", "Kerala", "32ABCDE1234F1Z5", "Paracetamol 500 Mg Tab", "Ors Sachet", "B101", "30/06/2027",
                     "Strip", "100.00", "60.00", "11.40", "160.00", "182.80",
                     "One Hundred and Eighty Two Rupees and Eighty Paise Only", "storeclerk")
         Assert.DoesNotContain("[", pdf)
@@ -143,7 +143,7 @@ Public Class ReceiptReturnTests
     Public Sub StorePurchaseReturn_OnStoreWithoutGst_PrintsHtmlReturn()
         Dim html = New PrintClient("ST2").GetHtml("Page=StorePurchaseReturn&Purslno=H4-PR2")
         ContainsAll(html, "tblStoreIssue", "43002", "04/12/2026", "INV-5600", "Cash", "MEDLINE DISTRIBUTORS", "12 Mg Road Kochi",
-                    "Amoxicillin 250mg Cap", "A202", "28/02/2027", "Damage", "Others", "Box", "8.00", "2.50", "12.50",
+                    "Amoxicillin 250 Mg Cap", "A202", "28/02/2027", "Damage", "Others", "Box", "8.00", "2.50", "12.50",
                     "150.00", "7.50", "157.50", "One Hundred Fifty Seven Rupees and Fifty Paise Only")
         Assert.DoesNotContain("CGST", html)
         Assert.DoesNotContain("Print Failed", html)
@@ -153,15 +153,15 @@ Public Class ReceiptReturnTests
     Public Sub ReturnStatement_PrintsCreditNoteAmounts()
         Dim pdf = New PrintClient().GetPdfText("Page=ReturnStatement&Crcslno=H4-CR1")
         ContainsAll(pdf, "44001", "06/12/2026 02:30 PM", "INV-7788", "MEDLINE DISTRIBUTORS", "32ABCDE1234F1Z5", "12 MG ROAD",
-                    "Paracetamol 500mg Tab", "B101", "06/27", "12/26", "80.00", "37.50",
+                    "PARACETAMOL 500 MG TAB", "B101", "06/27", "12/26", "80.00", "37.50",
                     "87.50", "20.00", "10.00", "117.50", "5.00", "14.10", "136.60")
     End Sub
 
     <Fact>
     Public Sub DamageEntry_PrintsLinesAndTotals()
         Dim html = New PrintClient().GetHtml("Page=DamageEntry&counter=ST1&slno=H4-DM1&No=45001&canceld=N")
-        ContainsAll(html, "45001", "07/12/2026", "Damage Item", "TAB", "Paracetamol 500mg Tab", "B101", "30/06/2027",
-                    "2.00", "50.00", "100.00", "Ors Sachet", "1.50", "30.00", "3.50", "130.00", "Printed by : U1")
+        ContainsAll(html, "45001", "07/12/2026", "Damage Item", "TAB", "PARACETAMOL 500 MG TAB", "B101", "30/06/2027",
+                    "2.00", "50.00", "100.00", "ORS SACHET", "1.50", "30.00", "3.50", "130.00", "Printed by : U1")
         Assert.DoesNotContain("Cancelled", html)
     End Sub
 
