@@ -14,8 +14,10 @@ Namespace Cylaza.Mediware.CAS.Domain
                     cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
                 Next
                 con.Open()
-                Using reader = cmd.ExecuteReader()
-                    dt.Load(reader)
+                ' Fill, not DataTable.Load: Load takes the key columns of the joined tables as the
+                ' table's primary key and merges the rows of a master-detail join into one.
+                Using da As New MySqlDataAdapter(cmd)
+                    da.Fill(dt)
                 End Using
             End Using
             Return dt
