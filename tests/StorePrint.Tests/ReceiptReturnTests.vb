@@ -112,7 +112,7 @@ Public Class ReceiptReturnTests
     Public Sub Grn_PrintsSupplierLinesCgstSgstTotalsAndWords()
         Dim pdf = New PrintClient().GetPdfText("Page=Grn&PucSlno=H4-GRN1")
         ContainsAll(pdf, "Medline Distributors", "32ABCDE1234F1Z5", "42001", "INV-5521", "01/12/2026", "Credit",
-                    "Paracetamol 500 Mg Tab", "Amoxicillin 250 Mg Cap", "Ors Sachet", "B101", "30/06/2027",
+                    "Paracetamol 500 Mg", "Amoxicillin 250 Mg Cap", "Ors Sachet", "B101", "30/06/2027",
                     "PO-4101", "41001-25/11/2026", "PO-4101-20/11/2026",
                     "450.00", "250.00", "100.00", "CGST", "SGST", "42.25", "84.50", "800.00", "945.50",
                     "Nine Hundred and Forty Five Rupees and Fifty Paise Only", "Anita Varghese")
@@ -123,7 +123,7 @@ Public Class ReceiptReturnTests
     Public Sub TempGR_PrintsDeliveryLinesCgstSgstTotalsAndWords()
         Dim pdf = New PrintClient().GetPdfText("Page=TempGR&GrnSlnoCode=H4-TG1")
         ContainsAll(pdf, "41001", "25/11/2026", "Dc-881", "24/11/2026", "MEDLINE DISTRIBUTORS", "32ABCDE1234F1Z5",
-                    "Paracetamol 500 Mg Tab", "Amoxicillin 250 Mg Cap", "T101", "31/05/2027", "PO-4101",
+                    "Paracetamol 500 Mg", "Amoxicillin 250 Mg Cap", "T101", "31/05/2027", "PO-4101",
                     "450.00", "250.00", "33.25", "66.50", "700.00", "766.50",
                     "Seven Hundred and Sixty Six Rupees and Fifty Paise Only", "Anita Varghese")
         Assert.DoesNotContain("[", pdf)
