@@ -152,7 +152,7 @@ Public Class ReceiptReturnTests
     <Fact>
     Public Sub ReturnStatement_PrintsCreditNoteAmounts()
         Dim pdf = New PrintClient().GetPdfText("Page=ReturnStatement&Crcslno=H4-CR1")
-        ContainsAll(pdf, "44001", "06/12/2026 02:30 PM", "INV-7788", "MEDLINE DISTRIBUTORS", "32ABCDE1234F1Z5", "12 MG ROAD",
+        ContainsAll(pdf, Seed.HospitalName, "44001", "06/12/2026 02:30 PM", "INV-7788", "MEDLINE DISTRIBUTORS", "32ABCDE1234F1Z5", "12 MG ROAD",
                     "PARACETAMOL 500 MG TAB", "B101", "06/27", "12/26", "80.00", "37.50",
                     "87.50", "20.00", "10.00", "117.50", "5.00", "14.10", "136.60")
     End Sub
