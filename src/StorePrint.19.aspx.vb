@@ -379,7 +379,7 @@ Partial Class Store_StorePrint
 
                             Case "Amount"
                                 sbfItemDetail.AppendLine("<td style='" & objField.FooterStyle & objPrintTable.FooterDefaultCellStyle & "'>" & StrConv(FormatNumber(AmountTot, ReadDecimalpoints, , , TriState.False), VbStrConv.ProperCase) & "</td>")
-                            Case "Iss.Qty(No)"
+                            Case "IssuedQty(No)"
                                 ' TotIssQty is written without FormatNumber, so it prints in the
                                 ' default string form of the Decimal.
                                 sbfItemDetail.AppendLine("<td style='" & objField.FooterStyle & objPrintTable.FooterDefaultCellStyle & "'>" & TotIssQty & "</td>")
