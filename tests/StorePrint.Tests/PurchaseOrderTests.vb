@@ -29,8 +29,8 @@ Public Class PurchaseOrderTests
             Replace("medcategory", "MC_CODE", "H3-MC", "INSERT INTO medcategory (MC_CODE, MCC_DESC, MCC_ALIAS) VALUES (@p0, 'Tablets', 'TAB')")
             Replace("tax", "TX_CODE", "H3-G12", "INSERT INTO tax (TX_CODE, TXC_DESC, TXN_PURPER) VALUES (@p0, 'GST 12%', 12)")
             Replace("tax", "TX_CODE", "H3-G5", "INSERT INTO tax (TX_CODE, TXC_DESC, TXN_PURPER) VALUES (@p0, 'GST 5%', 5)")
-            For Each it In {({"H3-IT1", "Paracetamol 500mg Tablet", "30049099"}), ({"H3-IT2", "Surgical Gloves Medium", "40151900"}),
-                            ({"H3-IT3", "Cotton Roll 500g", "30059010"})}
+            For Each it In {({"H3-IT1", "Paracetamol Tablets", "30049099"}), ({"H3-IT2", "Surgical Gloves Medium", "40151900"}),
+                            ({"H3-IT3", "Absorbent Cotton Roll", "30059010"})}
                 Replace("item", "IT_CODE", it(0), "INSERT INTO item (IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MF_CODE, MC_CODE) " &
                         "VALUES (@p0, @p1, @p0, @p2, 'H3-UN', 'H0-MF', 'H3-MC')", it(1), it(2))
             Next
@@ -78,14 +78,14 @@ Public Class PurchaseOrderTests
         End If
     End Sub
 
-    Private Shared Function Query(slno As String, Optional supAdrs As String = "Y") As String
-        Return "Page=PurchaseOrderPrinting&POrderSno=" & slno & "&RateType=Y&SupAdrs=" & supAdrs & "&pono=" & Uri.EscapeDataString(slno)
+    Private Shared Function Query(slno As String, pono As String, Optional supAdrs As String = "Y") As String
+        Return "Page=PurchaseOrderPrinting&POrderSno=" & slno & "&RateType=Y&SupAdrs=" & supAdrs & "&pono=" & Uri.EscapeDataString(pono)
     End Function
 
     <Fact>
     Public Sub ApprovedOrderDownloadsAsPdfWithItsValuesTermsAndSignatures()
         InsertOrder("H3-PO1", "H3/PO/0001", approved:=True, igst:=False)
-        Dim r = New PrintClient().GetJob(Query("H3-PO1"))
+        Dim r = New PrintClient().GetJob(Query("H3-PO1", "H3/PO/0001"))
         r.EnsureSuccessStatusCode()
         Assert.Equal("application/pdf", r.Content.Headers.ContentType?.MediaType)
         Assert.Equal("PurchaseOrder_H3-PO1.pdf", r.Content.Headers.ContentDisposition?.FileName)
@@ -93,11 +93,11 @@ Public Class PurchaseOrderTests
         Dim text = PrintClient.PdfText(bytes)
 
         For Each expected In {"PURCHASE ORDER (FINAL)", "H3/PO/0001", "10/12/2026", SupplierName, "14 Dock Road", "Telephone : 0484-2666777, 9847012345",
-                              "Contact Person : Meera Nair", "Paracetamol 500mg Tablet", "Surgical Gloves Medium", "Cotton Roll 500g",
+                              "Contact Person : Meera Nair", "Paracetamol Tablets", "Surgical Gloves Medium", "Absorbent Cotton Roll",
                               "Remarks :- Keep Below 25 C", "IN-H3-7", "Q-H3-1", "01/12/2026",
                               "Gross Total 625.00", "Discount 6.25", "Tax 34.25", "CGST 17.13", "SGST 17.12", "IGST 0.00",
                               "Other Charges 20.00", "Net Amount 673.00", "Six Hundred and Seventy Three Rupees",
-                              "Goods must carry batch and expiry.", "Ravi Menon Store Manager", "Authorized Signatory Leela Medical Superintendent",
+                              "Goods must carry batch and expiry.", "Ravi Menon", "Store Manager", "Authorized Signatory", "Medical Superintendent",
                               "Approved by : leela", "Purchase Manager"}
             Assert.Contains(expected, text)
         Next
@@ -105,15 +105,20 @@ Public Class PurchaseOrderTests
         Using doc = UglyToad.PdfPig.PdfDocument.Open(bytes)
             ' Two approvers' signatures and the preparer's.
             Assert.Equal(3, doc.GetPages().Sum(Function(p) p.GetImages().Count()))
+            ' Approvers print in approval order, the heading over the last one's column (Leela, level 2).
+            Dim words = doc.GetPage(1).GetWords().ToList()
+            Dim x = Function(w As String) words.First(Function(k) k.Text = w).BoundingBox.Left
+            Assert.True(x("Ravi") < x("Leela"))
+            Assert.True(Math.Abs(x("Authorized") - x("Leela")) < Math.Abs(x("Authorized") - x("Ravi")))
         End Using
     End Sub
 
     <Fact>
     Public Sub UnapprovedIgstOrderPrintsAsDraftWithoutTermsSignaturesOrSupplierAddress()
         InsertOrder("H3-PO2", "H3/PO/0002", approved:=False, igst:=True)
-        Dim text = New PrintClient().GetPdfText(Query("H3-PO2", supAdrs:="N"))
+        Dim text = New PrintClient().GetPdfText(Query("H3-PO2", "H3/PO/0002", supAdrs:="N"))
 
-        For Each expected In {"PURCHASE ORDER (DRAFT)", "H3/PO/0002", SupplierName, "Cotton Roll 500g", "CGST 0.00", "IGST 34.25", "Net Amount 673.00"}
+        For Each expected In {"PURCHASE ORDER (DRAFT)", "H3/PO/0002", SupplierName, "Absorbent Cotton Roll", "CGST 0.00", "IGST 34.25", "Net Amount 673.00"}
             Assert.Contains(expected, text)
         Next
         For Each absent In {"14 Dock Road", "Authorized Signatory", "Goods must carry", "Approved for purchase", "["}
@@ -126,7 +131,7 @@ Public Class PurchaseOrderTests
         InsertOrder("H3-PO3", "H3/PO/0003", approved:=True, igst:=False)
         Dim maildir = Path.Combine(If(Environment.GetEnvironmentVariable("STOREPRINT_MAILDIR"), "/tmp/storeprint-mail"), "new")
         Dim since = DateTime.UtcNow.AddSeconds(-2)
-        Dim html = New PrintClient().GetHtml(Query("H3-PO3") & "&sendEmail=Y&emailAddress=h3-buyer%40localhost&Message=Please%20supply%20urgently")
+        Dim html = New PrintClient().GetHtml(Query("H3-PO3", "H3/PO/0003") & "&sendEmail=Y&emailAddress=h3-buyer%40localhost&Message=Please%20supply%20urgently")
         Assert.Contains("E-mail has been sent", html)
 
         Dim mail As String = Nothing
@@ -144,7 +149,7 @@ Public Class PurchaseOrderTests
         Dim part = mail.Substring(mail.IndexOf("PurchaseOrder_H3-PO3.pdf"))
         Dim body = Regex.Match(part, "\r?\n\r?\n([A-Za-z0-9+/=\r\n]+)").Groups(1).Value
         Dim text = PrintClient.PdfText(Convert.FromBase64String(Regex.Replace(body, "\s", "")))
-        For Each expected In {"H3/PO/0003", SupplierName, "Paracetamol 500mg Tablet", "Net Amount 673.00", "Six Hundred and Seventy Three Rupees"}
+        For Each expected In {"H3/PO/0003", SupplierName, "Paracetamol Tablets", "Net Amount 673.00", "Six Hundred and Seventy Three Rupees"}
             Assert.Contains(expected, text)
         Next
     End Sub
