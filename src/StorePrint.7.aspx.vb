@@ -28,7 +28,7 @@ Partial Class Store_StorePrint
             Dim str As String = ""
             Dim nPurOrd As Decimal = Decimal.Zero
             Dim nCessAmt As Decimal = Decimal.Zero
-            Dim sqty As Integer = 0
+            Dim sqty As Double = 0
             Dim dblorde As Double = 0.0
             Dim nTotVatamt As Decimal = Decimal.Zero
             Dim nPOC_PRIORTYPE As String = ""
@@ -267,9 +267,6 @@ Partial Class Store_StorePrint
                     End If
 
                     If Not IsDBNull(tempData.Rows(rowCount)("pdn_qty")) Then
-                        ' The quantity is stored in an Integer, so a fractional quantity is
-                        ' rounded to a whole number before it is multiplied. For example, a
-                        ' quantity of 2.5 becomes 2.
                         sqty = tempData.Rows(rowCount)("pdn_qty")
                     Else
                         sqty = 0

@@ -158,7 +158,7 @@ Partial Class Store_StorePrint
             strHtml.Append("</td>")
             strHtml.Append("</tr>")
 
-            Dim PQty As Integer
+            Dim PQty As Double
             Dim srno As Integer
             Dim rate As Double
             Dim slNo As Integer
@@ -190,9 +190,6 @@ Partial Class Store_StorePrint
                 strHtml.Append(Server.HtmlEncode(CStr(If(IsDBNull(dtPurchaseOrderDetailData.Rows(slNo)("UNC_ALIAS")), "", dtPurchaseOrderDetailData.Rows(slNo)("UNC_ALIAS")))))
                 strHtml.Append("</td>")
                 strHtml.Append("<td align='right' class='style4' valign='top'>")
-                ' PQty is an Integer, so a fractional pdn_qty is rounded here (2.5 becomes 2). The
-                ' Amount column uses this rounded value, while the Qty cell below shows the raw
-                ' value to two decimals.
                 PQty = If(IsDBNull(dtPurchaseOrderDetailData.Rows(slNo)("pdn_qty")), 0, dtPurchaseOrderDetailData.Rows(slNo)("pdn_qty"))
                 ' FormatNumber with grouping off gives two decimals and no thousands separators,
                 ' so 1234.5 prints as "1234.50".
