@@ -122,7 +122,7 @@ Public Class StoreIssueTests
                           "1 AMOXICILLIN 250 300410 A55 31/03/2027 10.00 5.00 5.00 45.00 2.70 2.70 5.40 50.40 @6% @6% @12%",
                           "2 COTTON ROLL 560122 5.00 10.00 0.00 50.00 0.00 0.00 0.00 50.00",
                           "3 PARACETAMOL 500 300490 B100 30/06/2027 12.00 2.00 0.00 24.00 1.44 1.44 2.88 26.88",
-                          "Total 135.00 10.20 145.20", "Taxable Amount 135.00 GST 10.20 Total Amount 145.20",
+                          "35 Total 135.00 10.20 145.20", "Taxable Amount 135.00 GST 10.20 Total Amount 145.20",
                           "One Hundred Forty Five Rupees and Twenty Paise Only"}
             Assert.Contains(part, text)
         Next
