@@ -7,9 +7,9 @@ Public Class PrintClient
     Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("STOREPRINT_URL"), "http://127.0.0.1:8080/")
     Private ReadOnly _http As HttpClient
 
-    Public Sub New(Optional storeCounter As String = "ST1", Optional signIn As Boolean = True)
+    Public Sub New(Optional storeCounter As String = "ST1", Optional signIn As Boolean = True, Optional url As String = Nothing)
         _http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {
-            .BaseAddress = New Uri(BaseUrl), .Timeout = TimeSpan.FromMinutes(3)}
+            .BaseAddress = New Uri(If(url, BaseUrl)), .Timeout = TimeSpan.FromMinutes(3)}
         If signIn Then
             Dim r = _http.GetAsync("stubs/SignIn.aspx?UserCode=U1&UserName=Tester&HoCode=H1&StoreCounter=" & storeCounter &
                                    "&CounterName=Main%20Store&HospitalName=Test%20General%20Hospital").Result

@@ -52,7 +52,7 @@ Public Class PurchaseOrderTests
     ''' Order slno (number pono) of supplier H3-SUP at store ST1. approved: approved by H3-AP2 after
     ''' H3-AP1, with saved terms; otherwise no approver, no approvals and no terms. igst: an IGST bill.
     ''' </summary>
-    Private Shared Sub InsertOrder(slno As String, pono As String, approved As Boolean, igst As Boolean)
+    Friend Shared Sub InsertOrder(slno As String, pono As String, approved As Boolean, igst As Boolean)
         SeedMasters()
         For Each t In {"pomaster", "podetail", "pocharges", "poterms", "poapproval"}
             TestDb.Exec("DELETE FROM " & t & " WHERE POC_SLNO = @p0", slno)
