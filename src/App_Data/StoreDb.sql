@@ -1,5 +1,4 @@
--- Common tables of the store database (owned by h0). No rows: test rows come from tests/.
--- Every helper may join these; add a column with ALTER TABLE ... ADD COLUMN IF NOT EXISTS in your own part file.
+-- The schema of the store database that the print page reads. No rows: test rows come from tests/.
 
 -- The hospital: one row.
 CREATE TABLE IF NOT EXISTS hospital (
@@ -58,7 +57,10 @@ CREATE TABLE IF NOT EXISTS supplier (
     SUC_GSTIN VARCHAR(30) NULL,
     SUC_EMAIL VARCHAR(100) NULL,
     SUC_PANNO VARCHAR(30) NULL,
-    SUC_PERSON VARCHAR(100) NULL
+    SUC_PERSON VARCHAR(100) NULL,
+    SUC_DLNO VARCHAR(100),
+    SUC_STATENAME VARCHAR(100),
+    SUC_STATECODE VARCHAR(10)
 );
 
 CREATE TABLE IF NOT EXISTS unit (
@@ -69,7 +71,13 @@ CREATE TABLE IF NOT EXISTS unit (
 
 CREATE TABLE IF NOT EXISTS manufacturer (
     MF_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
-    MFC_NAME VARCHAR(200) NULL
+    MFC_NAME VARCHAR(200) NULL,
+    MFC_ADD1 VARCHAR(100),
+    MFC_ADD2 VARCHAR(100),
+    MFC_ADD3 VARCHAR(100),
+    MFC_ADD4 VARCHAR(100),
+    MFC_EMAIL VARCHAR(100),
+    MFC_PHONE VARCHAR(50)
 );
 
 CREATE TABLE IF NOT EXISTS tax (
@@ -86,7 +94,22 @@ CREATE TABLE IF NOT EXISTS item (
     ITC_HSNCODE VARCHAR(30) NULL,
     UN_CODE VARCHAR(20) NULL,
     MF_CODE VARCHAR(20) NULL,
-    TX_CODE VARCHAR(20) NULL
+    TX_CODE VARCHAR(20) NULL,
+    MC_CODE VARCHAR(20),
+    RK_CODE VARCHAR(20),
+    IY_CODE VARCHAR(20),
+    MJ_CODE VARCHAR(20),
+    MN_CODE VARCHAR(20),
+    CM_CODE VARCHAR(20),
+    ITC_NARCOTIC CHAR(1),
+    ITC_BATCHREQ CHAR(1),
+    ITC_VED CHAR(1),
+    ITC_ACTIVE CHAR(1),
+    ITC_STOCKABLE CHAR(1),
+    ITN_SELLPRICE DECIMAL(14,4),
+    ITN_PURPRICE DECIMAL(14,4),
+    ITN_SALESTAX DECIMAL(6,2),
+    ITC_PRIMARYSTORE VARCHAR(20)
 );
 
 CREATE TABLE IF NOT EXISTS designation (
@@ -108,3 +131,502 @@ CREATE TABLE IF NOT EXISTS currency (
     COINNOTATION VARCHAR(50) NULL,
     CURRENCYNOTATION VARCHAR(10) NULL
 );
+-- Purchase orders: the order header, its item lines, per-item other charges, the
+-- master list of other charges, the saved terms and the approvals. Read by
+-- PharmacyStoreBLL.PurchaseOrder.vb and HospitalBLL.Currency.vb.
+
+-- Order header. POC_SLNO is the order's serial key (Request "POrderSno"), POC_PONO the number
+-- printed on the order.
+CREATE TABLE IF NOT EXISTS pomaster (
+  POC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  POC_PONO VARCHAR(20) NOT NULL,
+  POD_DATE DATETIME NULL,
+  PSC_CODE VARCHAR(20) NULL,
+  POC_MHCODE VARCHAR(20) NULL,
+  SU_CODE VARCHAR(20) NULL,
+  MF_CODE VARCHAR(20) NULL,
+  POC_PRIORTYPE VARCHAR(2) NULL,
+  POC_IGSTBILL CHAR(1) NULL,
+  PON_AMOUNT DECIMAL(18,4) NULL,
+  PON_TAXAMT DECIMAL(18,4) NULL,
+  PON_CESS DECIMAL(18,4) NULL,
+  PON_OTHRAMT DECIMAL(18,4) NULL,
+  PON_IGSTAMT DECIMAL(18,4) NULL,
+  PON_CGSTAMT DECIMAL(18,4) NULL,
+  PON_SGSTAMT DECIMAL(18,4) NULL,
+  POC_REMARK VARCHAR(500) NULL,
+  POC_DELIVERY VARCHAR(200) NULL,
+  POC_PAYMENT VARCHAR(200) NULL,
+  POC_DISPATCH VARCHAR(200) NULL,
+  POC_REPNAME VARCHAR(100) NULL,
+  POC_BUDGET VARCHAR(100) NULL,
+  POC_REFNO VARCHAR(50) NULL,
+  POD_VALIDUPTO DATETIME NULL,
+  POD_EDD DATETIME NULL,
+  POC_USER VARCHAR(20) NULL,
+  POC_APPRUSER VARCHAR(20) NULL,
+  POC_APPREMARK VARCHAR(500) NULL
+);
+
+-- Item lines, printed in PDN_SLNO order. Tax is kept per line (TX_CODE, PDN_TAXAMT); on a GST
+-- order the CGST and SGST halves, or the IGST whole, are derived from it.
+CREATE TABLE IF NOT EXISTS podetail (
+  POC_SLNO VARCHAR(20) NOT NULL,
+  PDN_SLNO INT NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  PDN_QTY DECIMAL(18,4) NULL,
+  PDN_FREE DECIMAL(18,4) NULL,
+  PDN_RATE DECIMAL(18,4) NULL,
+  PDN_ORIGINALMRP DECIMAL(18,4) NULL,
+  PDN_DISPER DECIMAL(18,4) NULL,
+  PDN_DISAMT DECIMAL(18,4) NULL,
+  TX_CODE VARCHAR(20) NULL,
+  PDN_TAXAMT DECIMAL(18,4) NULL,
+  PDN_CESSAMT DECIMAL(18,4) NULL,
+  PDN_VALUE DECIMAL(18,4) NULL,
+  PDN_QOH DECIMAL(18,4) NULL,
+  PDD_DLYDATE DATETIME NULL,
+  PDN_SPECIFICATION VARCHAR(500) NULL,
+  PD_SUPQUNO VARCHAR(50) NULL,
+  PD_SUPQUDATE DATETIME NULL,
+  IN_NO VARCHAR(20) NULL,
+  PRIMARY KEY (POC_SLNO, PDN_SLNO)
+);
+
+-- Master list of the other charges (freight, packing ...): one column pair on the Type2 print each.
+CREATE TABLE IF NOT EXISTS pochargemaster (
+  CH_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
+  CHC_DESC VARCHAR(100) NULL
+);
+
+-- Other charges of one order, per item and charge.
+CREATE TABLE IF NOT EXISTS pocharges (
+  POC_SLNO VARCHAR(20) NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  CH_CODE VARCHAR(20) NOT NULL,
+  PON_PER DECIMAL(18,4) NULL,
+  PON_AMOUNT DECIMAL(18,4) NULL,
+  PRIMARY KEY (POC_SLNO, IT_CODE, CH_CODE)
+);
+
+-- Terms and conditions saved with an order (HTML).
+CREATE TABLE IF NOT EXISTS poterms (
+  POC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  POC_TEMPLATE TEXT NULL
+);
+
+-- Approvals of an order, in PAN_LEVEL order; the last level is the authorised signatory.
+CREATE TABLE IF NOT EXISTS poapproval (
+  POC_SLNO VARCHAR(20) NOT NULL,
+  PAN_LEVEL INT NOT NULL,
+  USC_CODE VARCHAR(20) NOT NULL,
+  PAD_DATE DATETIME NULL,
+  PRIMARY KEY (POC_SLNO, PAN_LEVEL)
+);
+
+-- Item category (items name it by MC_CODE): MCC_ALIAS prints as the item's category;
+-- MCC_BATCHRQD 'N' = the items of the category are not kept by batch.
+CREATE TABLE IF NOT EXISTS medcategory (
+  MC_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
+  MCC_DESC VARCHAR(100),
+  MCC_ALIAS VARCHAR(50),
+  MCC_BATCHRQD CHAR(1)
+);
+
+
+-- Goods receipt note (purchase entry): one row per GRN.
+CREATE TABLE IF NOT EXISTS grnmaster (
+  PUC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  PU_NO VARCHAR(30),
+  PUD_DATE DATETIME,
+  PUD_RECDATE DATETIME,
+  PUC_BILLNO VARCHAR(30),
+  PUD_BILLDATE DATETIME,
+  PUC_DESC VARCHAR(200),
+  PUC_TYPE CHAR(1),                 -- C cash, else credit
+  SU_CODE VARCHAR(20),
+  PSC_CODE VARCHAR(20),
+  PUN_AMOUNT DECIMAL(14,4),         -- gross
+  PUN_TAX DECIMAL(14,4),
+  PUN_CGSTAMT DECIMAL(14,4),
+  PUN_SGSTAMT DECIMAL(14,4),
+  PUN_IGSTAMT DECIMAL(14,4),
+  PUN_CESS DECIMAL(14,4),
+  PUN_OTHRAMT DECIMAL(14,4),        -- other charges, TCS included
+  PUN_OTHRAMTEXCTCS DECIMAL(14,4),  -- other charges without TCS
+  PUN_TCSCHARGE DECIMAL(14,4),
+  PUN_CASHDISCOUNT DECIMAL(14,4),
+  USC_CODE VARCHAR(20)
+);
+
+-- GRN lines. PDC_TYPE: G from a temporary GRN (PDC_REFSLNO = tempgrnmaster.GRC_SLNO),
+-- P from a purchase order (PDC_REFSLNO = the PO's POC_SLNO), D direct.
+CREATE TABLE IF NOT EXISTS grndetail (
+  PUC_SLNO VARCHAR(20) NOT NULL,
+  PDN_LINE INT NOT NULL,
+  PDC_TYPE CHAR(1),
+  PDC_REFSLNO VARCHAR(20),
+  IT_CODE VARCHAR(20) NOT NULL,
+  ITC_SLNO VARCHAR(20) NOT NULL,    -- batch serial
+  ITC_BATCHNO VARCHAR(30),
+  ITD_EXPDATE DATE,
+  PDN_QTY DECIMAL(12,2),
+  PDN_FREE DECIMAL(12,2),
+  PDN_RATE DECIMAL(14,4),
+  PDN_DISPER DECIMAL(5,2),
+  PDN_DISAMT DECIMAL(14,4),
+  PDN_TAXAMT DECIMAL(14,4),
+  PDC_IGSTBILL CHAR(1),             -- Y IGST, N CGST+SGST
+  PDN_CGSTPER DECIMAL(5,2),
+  PDN_SGSTPER DECIMAL(5,2),
+  PDN_IGSTPER DECIMAL(5,2),
+  PDN_CGSTAMT DECIMAL(14,4),
+  PDN_SGSTAMT DECIMAL(14,4),
+  PDN_IGSTAMT DECIMAL(14,4),
+  PUN_CESS DECIMAL(14,4),
+  ITN_MRP DECIMAL(14,4),
+  ITN_ORIGINALMRP DECIMAL(14,4),
+  PURTYPE CHAR(1),                  -- B box, P pack
+  ITC_FRETYPE CHAR(1),
+  PRIMARY KEY (PUC_SLNO, PDN_LINE)
+);
+
+-- Other charges of a GRN spread over its batches.
+CREATE TABLE IF NOT EXISTS grnothercharge (
+  PUC_SLNO VARCHAR(20) NOT NULL,
+  ITC_SLNO VARCHAR(20) NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  PDC_TYPE CHAR(1),
+  OCC_DESC VARCHAR(100),
+  PUN_AMOUNT DECIMAL(14,4)
+);
+
+-- Temporary goods receipt (goods received before the bill).
+CREATE TABLE IF NOT EXISTS tempgrnmaster (
+  GRC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  GR_NO VARCHAR(30),
+  GRD_DATE DATETIME,
+  GRC_DELNO VARCHAR(30),
+  GRD_DELDATE DATETIME,
+  SU_CODE VARCHAR(20),
+  PSC_CODE VARCHAR(20),
+  GRC_CANCEL CHAR(1),
+  GRC_IGSTBILL CHAR(1),             -- Y IGST, N CGST+SGST
+  GRN_CGSTAMT DECIMAL(14,4),
+  GRN_SGSTAMT DECIMAL(14,4),
+  GRN_IGSTAMT DECIMAL(14,4),
+  USC_CODE VARCHAR(20)
+);
+
+-- Temporary GRN lines; POC_SLNO names the purchase order the line was received against.
+CREATE TABLE IF NOT EXISTS tempgrndetail (
+  GRC_SLNO VARCHAR(20) NOT NULL,
+  GRN_LINE INT NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  POC_SLNO VARCHAR(20),
+  ITC_BATCHNO VARCHAR(30),
+  ITD_EXPDATE DATE,
+  GRN_QTY DECIMAL(12,2),
+  GRN_FREE DECIMAL(12,2),
+  GRN_RATE DECIMAL(14,4),
+  GRN_DISPER DECIMAL(5,2),
+  GRN_DISAMT DECIMAL(14,4),
+  GRN_TAXAMT DECIMAL(14,4),
+  GDN_CGSTPER DECIMAL(5,2),
+  GDN_SGSTPER DECIMAL(5,2),
+  GDN_IGSTPER DECIMAL(5,2),
+  GDN_CGSTAMT DECIMAL(14,4),
+  GDN_SGSTAMT DECIMAL(14,4),
+  GDN_IGSTAMT DECIMAL(14,4),
+  ITN_MRP DECIMAL(14,4),
+  ITN_ORIGINALMRP DECIMAL(14,4),
+  GRC_PURTYPE CHAR(1),
+  GRC_FREETYPE CHAR(1),
+  PRIMARY KEY (GRC_SLNO, GRN_LINE)
+);
+
+-- Purchase return to a supplier.
+CREATE TABLE IF NOT EXISTS purreturnmaster (
+  PRC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  PR_NO VARCHAR(30),
+  PRD_DATE DATETIME,
+  PRC_BILLNO VARCHAR(30),
+  PRD_BILLDATE DATETIME,
+  PRC_TYPE CHAR(1),                 -- C cash, else credit
+  SU_CODE VARCHAR(20),
+  PSC_CODE VARCHAR(20),
+  PRC_IGSTBILL CHAR(1),             -- Y IGST, N CGST+SGST
+  PRN_AMOUNT DECIMAL(14,4),
+  PRN_TAX DECIMAL(14,4),
+  PRN_CGSTAMT DECIMAL(14,4),        -- the IGST amount on IGST bills
+  PRN_SGSTAMT DECIMAL(14,4),
+  PRC_CANCEL CHAR(1),
+  USC_CODE VARCHAR(20)
+);
+
+-- Purchase return lines. PRC_RETTYPE: D damage, E expiry, else others.
+-- On IGST bills PRN_CGSTAMT/PRN_CGSTPER hold the IGST and PRN_SGSTAMT is 0.
+CREATE TABLE IF NOT EXISTS purreturndetail (
+  PRC_SLNO VARCHAR(20) NOT NULL,
+  PRN_LINE INT NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  ITC_BATCHNO VARCHAR(30),
+  ITD_EXPDATE DATE,
+  PRC_RETTYPE CHAR(1),
+  ITC_PURTYPE CHAR(1),              -- B box, N no, else pack
+  PRN_QTY DECIMAL(12,2),
+  PRN_FREE DECIMAL(12,2),
+  ITN_PRATE DECIMAL(14,4),
+  ITN_MRP DECIMAL(14,4),
+  PRN_TAXPER DECIMAL(5,2),
+  PRN_CGSTPER DECIMAL(5,2),
+  PRN_SGSTPER DECIMAL(5,2),
+  PRN_CGSTAMT DECIMAL(14,4),
+  PRN_SGSTAMT DECIMAL(14,4),
+  PRN_TAXAMT DECIMAL(14,4),
+  PRN_AMOUNT DECIMAL(14,4),
+  PRIMARY KEY (PRC_SLNO, PRN_LINE)
+);
+
+-- Return statement (supplier's credit note against returned goods).
+CREATE TABLE IF NOT EXISTS returnstmtmaster (
+  CRC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  CR_NO VARCHAR(30),
+  CRD_DATE DATETIME,
+  CRC_BILLNO VARCHAR(30),
+  SU_CODE VARCHAR(20),
+  PSC_CODE VARCHAR(20),
+  CRN_OTHAMT DECIMAL(14,4)
+);
+
+-- Return statement lines: credit-note, rejected and replaced quantities.
+CREATE TABLE IF NOT EXISTS returnstmtdetail (
+  CRC_SLNO VARCHAR(20) NOT NULL,
+  CRN_LINE INT NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  ITC_BATCHNO VARCHAR(30),
+  ITD_EXPDATE DATE,
+  ITC_PURTYPE CHAR(1),
+  CRN_QTY DECIMAL(12,2),
+  RJN_QTY DECIMAL(12,2),
+  RPN_QTY DECIMAL(12,2),
+  PDN_RATE DECIMAL(14,4),
+  PDN_TAXAMT DECIMAL(14,4),
+  ITN_MRP DECIMAL(14,4),
+  PRIMARY KEY (CRC_SLNO, CRN_LINE)
+);
+
+-- Damage entry of a store.
+CREATE TABLE IF NOT EXISTS damagemaster (
+  DMC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+  DM_NO VARCHAR(30),
+  DMD_DATE DATETIME,
+  PSC_CODE VARCHAR(20),
+  DMC_CANCEL CHAR(1)
+);
+
+CREATE TABLE IF NOT EXISTS damagedetail (
+  DMC_SLNO VARCHAR(20) NOT NULL,
+  DAN_LINE INT NOT NULL,
+  IT_CODE VARCHAR(20) NOT NULL,
+  ITC_BATCHNO VARCHAR(30),
+  ITD_EXPDATE DATE,
+  DAN_QTY DECIMAL(12,2),
+  ITN_PRATE DECIMAL(14,4),
+  DAN_AMOUNT DECIMAL(14,4),
+  PRIMARY KEY (DMC_SLNO, DAN_LINE)
+);
+-- Store issues (requisition, direct, store-to-store, department), delivery challan, pending requisitions.
+
+-- Outlets (wards, pharmacies, departments) that requisition from and receive issues of a store, with their drug licence.
+CREATE TABLE IF NOT EXISTS outlet (
+    OU_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
+    OUC_DESC VARCHAR(100),
+    PHC_DLNO1 VARCHAR(50),
+    PHC_DLNO2 VARCHAR(50),
+    PHC_DLNO3 VARCHAR(50),
+    PHC_DLNO4 VARCHAR(50),
+    PHD_DLDATE DATE
+);
+
+-- Racks of the store where an item is kept.
+CREATE TABLE IF NOT EXISTS rack (
+    RK_CODE VARCHAR(20) NOT NULL PRIMARY KEY,
+    RKC_DESC VARCHAR(100)
+);
+
+-- Requisitions (indents) of an outlet to a store. Unit types: N numbers, S strips/packs, B boxes.
+CREATE TABLE IF NOT EXISTS storerequisition (
+    SRC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+    SR_NO VARCHAR(30),
+    SRD_DATE DATETIME,
+    PSC_CODE VARCHAR(20),
+    OU_CODE VARCHAR(20),
+    SRC_REQUEST VARCHAR(100)
+);
+
+CREATE TABLE IF NOT EXISTS storerequisitiondetail (
+    SRC_SLNO VARCHAR(20) NOT NULL,
+    SRN_LINENO INT NOT NULL,
+    IT_CODE VARCHAR(20),
+    SRC_UOMTYPE CHAR(1),
+    SRN_UOMQTY DECIMAL(18,3),
+    SRN_QTY DECIMAL(18,3),
+    PRIMARY KEY (SRC_SLNO, SRN_LINENO)
+);
+
+-- Issues of a store. SIC_TYPE: 'S' against a requisition (SRC_SLNO), 'D' direct to an outlet,
+-- 'SS' to another store (TO_PSC_CODE), 'DP' to a department (outlet).
+CREATE TABLE IF NOT EXISTS storeissue (
+    SIC_SLNO VARCHAR(20) NOT NULL PRIMARY KEY,
+    SI_NO VARCHAR(30),
+    SIC_TYPE VARCHAR(2),
+    SID_DATE DATETIME,
+    PSC_CODE VARCHAR(20),
+    OU_CODE VARCHAR(20),
+    TO_PSC_CODE VARCHAR(20),
+    SRC_SLNO VARCHAR(20),
+    SIC_INDENTNO VARCHAR(30),
+    SIC_ISSUEDBY VARCHAR(100),
+    SIC_RECVDBY VARCHAR(100)
+);
+
+-- One line per issued batch. SRN_LINENO: the requisition line it serves (type 'S'); SIN_REQQTY: the
+-- quantity asked for a direct or store-to-store issue. SIN_QTY and SIN_REQQTY are in numbers,
+-- SIN_UOMQTY in the unit SIC_UOMTYPE. TX_CODE: the GST of the line (tax.TXN_PURPER, half SGST, half CGST).
+CREATE TABLE IF NOT EXISTS storeissuedetail (
+    SIC_SLNO VARCHAR(20) NOT NULL,
+    SIN_LINENO INT NOT NULL,
+    SRN_LINENO INT,
+    IT_CODE VARCHAR(20),
+    ITD_BATCHNO VARCHAR(30),
+    ITD_EXPDATE DATE,
+    SIC_UOMTYPE CHAR(1),
+    SIN_UOMQTY DECIMAL(18,3),
+    SIN_QTY DECIMAL(18,3),
+    SIN_REQQTY DECIMAL(18,3),
+    ITN_PRATE DECIMAL(18,4),
+    ITN_MRP DECIMAL(18,4),
+    ITN_ORIGINALMRP DECIMAL(18,4),
+    SIN_DISPER DECIMAL(9,3),
+    TX_CODE VARCHAR(20),
+    PRIMARY KEY (SIC_SLNO, SIN_LINENO)
+);
+-- Quotations, quotation enquiries, purchase claims, purchase-order marking (and the
+-- supplier-wise pending order report read from it), item master enquiry.
+-- Tables and columns are named as the print code and its SQL fragments read them.
+
+-- Quotation received from a supplier (SU_CODE) or a manufacturer (QUC_MFCODE).
+-- QUC_TYPE: 'T' temporary, 'P' permanent. QUC_DESC: the supplier's representative.
+CREATE TABLE IF NOT EXISTS quotationmast (
+  QU_SLNO     VARCHAR(20) NOT NULL PRIMARY KEY,
+  QU_NO       VARCHAR(30) NOT NULL,
+  QUD_DATE    DATETIME NOT NULL,
+  PSC_CODE    VARCHAR(20),
+  SU_CODE     VARCHAR(20),
+  QUC_MFCODE  VARCHAR(20),
+  QUC_TYPE    CHAR(1) NOT NULL DEFAULT 'T',
+  QUC_DESC    VARCHAR(100),
+  QUD_EXPIRY  DATETIME
+);
+
+-- One line per quoted item; QUN_LINE gives the print order.
+CREATE TABLE IF NOT EXISTS quotationdetl (
+  QU_SLNO          VARCHAR(20) NOT NULL,
+  QUN_LINE         INT NOT NULL,
+  IT_CODE          VARCHAR(20) NOT NULL,
+  QUN_QTY          DECIMAL(12,2),
+  QUN_FREEQTY      DECIMAL(12,2),
+  QUN_RATE         DECIMAL(14,4),
+  QUN_MRP          DECIMAL(14,2),
+  TX_CODE          VARCHAR(20),
+  QUN_TAXAMT       DECIMAL(14,2),
+  QUN_DISPER       DECIMAL(6,2),
+  QUN_DISAMT       DECIMAL(14,2),
+  QUN_NETUNITRATE  DECIMAL(14,4),
+  PRIMARY KEY (QU_SLNO, QUN_LINE)
+);
+
+-- Enquiry sent to a supplier asking for a quotation (the code's fragment names quotenquirymast.QEC_SLNO).
+CREATE TABLE IF NOT EXISTS quotenquirymast (
+  QEC_SLNO  VARCHAR(20) NOT NULL PRIMARY KEY,
+  QE_NO     VARCHAR(30) NOT NULL,
+  QED_DATE  DATETIME NOT NULL,
+  PSC_CODE  VARCHAR(20),
+  SU_CODE   VARCHAR(20)
+);
+
+CREATE TABLE IF NOT EXISTS quotenquirydetl (
+  QEC_SLNO  VARCHAR(20) NOT NULL,
+  QEN_LINE  INT NOT NULL,
+  IT_CODE   VARCHAR(20) NOT NULL,
+  QEN_QTY   DECIMAL(12,2),
+  PRIMARY KEY (QEC_SLNO, QEN_LINE)
+);
+
+-- Purchase claim raised on a supplier. PCC_CACR: 'C' cash, else credit.
+CREATE TABLE IF NOT EXISTS purchaseclaimmast (
+  PC_SLNO   VARCHAR(20) NOT NULL PRIMARY KEY,
+  PC_NO     VARCHAR(30),
+  PCD_DATE  DATETIME,
+  PSC_CODE  VARCHAR(20),
+  SU_CODE   VARCHAR(20),
+  PCC_CACR  CHAR(1)
+);
+
+-- PCC_RETTYPE: 'O' others, 'D' damage, 'E' expiry, 'R' rejected.
+CREATE TABLE IF NOT EXISTS purchaseclaimdetl (
+  PC_SLNO      VARCHAR(20) NOT NULL,
+  PCN_LINE     INT NOT NULL,
+  IT_CODE      VARCHAR(20) NOT NULL,
+  PCC_RETTYPE  CHAR(1),
+  PCN_QTY      DECIMAL(12,2),
+  ITC_BATCHNO  VARCHAR(30),
+  ITD_EXPDATE  DATE,
+  PCN_RATE     DECIMAL(14,4),
+  PCN_TAXAMT   DECIMAL(14,2),
+  ITN_MRP      DECIMAL(14,2),
+  PCN_AMOUNT   DECIMAL(14,2),
+  PRIMARY KEY (PC_SLNO, PCN_LINE)
+);
+
+-- Purchase-order marking: the items a store marks for ordering from a supplier, one line per
+-- outlet and item, with the stock seen when marking (ORN_QOH store, ORN_PHQOH outlet), the
+-- quantity to order, the free quantity and the rate. POC_SLNO stays NULL until a purchase order
+-- (pomaster.POC_SLNO) is made from the line: until then the line is a pending order.
+CREATE TABLE IF NOT EXISTS pordermarking (
+  OR_SLNO     VARCHAR(20) NOT NULL,
+  ORN_LINE    INT NOT NULL,
+  OR_DATE     DATETIME NOT NULL,
+  PSC_CODE    VARCHAR(20) NOT NULL,
+  SU_CODE     VARCHAR(20) NOT NULL,
+  OU_CODE     VARCHAR(20) NOT NULL,
+  IT_CODE     VARCHAR(20) NOT NULL,
+  ORN_QOH     DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_PHQOH   DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_MANUAL  DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_FREE    DECIMAL(12,2) NOT NULL DEFAULT 0,
+  ORN_RATE    DECIMAL(14,4) NOT NULL DEFAULT 0,
+  POC_SLNO    VARCHAR(20),
+  PRIMARY KEY (OR_SLNO, ORN_LINE)
+);
+
+-- Item master enquiry: item type, major and minor groups, generic names.
+CREATE TABLE IF NOT EXISTS itemtype (
+  IY_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  IYC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS itemmajorgroup (
+  MJ_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  MJC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS itemminorgroup (
+  MN_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  MNC_DESC  VARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS genericname (
+  CM_CODE   VARCHAR(20) NOT NULL PRIMARY KEY,
+  CMC_DESC  VARCHAR(200)
+);
+
+-- Columns of the common tables that these prints read.

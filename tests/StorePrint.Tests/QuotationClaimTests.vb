@@ -198,7 +198,7 @@ Public Class QuotationClaimTests
         Assert.Contains(">Gross Value :</td><td style=""text-align:right;"">305</td>", area)
         Assert.Contains(">Tax Amount :</td><td style=""text-align:right;"">15.25</td>", area)
         Assert.Contains(">320.25</td>", area)
-        ' The words come from the page's NumberToWords with the currency names (needs h4's GetCurrency).
+        ' The words come from the page's NumberToWords with the currency names (PharmacyStoreBLL.GetCurrency).
         Assert.Contains("Amount in words : Three Hundred  And Twenty Rupees And Twenty Five Paise Only", area)
         Assert.Contains("Prepared by : Tester", area)
     End Sub

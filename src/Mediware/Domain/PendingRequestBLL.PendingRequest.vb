@@ -1,5 +1,5 @@
 Namespace Cylaza.Mediware.CAS.Domain
-    ''' <summary>Requisitions (indents) of the outlets to a store that are not yet fully issued (tables of src/App_Data/part-h5.sql).</summary>
+    ''' <summary>Requisitions (indents) of the outlets to a store that are not yet fully issued (tables of src/App_Data/StoreDb.sql).</summary>
     Partial Public Class PendingRequestBLL
 
         ''' <summary>

@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
     ''' <summary>
     ''' Store issues: the issue slips (against a requisition "S", direct "D", store to store "SS") and
     ''' the delivery challan. Tables: storeissue, storeissuedetail, storerequisition(detail), outlet,
-    ''' item with medcategory, manufacturer and rack (src/App_Data/part-h5.sql).
+    ''' item with medcategory, manufacturer and rack (src/App_Data/StoreDb.sql).
     ''' </summary>
     Partial Public Class PharmacyStoreBLL
 
