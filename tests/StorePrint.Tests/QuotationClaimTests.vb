@@ -20,11 +20,6 @@ Public Class QuotationClaimTests
         _client = New PrintClient()
     End Sub
 
-    Private Shared Sub Put(table As String, cols As String, ParamArray values() As Object)
-        TestDb.Exec("INSERT INTO " & table & " (" & cols & ") VALUES (" &
-                    String.Join(",", Enumerable.Range(0, values.Length).Select(Function(i) "@p" & i)) & ")", values)
-    End Sub
-
     Private Const ItemCols As String = "IT_CODE, ITC_DESC, UN_CODE, MF_CODE, MC_CODE, IY_CODE, MJ_CODE, MN_CODE, CM_CODE, ITC_NARCOTIC, ITC_BATCHREQ, ITC_VED, ITC_ACTIVE, ITC_STOCKABLE, ITN_SELLPRICE, ITN_PURPRICE, ITN_SALESTAX, ITC_PRIMARYSTORE"
     Private Const QuMastCols As String = "QU_SLNO, QU_NO, QUD_DATE, PSC_CODE, SU_CODE, QUC_MFCODE, QUC_TYPE, QUC_DESC, QUD_EXPIRY"
     Private Const QuDetlCols As String = "QU_SLNO, QUN_LINE, IT_CODE, QUN_QTY, QUN_FREEQTY, QUN_RATE, QUN_MRP, TX_CODE, QUN_TAXAMT, QUN_DISPER, QUN_DISAMT, QUN_NETUNITRATE"
@@ -40,64 +35,64 @@ Public Class QuotationClaimTests
             TestDb.Exec("DELETE FROM " & p(0) & " WHERE " & p(1) & " LIKE 'H6%'")
         Next
         ' Supplier 1 has no second address line; supplier 2 has neither contact person nor phone.
-        Put("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_ADD3, SUC_ADD4, SUC_PHONE, SUC_FAX, SUC_GSTIN, SUC_EMAIL, SUC_PERSON",
+        TestDb.Insert("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_ADD3, SUC_ADD4, SUC_PHONE, SUC_FAX, SUC_GSTIN, SUC_EMAIL, SUC_PERSON",
             "H6-SUP1", "H6 Acme & Sons Pharma", "12 Market Street", Nothing, "Lake Town", "Pin 500001", "040-555111", "040-555112",
             "36BBBBB1111B1Z5", "sales@acme.example", "Ravi Kumar")
-        Put("supplier", "SU_CODE, SUC_NAME, SUC_ADD1", "H6-SUP2", "H6 Zenith Medicals", "4 Hill Road")
-        Put("manufacturer", "MF_CODE, MFC_NAME, MFC_ADD1, MFC_ADD3, MFC_EMAIL, MFC_PHONE",
+        TestDb.Insert("supplier", "SU_CODE, SUC_NAME, SUC_ADD1", "H6-SUP2", "H6 Zenith Medicals", "4 Hill Road")
+        TestDb.Insert("manufacturer", "MF_CODE, MFC_NAME, MFC_ADD1, MFC_ADD3, MFC_EMAIL, MFC_PHONE",
             "H6-MF1", "H6 Helix Labs", "Plot 9 Industrial Area", "Pune", "orders@helix.example", "020-777000")
-        Put("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H6-UN1", "Strip", "STR")
-        Put("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H6-UN2", "Bottle", "BTL")
-        Put("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H6-MC1", "Tablet", "TAB")
-        Put("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H6-MC2", "Syrup", "SYP")
-        Put("tax", "TX_CODE, TXC_DESC, TXC_ALIAS, TXN_PURPER", "H6-TX5", "GST 5%", "GST5", 5D)
-        Put("itemtype", "IY_CODE, IYC_DESC", "H6-D", "Drug")
-        Put("itemmajorgroup", "MJ_CODE, MJC_DESC", "H6-MJ1", "Analgesics")
-        Put("itemminorgroup", "MN_CODE, MNC_DESC", "H6-MN1", "Non-opioid")
-        Put("genericname", "CM_CODE, CMC_DESC", "H6-CM1", "Paracetamol")
-        Put("item", ItemCols, "H6-IT1", "H6 Paracetamol 500mg", "H6-UN1", "H6-MF1", "H6-MC1", "H6-D", "H6-MJ1", "H6-MN1", "H6-CM1",
+        TestDb.Insert("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H6-UN1", "Strip", "STR")
+        TestDb.Insert("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H6-UN2", "Bottle", "BTL")
+        TestDb.Insert("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H6-MC1", "Tablet", "TAB")
+        TestDb.Insert("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H6-MC2", "Syrup", "SYP")
+        TestDb.Insert("tax", "TX_CODE, TXC_DESC, TXC_ALIAS, TXN_PURPER", "H6-TX5", "GST 5%", "GST5", 5D)
+        TestDb.Insert("itemtype", "IY_CODE, IYC_DESC", "H6-D", "Drug")
+        TestDb.Insert("itemmajorgroup", "MJ_CODE, MJC_DESC", "H6-MJ1", "Analgesics")
+        TestDb.Insert("itemminorgroup", "MN_CODE, MNC_DESC", "H6-MN1", "Non-opioid")
+        TestDb.Insert("genericname", "CM_CODE, CMC_DESC", "H6-CM1", "Paracetamol")
+        TestDb.Insert("item", ItemCols, "H6-IT1", "H6 Paracetamol 500mg", "H6-UN1", "H6-MF1", "H6-MC1", "H6-D", "H6-MJ1", "H6-MN1", "H6-CM1",
             "N", "Y", "V", "Y", "Y", 25.5D, 18.25D, 5D, "ST1")
-        Put("item", ItemCols, "H6-IT2", "H6 Cough Syrup & Honey", "H6-UN2", "H6-MF1", "H6-MC2", Nothing, Nothing, Nothing, Nothing,
+        TestDb.Insert("item", ItemCols, "H6-IT2", "H6 Cough Syrup & Honey", "H6-UN2", "H6-MF1", "H6-MC2", Nothing, Nothing, Nothing, Nothing,
             Nothing, "N", Nothing, "N", Nothing, Nothing, Nothing, Nothing, Nothing)
-        Put("item", ItemCols, "H6-IT3", "H6 Vitamin C 100mg", "H6-UN1", Nothing, "H6-MC1", Nothing, Nothing, Nothing, Nothing,
+        TestDb.Insert("item", ItemCols, "H6-IT3", "H6 Vitamin C 100mg", "H6-UN1", Nothing, "H6-MC1", Nothing, Nothing, Nothing, Nothing,
             "Y", Nothing, Nothing, Nothing, "N", 0.5D, Nothing, Nothing, Nothing)
 
         ' Quotation 1 from supplier 1; its second line has no free quantity, tax or discount.
-        Put("quotationmast", QuMastCols, "H6-QT1", "QT-H6-001", New Date(2026, 3, 5, 10, 30, 0), "ST1", "H6-SUP1", Nothing, "P", "Mr Rep One", New Date(2026, 6, 30))
-        Put("quotationdetl", QuDetlCols, "H6-QT1", 1, "H6-IT1", 100D, 10D, 12.5D, 20D, "H6-TX5", 62.5D, 2D, 25D, 13.875D)
-        Put("quotationdetl", QuDetlCols, "H6-QT1", 2, "H6-IT2", 50D, Nothing, 45.75D, 60D, Nothing, Nothing, Nothing, Nothing, 45.75D)
-        Put("quotationdetl", QuDetlCols, "H6-QT1", 3, "H6-IT3", 200D, 0D, 1.2D, 2.5D, "H6-TX5", 12D, 0D, 0D, 1.26D)
+        TestDb.Insert("quotationmast", QuMastCols, "H6-QT1", "QT-H6-001", New Date(2026, 3, 5, 10, 30, 0), "ST1", "H6-SUP1", Nothing, "P", "Mr Rep One", New Date(2026, 6, 30))
+        TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT1", 1, "H6-IT1", 100D, 10D, 12.5D, 20D, "H6-TX5", 62.5D, 2D, 25D, 13.875D)
+        TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT1", 2, "H6-IT2", 50D, Nothing, 45.75D, 60D, Nothing, Nothing, Nothing, Nothing, 45.75D)
+        TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT1", 3, "H6-IT3", 200D, 0D, 1.2D, 2.5D, "H6-TX5", 12D, 0D, 0D, 1.26D)
         ' Quotation 2 from manufacturer 1 only, with no representative and no expiry.
-        Put("quotationmast", QuMastCols, "H6-QT2", "QT-H6-002", New Date(2026, 3, 7), "ST1", Nothing, "H6-MF1", "T", Nothing, Nothing)
-        Put("quotationdetl", QuDetlCols, "H6-QT2", 1, "H6-IT1", 30D, 0D, 11D, 20D, "H6-TX5", 16.5D, 0D, 0D, 11.55D)
-        Put("quotationdetl", QuDetlCols, "H6-QT2", 2, "H6-IT3", 10D, 2D, 1.1D, 2.5D, Nothing, Nothing, Nothing, Nothing, 1.1D)
+        TestDb.Insert("quotationmast", QuMastCols, "H6-QT2", "QT-H6-002", New Date(2026, 3, 7), "ST1", Nothing, "H6-MF1", "T", Nothing, Nothing)
+        TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT2", 1, "H6-IT1", 30D, 0D, 11D, 20D, "H6-TX5", 16.5D, 0D, 0D, 11.55D)
+        TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT2", 2, "H6-IT3", 10D, 2D, 1.1D, 2.5D, Nothing, Nothing, Nothing, Nothing, 1.1D)
         For Each type In {"T", "P", "X"}
-            Put("quotationmast", QuMastCols, "H6-QTY" & type, "QT-H6-Y" & type, New Date(2026, 3, 8), "ST1", "H6-SUP1", Nothing, type, Nothing, Nothing)
+            TestDb.Insert("quotationmast", QuMastCols, "H6-QTY" & type, "QT-H6-Y" & type, New Date(2026, 3, 8), "ST1", "H6-SUP1", Nothing, type, Nothing, Nothing)
         Next
 
         ' Enquiry 1 to supplier 1; its second line has no quantity.
-        Put("quotenquirymast", "QEC_SLNO, QE_NO, QED_DATE, PSC_CODE, SU_CODE", "H6-QE1", "QE-H6-001", New Date(2026, 3, 2), "ST1", "H6-SUP1")
-        Put("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 1, "H6-IT1", 500D)
-        Put("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 2, "H6-IT2", Nothing)
-        Put("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 3, "H6-IT3", 1234.5D)
+        TestDb.Insert("quotenquirymast", "QEC_SLNO, QE_NO, QED_DATE, PSC_CODE, SU_CODE", "H6-QE1", "QE-H6-001", New Date(2026, 3, 2), "ST1", "H6-SUP1")
+        TestDb.Insert("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 1, "H6-IT1", 500D)
+        TestDb.Insert("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 2, "H6-IT2", Nothing)
+        TestDb.Insert("quotenquirydetl", "QEC_SLNO, QEN_LINE, IT_CODE, QEN_QTY", "H6-QE1", 3, "H6-IT3", 1234.5D)
 
         ' Claim 1 on supplier 1 (credit); its third line has no expiry, rate, tax or amount.
-        Put("purchaseclaimmast", "PC_SLNO, PC_NO, PCD_DATE, PSC_CODE, SU_CODE, PCC_CACR", "H6-PC1", "pc-h6-001", New Date(2026, 3, 9), "ST1", "H6-SUP1", "R")
-        Put("purchaseclaimdetl", ClaimCols, "H6-PC1", 1, "H6-IT1", "D", 10D, "B101", New Date(2027, 1, 31), 12.5D, 6.25D, 20D, 131.25D)
-        Put("purchaseclaimdetl", ClaimCols, "H6-PC1", 2, "H6-IT2", "E", 4D, Nothing, New Date(2026, 2, 28), 45D, 9D, 60D, 189D)
-        Put("purchaseclaimdetl", ClaimCols, "H6-PC1", 3, "H6-IT3", "R", 20D, "C7", Nothing, Nothing, Nothing, 2.5D, Nothing)
+        TestDb.Insert("purchaseclaimmast", "PC_SLNO, PC_NO, PCD_DATE, PSC_CODE, SU_CODE, PCC_CACR", "H6-PC1", "pc-h6-001", New Date(2026, 3, 9), "ST1", "H6-SUP1", "R")
+        TestDb.Insert("purchaseclaimdetl", ClaimCols, "H6-PC1", 1, "H6-IT1", "D", 10D, "B101", New Date(2027, 1, 31), 12.5D, 6.25D, 20D, 131.25D)
+        TestDb.Insert("purchaseclaimdetl", ClaimCols, "H6-PC1", 2, "H6-IT2", "E", 4D, Nothing, New Date(2026, 2, 28), 45D, 9D, 60D, 189D)
+        TestDb.Insert("purchaseclaimdetl", ClaimCols, "H6-PC1", 3, "H6-IT3", "R", 20D, "C7", Nothing, Nothing, Nothing, 2.5D, Nothing)
 
         ' Order marking of store ST1. H6-OR5 is already ordered (a PO was made from it): not pending.
-        Put("outlet", "OU_CODE, OUC_DESC", "H6-OU1", "h6 ward a")
-        Put("outlet", "OU_CODE, OUC_DESC", "H6-OU2", "h6 pharmacy b")
-        Put("pordermarking", MarkCols, "H6-OR1", 1, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT1", 120D, 15D, 200D, 20D, 12.5D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR1", 2, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU2", "H6-IT2", 8D, 0.5D, 40D, 0D, 45D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR1", 3, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT3", 300D, 40D, 150D, 0D, 1.2D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR2", 1, New Date(2026, 3, 10, 18, 45, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT2", 5D, 1D, 25D, 0D, 44D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR3", 1, New Date(2026, 3, 5, 11, 0, 0), "ST1", "H6-SUP2", "H6-OU2", "H6-IT1", 0D, 0D, 75D, 5D, 13D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR4", 1, New Date(2026, 2, 28, 23, 0, 0), "ST1", "H6-SUP2", "H6-OU2", "H6-IT3", 0D, 0D, 999D, 0D, 1D, Nothing)
-        Put("pordermarking", MarkCols, "H6-OR5", 1, New Date(2026, 3, 4, 10, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT3", 0D, 0D, 888D, 0D, 1D, "H6-PO1")
-        Put("pordermarking", MarkCols, "H6-OR6", 1, New Date(2026, 3, 11), "ST1", "H6-SUP1", "H6-OU1", "H6-IT1", 0D, 0D, 777D, 0D, 1D, Nothing)
+        TestDb.Insert("outlet", "OU_CODE, OUC_DESC", "H6-OU1", "h6 ward a")
+        TestDb.Insert("outlet", "OU_CODE, OUC_DESC", "H6-OU2", "h6 pharmacy b")
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR1", 1, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT1", 120D, 15D, 200D, 20D, 12.5D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR1", 2, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU2", "H6-IT2", 8D, 0.5D, 40D, 0D, 45D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR1", 3, New Date(2026, 3, 1, 9, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT3", 300D, 40D, 150D, 0D, 1.2D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR2", 1, New Date(2026, 3, 10, 18, 45, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT2", 5D, 1D, 25D, 0D, 44D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR3", 1, New Date(2026, 3, 5, 11, 0, 0), "ST1", "H6-SUP2", "H6-OU2", "H6-IT1", 0D, 0D, 75D, 5D, 13D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR4", 1, New Date(2026, 2, 28, 23, 0, 0), "ST1", "H6-SUP2", "H6-OU2", "H6-IT3", 0D, 0D, 999D, 0D, 1D, Nothing)
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR5", 1, New Date(2026, 3, 4, 10, 0, 0), "ST1", "H6-SUP1", "H6-OU1", "H6-IT3", 0D, 0D, 888D, 0D, 1D, "H6-PO1")
+        TestDb.Insert("pordermarking", MarkCols, "H6-OR6", 1, New Date(2026, 3, 11), "ST1", "H6-SUP1", "H6-OU1", "H6-IT1", 0D, 0D, 777D, 0D, 1D, Nothing)
     End Sub
 
     ''' <summary>The filled print area of the page.</summary>

@@ -18,11 +18,6 @@ Public Class ReceiptReturnTests
         End SyncLock
     End Sub
 
-    Private Shared Sub Put(table As String, cols As String, ParamArray values() As Object)
-        TestDb.Exec("INSERT INTO " & table & " (" & cols & ") VALUES (" &
-                    String.Join(",", Enumerable.Range(0, values.Length).Select(Function(i) "@p" & i)) & ")", values)
-    End Sub
-
     Private Const GrnCols As String = "PUC_SLNO, PDN_LINE, PDC_TYPE, PDC_REFSLNO, IT_CODE, ITC_SLNO, ITC_BATCHNO, ITD_EXPDATE, PDN_QTY, PDN_FREE, PDN_RATE, PDN_DISPER, PDN_DISAMT, PDC_IGSTBILL, PDN_CGSTPER, PDN_SGSTPER, PDN_IGSTPER, PDN_CGSTAMT, PDN_SGSTAMT, PDN_IGSTAMT, PUN_CESS, ITN_MRP"
     Private Const TgCols As String = "GRC_SLNO, GRN_LINE, IT_CODE, POC_SLNO, ITC_BATCHNO, ITD_EXPDATE, GRN_QTY, GRN_FREE, GRN_RATE, GRN_DISPER, GRN_DISAMT, GRN_TAXAMT, GDN_CGSTPER, GDN_SGSTPER, GDN_IGSTPER, GDN_CGSTAMT, GDN_SGSTAMT, GDN_IGSTAMT, ITN_MRP"
     Private Const PrCols As String = "PRC_SLNO, PRN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, PRC_RETTYPE, ITC_PURTYPE, PRN_QTY, PRN_FREE, ITN_PRATE, ITN_MRP, PRN_TAXPER, PRN_CGSTPER, PRN_SGSTPER, PRN_CGSTAMT, PRN_SGSTAMT, PRN_TAXAMT, PRN_AMOUNT"
@@ -32,8 +27,8 @@ Public Class ReceiptReturnTests
     Private Shared Sub PutOneLineGrn(slno As String, amount As Decimal)
         TestDb.Exec("DELETE FROM grndetail WHERE PUC_SLNO = @p0", slno)
         TestDb.Exec("DELETE FROM grnmaster WHERE PUC_SLNO = @p0", slno)
-        Put("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, SU_CODE, PSC_CODE, USC_CODE", slno, "42999", #2026-12-05#, "H4-SUP1", "ST1", "H4U1")
-        Put("grndetail", GrnCols, slno, 1, "D", Nothing, "H4-IT3", "H4-B9", "B909", #2028-01-31#, 1, 0, amount, 0, 0, "N", 0, 0, 0, 0, 0, 0, 0, 30)
+        TestDb.Insert("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, SU_CODE, PSC_CODE, USC_CODE", slno, "42999", #2026-12-05#, "H4-SUP1", "ST1", "H4U1")
+        TestDb.Insert("grndetail", GrnCols, slno, 1, "D", Nothing, "H4-IT3", "H4-B9", "B909", #2028-01-31#, 1, 0, amount, 0, 0, "N", 0, 0, 0, 0, 0, 0, 0, 30)
     End Sub
 
     Private Shared Sub InsertRows()
@@ -44,62 +39,62 @@ Public Class ReceiptReturnTests
             Dim p = t.Split("|"c)
             TestDb.Exec("DELETE FROM " & p(0) & " WHERE " & p(1) & " LIKE 'H4%'")
         Next
-        Put("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H4-UN1", "Strip of 10", "STRIP")
-        Put("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H4-CAT1", "Tablets", "TAB")
-        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT1", "PARACETAMOL 500 MG TAB", "PCM500", "30049011", "H4-UN1", "H4-CAT1")
-        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT2", "AMOXICILLIN 250 MG CAP", "AMX250", "30041010", "H4-UN1", "H4-CAT1")
-        Put("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT3", "ORS SACHET", "ORS01", "30049099", Nothing, Nothing)
-        Put("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_GSTIN, SUC_DLNO, SUC_STATENAME, SUC_STATECODE",
+        TestDb.Insert("unit", "UN_CODE, UNC_DESC, UNC_ALIAS", "H4-UN1", "Strip of 10", "STRIP")
+        TestDb.Insert("medcategory", "MC_CODE, MCC_DESC, MCC_ALIAS", "H4-CAT1", "Tablets", "TAB")
+        TestDb.Insert("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT1", "PARACETAMOL 500 MG TAB", "PCM500", "30049011", "H4-UN1", "H4-CAT1")
+        TestDb.Insert("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT2", "AMOXICILLIN 250 MG CAP", "AMX250", "30041010", "H4-UN1", "H4-CAT1")
+        TestDb.Insert("item", "IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, UN_CODE, MC_CODE", "H4-IT3", "ORS SACHET", "ORS01", "30049099", Nothing, Nothing)
+        TestDb.Insert("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_GSTIN, SUC_DLNO, SUC_STATENAME, SUC_STATECODE",
             "H4-SUP1", "MEDLINE DISTRIBUTORS", "12 MG ROAD", "KOCHI", "32ABCDE1234F1Z5", "KL-EKM-20B-1234", "Kerala", "32")
-        Put("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_GSTIN, SUC_DLNO, SUC_STATENAME, SUC_STATECODE",
+        TestDb.Insert("supplier", "SU_CODE, SUC_NAME, SUC_ADD1, SUC_ADD2, SUC_GSTIN, SUC_DLNO, SUC_STATENAME, SUC_STATECODE",
             "H4-SUP2", "NORTHERN PHARMA", "5 RING ROAD", "NEW DELHI", "07XYZAB9876K1Z2", "DL-20B-777", "Delhi", "07")
-        Put("users", "USC_CODE, USC_NAME, USC_REALNAME", "H4U1", "storeclerk", "Anita Varghese")
-        Put("pomaster", "POC_SLNO, POC_PONO, POD_DATE, SU_CODE", "H4-PO1", "PO-4101", #2026-11-20#, "H4-SUP1")
+        TestDb.Insert("users", "USC_CODE, USC_NAME, USC_REALNAME", "H4U1", "storeclerk", "Anita Varghese")
+        TestDb.Insert("pomaster", "POC_SLNO, POC_PONO, POD_DATE, SU_CODE", "H4-PO1", "PO-4101", #2026-11-20#, "H4-SUP1")
 
         ' Temporary GRN 41001 (CGST): the second line has no batch, expiry, free, discount, MRP or order.
-        Put("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, GRC_DELNO, GRD_DELDATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_CGSTAMT, GRN_SGSTAMT, USC_CODE",
+        TestDb.Insert("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, GRC_DELNO, GRD_DELDATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_CGSTAMT, GRN_SGSTAMT, USC_CODE",
             "H4-TG1", "41001", #2026-11-25#, "DC-881", #2026-11-24#, "H4-SUP1", "ST1", "N", 33.25, 33.25, "H4U1")
-        Put("tempgrndetail", TgCols, "H4-TG1", 1, "H4-IT1", "H4-PO1", "T101", #2027-05-31#, 10, 2, 50, 10, 50, 54, 6, 6, 0, 27, 27, 0, 75)
-        Put("tempgrndetail", TgCols, "H4-TG1", 2, "H4-IT2", Nothing, Nothing, Nothing, 20, Nothing, 12.5, Nothing, Nothing, 12.5, 2.5, 2.5, 0, 6.25, 6.25, 0, Nothing)
+        TestDb.Insert("tempgrndetail", TgCols, "H4-TG1", 1, "H4-IT1", "H4-PO1", "T101", #2027-05-31#, 10, 2, 50, 10, 50, 54, 6, 6, 0, 27, 27, 0, 75)
+        TestDb.Insert("tempgrndetail", TgCols, "H4-TG1", 2, "H4-IT2", Nothing, Nothing, Nothing, 20, Nothing, 12.5, Nothing, Nothing, 12.5, 2.5, 2.5, 0, 6.25, 6.25, 0, Nothing)
         ' Temporary GRN 41002 (IGST) from the other state's supplier.
-        Put("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_IGSTAMT, USC_CODE",
+        TestDb.Insert("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_IGSTAMT, USC_CODE",
             "H4-TG2", "41002", #2026-11-26#, "H4-SUP2", "ST1", "Y", 18, "H4U1")
-        Put("tempgrndetail", TgCols, "H4-TG2", 1, "H4-IT3", Nothing, "T303", #2028-01-31#, 5, 0, 20, 0, 0, 18, 0, 0, 18, 0, 0, 18, 30)
+        TestDb.Insert("tempgrndetail", TgCols, "H4-TG2", 1, "H4-IT3", Nothing, "T303", #2028-01-31#, 5, 0, 20, 0, 0, 18, 0, 0, 18, 0, 0, 18, 30)
 
         ' GRN 42001 (CGST): a line from temporary GRN H4-TG1 (its order H4-PO1), one from the order
         ' itself with no batch, expiry, free, discount or MRP, and a direct one with cess.
-        Put("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, PUD_RECDATE, PUC_BILLNO, PUD_BILLDATE, PUC_DESC, PUC_TYPE, SU_CODE, PSC_CODE, PUN_AMOUNT, PUN_TAX, PUN_CGSTAMT, PUN_SGSTAMT, PUN_CESS, PUN_OTHRAMT, PUN_OTHRAMTEXCTCS, PUN_TCSCHARGE, PUN_CASHDISCOUNT, USC_CODE",
+        TestDb.Insert("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, PUD_RECDATE, PUC_BILLNO, PUD_BILLDATE, PUC_DESC, PUC_TYPE, SU_CODE, PSC_CODE, PUN_AMOUNT, PUN_TAX, PUN_CGSTAMT, PUN_SGSTAMT, PUN_CESS, PUN_OTHRAMT, PUN_OTHRAMTEXCTCS, PUN_TCSCHARGE, PUN_CASHDISCOUNT, USC_CODE",
             "H4-GRN1", "42001", #2026-12-01#, #2026-11-30#, "INV-5521", #2026-11-29#, "Monthly stock", "R", "H4-SUP1", "ST1", 800, 84.5, 42.25, 42.25, 1, 60, 55, 5, 0, "H4U1")
-        Put("grndetail", GrnCols, "H4-GRN1", 1, "G", "H4-TG1", "H4-IT1", "H4-B1", "B101", #2027-06-30#, 10, 2, 50, 10, 50, "N", 6, 6, 0, 27, 27, 0, 0, 75)
-        Put("grndetail", GrnCols, "H4-GRN1", 2, "P", "H4-PO1", "H4-IT2", "H4-B2", Nothing, Nothing, 20, Nothing, 12.5, Nothing, Nothing, "N", 2.5, 2.5, 0, 6.25, 6.25, 0, 0, Nothing)
-        Put("grndetail", GrnCols, "H4-GRN1", 3, "D", Nothing, "H4-IT3", "H4-B3", "B303", #2028-01-31#, 5, 0, 20, 0, 0, "N", 9, 9, 0, 9, 9, 0, 1, 30)
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN1", 1, "G", "H4-TG1", "H4-IT1", "H4-B1", "B101", #2027-06-30#, 10, 2, 50, 10, 50, "N", 6, 6, 0, 27, 27, 0, 0, 75)
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN1", 2, "P", "H4-PO1", "H4-IT2", "H4-B2", Nothing, Nothing, 20, Nothing, 12.5, Nothing, Nothing, "N", 2.5, 2.5, 0, 6.25, 6.25, 0, 0, Nothing)
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN1", 3, "D", Nothing, "H4-IT3", "H4-B3", "B303", #2028-01-31#, 5, 0, 20, 0, 0, "N", 9, 9, 0, 9, 9, 0, 1, 30)
         ' GRN 42002 (IGST).
-        Put("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, PUC_BILLNO, PUC_TYPE, SU_CODE, PSC_CODE, PUN_AMOUNT, PUN_TAX, PUN_IGSTAMT, USC_CODE",
+        TestDb.Insert("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, PUC_BILLNO, PUC_TYPE, SU_CODE, PSC_CODE, PUN_AMOUNT, PUN_TAX, PUN_IGSTAMT, USC_CODE",
             "H4-GRN2", "42002", #2026-12-02#, "NP-17", "C", "H4-SUP2", "ST1", 200, 24, 24, "H4U1")
-        Put("grndetail", GrnCols, "H4-GRN2", 1, "D", Nothing, "H4-IT1", "H4-B4", "B404", #2027-08-31#, 4, 0, 50, 0, 0, "Y", 0, 0, 12, 0, 0, 24, 0, 75)
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN2", 1, "D", Nothing, "H4-IT1", "H4-B4", "B404", #2027-08-31#, 4, 0, 50, 0, 0, "Y", 0, 0, 12, 0, 0, 24, 0, 75)
 
         ' Purchase returns: 43001 (CGST, the second line without batch and expiry), 43002 (no GST,
         ' store ST2), 43003 (IGST).
-        Put("purreturnmaster", PrmCols, "H4-PR1", "43001", #2026-12-03#, "INV-5521", #2026-11-29#, "R", "H4-SUP1", "ST1", "N", 160, 22.8, 11.4, 11.4, "H4U1")
-        Put("purreturndetail", PrCols, "H4-PR1", 1, "H4-IT1", "B101", #2027-06-30#, "D", "B", 2, 0, 50, 75, 12, 6, 6, 6, 6, 12, 100)
-        Put("purreturndetail", PrCols, "H4-PR1", 2, "H4-IT3", Nothing, Nothing, "E", "P", 3, 0, 20, 30, 18, 9, 9, 5.4, 5.4, 10.8, 60)
-        Put("purreturnmaster", PrmCols, "H4-PR2", "43002", #2026-12-04#, "INV-5600", #2026-11-28#, "C", "H4-SUP1", "ST2", "N", 150, 7.5, Nothing, Nothing, "H4U1")
-        Put("purreturndetail", PrCols, "H4-PR2", 1, "H4-IT2", "A202", #2027-02-28#, "D", "B", 8, 2, 12.5, 18, 5, Nothing, Nothing, Nothing, Nothing, 5, 100)
-        Put("purreturndetail", PrCols, "H4-PR2", 2, "H4-IT3", Nothing, Nothing, "X", Nothing, 2.5, Nothing, 20, Nothing, 5, Nothing, Nothing, Nothing, Nothing, 2.5, 50)
-        Put("purreturnmaster", PrmCols, "H4-PR3", "43003", #2026-12-05#, "NP-17", #2026-12-02#, "C", "H4-SUP2", "ST1", "Y", 125, 15, 15, 0, "H4U1")
-        Put("purreturndetail", PrCols, "H4-PR3", 1, "H4-IT2", "A205", #2027-03-31#, "D", "B", 10, 0, 12.5, 18, 12, 12, 0, 15, 0, 15, 125)
+        TestDb.Insert("purreturnmaster", PrmCols, "H4-PR1", "43001", #2026-12-03#, "INV-5521", #2026-11-29#, "R", "H4-SUP1", "ST1", "N", 160, 22.8, 11.4, 11.4, "H4U1")
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR1", 1, "H4-IT1", "B101", #2027-06-30#, "D", "B", 2, 0, 50, 75, 12, 6, 6, 6, 6, 12, 100)
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR1", 2, "H4-IT3", Nothing, Nothing, "E", "P", 3, 0, 20, 30, 18, 9, 9, 5.4, 5.4, 10.8, 60)
+        TestDb.Insert("purreturnmaster", PrmCols, "H4-PR2", "43002", #2026-12-04#, "INV-5600", #2026-11-28#, "C", "H4-SUP1", "ST2", "N", 150, 7.5, Nothing, Nothing, "H4U1")
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR2", 1, "H4-IT2", "A202", #2027-02-28#, "D", "B", 8, 2, 12.5, 18, 5, Nothing, Nothing, Nothing, Nothing, 5, 100)
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR2", 2, "H4-IT3", Nothing, Nothing, "X", Nothing, 2.5, Nothing, 20, Nothing, 5, Nothing, Nothing, Nothing, Nothing, 2.5, 50)
+        TestDb.Insert("purreturnmaster", PrmCols, "H4-PR3", "43003", #2026-12-05#, "NP-17", #2026-12-02#, "C", "H4-SUP2", "ST1", "Y", 125, 15, 15, 0, "H4U1")
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR3", 1, "H4-IT2", "A205", #2027-03-31#, "D", "B", 10, 0, 12.5, 18, 12, 12, 0, 15, 0, 15, 125)
 
         ' Return statement 44001: the second line has no batch and no MRP.
-        Put("returnstmtmaster", "CRC_SLNO, CR_NO, CRD_DATE, CRC_BILLNO, SU_CODE, PSC_CODE, CRN_OTHAMT", "H4-CR1", "44001", #2026-12-06 14:30:00#, "INV-7788", "H4-SUP1", "ST1", 5)
-        Put("returnstmtdetail", "CRC_SLNO, CRN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, ITC_PURTYPE, CRN_QTY, RJN_QTY, RPN_QTY, PDN_RATE, PDN_TAXAMT, ITN_MRP",
+        TestDb.Insert("returnstmtmaster", "CRC_SLNO, CR_NO, CRD_DATE, CRC_BILLNO, SU_CODE, PSC_CODE, CRN_OTHAMT", "H4-CR1", "44001", #2026-12-06 14:30:00#, "INV-7788", "H4-SUP1", "ST1", 5)
+        TestDb.Insert("returnstmtdetail", "CRC_SLNO, CRN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, ITC_PURTYPE, CRN_QTY, RJN_QTY, RPN_QTY, PDN_RATE, PDN_TAXAMT, ITN_MRP",
             "H4-CR1", 1, "H4-IT1", "B101", #2027-06-30#, "B", 5, 2, 1, 10, 9.6, 15)
-        Put("returnstmtdetail", "CRC_SLNO, CRN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, ITC_PURTYPE, CRN_QTY, RJN_QTY, RPN_QTY, PDN_RATE, PDN_TAXAMT, ITN_MRP",
+        TestDb.Insert("returnstmtdetail", "CRC_SLNO, CRN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, ITC_PURTYPE, CRN_QTY, RJN_QTY, RPN_QTY, PDN_RATE, PDN_TAXAMT, ITN_MRP",
             "H4-CR1", 2, "H4-IT2", Nothing, #2026-12-31#, "P", 3, 0, 0, 12.5, 4.5, Nothing)
 
         ' Damage entry of store ST1: the second line has no batch, no expiry and no category.
-        Put("damagemaster", "DMC_SLNO, DM_NO, DMD_DATE, PSC_CODE", "H4-DM1", "45001", #2026-12-07#, "ST1")
-        Put("damagedetail", "DMC_SLNO, DAN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, DAN_QTY, ITN_PRATE, DAN_AMOUNT", "H4-DM1", 1, "H4-IT1", "B101", #2027-06-30#, 2, 50, 100)
-        Put("damagedetail", "DMC_SLNO, DAN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, DAN_QTY, ITN_PRATE, DAN_AMOUNT", "H4-DM1", 2, "H4-IT3", Nothing, Nothing, 1.5, 20, 30)
+        TestDb.Insert("damagemaster", "DMC_SLNO, DM_NO, DMD_DATE, PSC_CODE", "H4-DM1", "45001", #2026-12-07#, "ST1")
+        TestDb.Insert("damagedetail", "DMC_SLNO, DAN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, DAN_QTY, ITN_PRATE, DAN_AMOUNT", "H4-DM1", 1, "H4-IT1", "B101", #2027-06-30#, 2, 50, 100)
+        TestDb.Insert("damagedetail", "DMC_SLNO, DAN_LINE, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, DAN_QTY, ITN_PRATE, DAN_AMOUNT", "H4-DM1", 2, "H4-IT3", Nothing, Nothing, 1.5, 20, 30)
     End Sub
 
     Private Shared Sub ContainsAll(text As String, ParamArray parts() As String)

@@ -14,4 +14,10 @@ Public Module TestDb
             cmd.ExecuteNonQuery()
         End Using
     End Sub
+
+    ''' <summary>Inserts one row: the columns named, the values in their order.</summary>
+    Public Sub Insert(table As String, cols As String, ParamArray values() As Object)
+        Exec("INSERT INTO " & table & " (" & cols & ") VALUES (" &
+             String.Join(",", Enumerable.Range(0, values.Length).Select(Function(i) "@p" & i)) & ")", values)
+    End Sub
 End Module
