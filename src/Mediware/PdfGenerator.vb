@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports PdfSharp.Fonts
 
 Namespace Cylaza.Mediware.PdfGenerator
@@ -15,7 +16,9 @@ Namespace Cylaza.Mediware.PdfGenerator
         ''' <summary>The PDF of SourceHtmlString; Nothing, with ErrorString set, when it cannot be made.</summary>
         Public Function GeneratePdfDocumentAsByte(ByVal landscapeA4 As Boolean) As Byte()
             Try
-                Using doc = Global.TheArtOfDev.HtmlRenderer.PdfSharp.PdfGenerator.GeneratePdf(SourceHtmlString, PdfSharp.PageSize.A4), ms As New MemoryStream()
+                ' HtmlRenderer lays out table rows and cells that are display:none: leave them out, as a browser does.
+                Dim html As String = Regex.Replace(SourceHtmlString, "<(t[dhr])\b[^>]*display\s*:\s*none[^>]*>.*?</\1>", "", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+                Using doc = Global.TheArtOfDev.HtmlRenderer.PdfSharp.PdfGenerator.GeneratePdf(html, PdfSharp.PageSize.A4), ms As New MemoryStream()
                     doc.Save(ms, False)
                     Return ms.ToArray()
                 End Using
