@@ -1,5 +1,5 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="Stubs_SignIn" %>
 <%-- STAND-IN for the hospital system's sign-in: it fills the session from what it is given, checks no password. --%>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Stubs_SignIn" %>
 <!DOCTYPE html>
 <html>
 <head><title>Sign in (stand-in)</title></head>
