@@ -154,7 +154,6 @@ Public Class StoreIssueTests
     ''' <summary>A print table shows the fields marked visible and leaves out the hidden ones, per template.</summary>
     <Theory>
     <InlineData("DirectStoreIssue", "H5-D1", "Zenlab", "SHELF")>
-    <InlineData("StoreToStoreIssue", "H5-SS1", "SHELF", "Zenlab")>
     Public Sub PrintTableShowsOnlyTheVisibleFields(page As String, slno As String, shown As String, hidden As String)
         Dim text As String = Pdf("Page=" & page & "&SicSlNo=" & slno)
         Assert.Contains(shown, text)

@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
     Partial Public Class OPBillBLL
         ''' <summary>The hospital's currency: CURRANCY (e.g. Rupees) and COINNOTATION (e.g. Paise); no row when none is set.</summary>
         Public Function GetCurrencyAsDt() As DataTable
-            Return StoreDb.Query("SELECT CURRANCY, COINNOTATION FROM currency LIMIT 1")
+            Return New HospitalBLL().getcurrency("")
         End Function
     End Class
 End Namespace

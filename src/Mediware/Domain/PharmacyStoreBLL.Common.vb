@@ -43,7 +43,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim amount As Decimal = Decimal.Parse(If(String.IsNullOrWhiteSpace(whole), "0", whole.Trim()) & "." &
                                                   If(String.IsNullOrWhiteSpace(fraction), "0", fraction.Trim()),
                                                   Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)
-            Dim dt As DataTable = StoreDb.Query("SELECT CURRANCY, COINNOTATION FROM currency LIMIT 1")
+            Dim dt As DataTable = GetCurrency()
             Dim currency As String = If(dt.Rows.Count > 0, Convert.ToString(dt.Rows(0)("CURRANCY")), "")
             Dim coin As String = If(dt.Rows.Count > 0, Convert.ToString(dt.Rows(0)("COINNOTATION")), "")
             Return New GenFunction().NumberToWords(amount, 2, currency, coin)

@@ -3,7 +3,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The currency name (CURRANCY, e.g. Rupees) and its coin (COINNOTATION, e.g. Paise), one row.</summary>
         Public Function GetCurrency() As DataTable
-            Return StoreDb.Query("SELECT CURRANCY, COINNOTATION FROM currency LIMIT 1")
+            Return New HospitalBLL().getcurrency("")
         End Function
 
     End Class

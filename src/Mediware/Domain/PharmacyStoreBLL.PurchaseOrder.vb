@@ -73,7 +73,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " WHERE POC_SLNO = TRIM(@p0) ORDER BY IT_CODE, CH_CODE", POrderSno)
         End Function
 
-        ''' <summary>The saved terms (POC_TEMPLATE, HTML) of the orders that the WHERE fragment selects, e.g. "POC_SLNO='H3-1'".</summary>
+        ''' <summary>The saved terms (POC_TEMPLATE, HTML) of the orders that the WHERE fragment selects, e.g. "POC_SLNO='PO-1'".</summary>
         Public Function GetSavedPOterms(ByVal criteria As String) As DataTable
             Return StoreDb.Query("SELECT POC_SLNO, POC_TEMPLATE FROM poterms WHERE " & criteria)
         End Function
