@@ -15,9 +15,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " LEFT JOIN outlet o ON o.OU_CODE = rq.OU_CODE" &
                 " WHERE rq.PSC_CODE = @p0 AND rq.SRD_DATE >= @p1 AND rq.SRD_DATE < @p2 + INTERVAL 1 DAY" &
                 " AND (COALESCE(@p3, '') = '' OR rq.OU_CODE = @p3) AND (COALESCE(@p4, '') = '' OR rq.SR_NO = @p4)" &
-                " AND EXISTS (SELECT 1 FROM storerequisitiondetail rl WHERE rl.SRC_SLNO = rq.SRC_SLNO AND COALESCE(rl.SRN_QTY, 0) >" &
-                " (SELECT COALESCE(SUM(x.SIN_QTY), 0) FROM storeissuedetail x JOIN storeissue xs ON xs.SIC_SLNO = x.SIC_SLNO" &
-                " WHERE xs.SRC_SLNO = rl.SRC_SLNO AND x.SRN_LINENO = rl.SRN_LINENO))" &
+                " AND EXISTS (SELECT 1 FROM storerequisitiondetail rl WHERE rl.SRC_SLNO = rq.SRC_SLNO" &
+                " AND COALESCE(rl.SRN_QTY, 0) > " & PharmacyStoreBLL.LineIssuedSoFar & ")" &
                 " ORDER BY rq.SRD_DATE, rq.SR_NO", storeCode, fromDate.Date, toDate.Date, outletCode, requisitionNo)
         End Function
 

@@ -24,7 +24,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             " d.SIN_QTY * IF({0} = 'M', d.ITN_MRP, d.ITN_PRATE) AS AMOUNT, si.SIC_INDENTNO AS INDENTNO"
 
         ' Quantity of a requisition line issued so far, over every issue made against the requisition.
-        Private Const LineIssuedSoFar As String =
+        Friend Const LineIssuedSoFar As String =
             "(SELECT COALESCE(SUM(x.SIN_QTY), 0) FROM storeissuedetail x JOIN storeissue xs ON xs.SIC_SLNO = x.SIC_SLNO" &
             " WHERE xs.SRC_SLNO = rl.SRC_SLNO AND x.SRN_LINENO = rl.SRN_LINENO)"
 
