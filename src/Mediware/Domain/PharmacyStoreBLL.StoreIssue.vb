@@ -32,6 +32,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         Private Const FinYearColumn As String =
             " CONCAT(YEAR(si.SID_DATE) - IF(MONTH(si.SID_DATE) < 4, 1, 0), '-', YEAR(si.SID_DATE) + IF(MONTH(si.SID_DATE) < 4, 0, 1)) AS FinYear"
 
+        ' The challan's rate of a line (tax tx): "rate@0@discount%@0@GST%@SGST%@CGST%@IGST%", GST half SGST, half CGST.
+        Private Const PurRateColumn As String =
+            " CONCAT_WS('@', COALESCE(d.ITN_PRATE, 0), 0, COALESCE(d.SIN_DISPER, 0), 0, COALESCE(tx.TXN_PURPER, 0)," &
+            " COALESCE(tx.TXN_PURPER, 0) / 2, COALESCE(tx.TXN_PURPER, 0) / 2, 0) AS PurRate"
+
         ' Rows of an issue against a requisition (StorePrint.18, .19): one 'Y' row per issued batch and
         ' one 'N' row per requisition line that still has a balance, all keyed by the requested item
         ' (ITEMNAME, ITC_ALIAS) and the issued item (ISSITEM, ISSITALIAS). {0} adds columns to the
@@ -130,9 +135,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' of the issue (storeissue.SIC_TYPE).
         ''' </summary>
         Public Function GetStoreIssueDetailsPrint(ByVal SicSlNo As String, ByVal issueFrom As String) As DataTable
-            Dim yCols As String = "," & FinYearColumn & ", iit.ITC_HSNCODE," &
-                " CONCAT_WS('@', COALESCE(d.ITN_PRATE, 0), 0, COALESCE(d.SIN_DISPER, 0), 0, COALESCE(tx.TXN_PURPER, 0)," &
-                " COALESCE(tx.TXN_PURPER, 0) / 2, COALESCE(tx.TXN_PURPER, 0) / 2, 0) AS PurRate"
+            Dim yCols As String = "," & FinYearColumn & ", iit.ITC_HSNCODE," & PurRateColumn
             Dim nCols As String = "," & FinYearColumn & ", rit.ITC_HSNCODE, '0@0@0@0@0@0@0@0'"
             Return StoreDb.Query(
                 "SELECT * FROM (" & String.Format(RequestRows, yCols, nCols) & ") r" &
@@ -150,8 +153,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " 'Y' AS Issued, iit.ITC_DESC AS ISSITEM, iit.ITC_ALIAS AS ISSITALIAS, iit.ITC_HSNCODE," &
                 " d.SIN_QTY AS ISSUEDQTY, COALESCE(d.SIN_REQQTY, d.SIN_QTY) AS REQQTY," &
                 " d.ITD_BATCHNO AS BATCHNO, mc.MCC_BATCHRQD, d.ITD_EXPDATE AS EXPDATE," &
-                " CONCAT_WS('@', COALESCE(d.ITN_PRATE, 0), 0, COALESCE(d.SIN_DISPER, 0), 0, COALESCE(tx.TXN_PURPER, 0)," &
-                " COALESCE(tx.TXN_PURPER, 0) / 2, COALESCE(tx.TXN_PURPER, 0) / 2, 0) AS PurRate," &
+                PurRateColumn & "," &
                 " si.SIC_INDENTNO AS INDENTNO, NULL AS REQDATE, NULL AS REQBY" &
                 " FROM storeissue si JOIN storeissuedetail d ON d.SIC_SLNO = si.SIC_SLNO" & IssuedItemJoins &
                 " LEFT JOIN tax tx ON tx.TX_CODE = d.TX_CODE" &
