@@ -9,6 +9,9 @@ Namespace Cylaza.Mediware.PdfGenerator
         Public Property ErrorString As String = ""
         Public Property DebugMode As Boolean
 
+        ''' <summary>HtmlRenderer keeps shared caches that are not thread-safe: one PDF is laid out at a time.</summary>
+        Private Shared ReadOnly RenderLock As New Object()
+
         Shared Sub New()
             If GlobalFontSettings.FontResolver Is Nothing Then GlobalFontSettings.FontResolver = New DejaVuFontResolver()
         End Sub
@@ -18,10 +21,12 @@ Namespace Cylaza.Mediware.PdfGenerator
             Try
                 ' HtmlRenderer lays out table rows and cells that are display:none: leave them out, as a browser does.
                 Dim html As String = Regex.Replace(SourceHtmlString, "<(t[dhr])\b[^>]*display\s*:\s*none[^>]*>.*?</\1>", "", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
-                Using doc = Global.TheArtOfDev.HtmlRenderer.PdfSharp.PdfGenerator.GeneratePdf(html, PdfSharp.PageSize.A4), ms As New MemoryStream()
-                    doc.Save(ms, False)
-                    Return ms.ToArray()
-                End Using
+                SyncLock RenderLock
+                    Using doc = Global.TheArtOfDev.HtmlRenderer.PdfSharp.PdfGenerator.GeneratePdf(html, PdfSharp.PageSize.A4), ms As New MemoryStream()
+                        doc.Save(ms, False)
+                        Return ms.ToArray()
+                    End Using
+                End SyncLock
             Catch ex As Exception
                 ErrorString = ex.ToString()
                 Return Nothing
