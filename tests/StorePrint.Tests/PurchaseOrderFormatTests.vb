@@ -25,4 +25,22 @@ Public Class PurchaseOrderFormatTests
         ' Type2 hides its VAT columns (the other charges, tax) on a GST store (ST1).
         If hidden IsNot Nothing Then Assert.DoesNotContain(hidden, text)
     End Sub
+
+    ''' <summary>
+    ''' Type2 on a store without GST (ST2) adds a % and an Rs column for each master charge: with five charges the
+    ''' grid is wider than A4, and the PDF shrinks it onto the page with every column and line value.
+    ''' </summary>
+    <Fact>
+    Public Sub Type2WithoutGstShrinksAWideGridOntoThePage()
+        PurchaseOrderTests.InsertOrder("H3-PO4", "H3/PO/0004", approved:=True, igst:=False)
+        For Each charge In {"Insurance", "Packing", "Loading", "Handling"}
+            TestDb.Exec("INSERT IGNORE INTO pochargemaster (CH_CODE, CHC_DESC) VALUES (@p0, @p1)", "H3-" & charge, charge)
+        Next
+        Dim text As String = New PrintClient(storeCounter:="ST2", url:=FormatsUrl & "Type2/").
+            GetPdfText("Page=PurchaseOrderPrinting&POrderSno=H3-PO4&RateType=Y&SupAdrs=Y&pono=H3%2FPO%2F0004")
+        For Each part In {"Loading(Rs) Packing(Rs) Tax Amt Gross Value", "6.25 2.50 0.00 0.00 0.00 0.00 14.25 139.25 133.00",
+                          "20.00 420 420.00", "100 100.00", "Grand Total 673"}
+            Assert.Contains(part, text)
+        Next
+    End Sub
 End Class
