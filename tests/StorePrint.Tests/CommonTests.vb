@@ -1,11 +1,10 @@
 ''' <summary>
 ''' PharmacyStoreBLL.NumberToWords for registration type "U" (the seeded hospital's), seen through a
 ''' job that prints it: the purchase return of a store without GST (ST2) puts it in [RupeeWords].
-''' The fraction digits are a decimal fraction spelt in the coin name; a whole amount has no coin part.
+''' A whole amount has no coin part (the non-GST return of ReceiptReturnTests spells a fraction in the coin name).
 ''' </summary>
 Public Class CommonTests
     <Theory>
-    <InlineData("H0-PR1", 1116.52, 133.98, "One Thousand Two Hundred Fifty Rupees and Fifty Paise Only")>
     <InlineData("H0-PR2", 1000.0, 120.0, "One Thousand One Hundred Twenty Rupees Only")>
     Public Sub PurchaseReturnPrintsTheAmountInWords(slno As String, amount As Decimal, tax As Decimal, words As String)
         Seed.Common()

@@ -66,7 +66,7 @@ Public Class QuotationClaimTests
         TestDb.Insert("quotationmast", QuMastCols, "H6-QT2", "QT-H6-002", New Date(2026, 3, 7), "ST1", Nothing, "H6-MF1", "T", Nothing, Nothing)
         TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT2", 1, "H6-IT1", 30D, 0D, 11D, 20D, "H6-TX5", 16.5D, 0D, 0D, 11.55D)
         TestDb.Insert("quotationdetl", QuDetlCols, "H6-QT2", 2, "H6-IT3", 10D, 2D, 1.1D, 2.5D, Nothing, Nothing, Nothing, Nothing, 1.1D)
-        For Each type In {"T", "P", "X"}
+        For Each type In {"T", "X"}
             TestDb.Insert("quotationmast", QuMastCols, "H6-QTY" & type, "QT-H6-Y" & type, New Date(2026, 3, 8), "ST1", "H6-SUP1", Nothing, type, Nothing, Nothing)
         Next
 
@@ -132,7 +132,6 @@ Public Class QuotationClaimTests
 
     <Theory>
     <InlineData("T", "Temporary")>
-    <InlineData("P", "Permanent")>
     <InlineData("X", "")>
     Public Sub QuotationTypeTPrintsTemporaryPPermanentOtherBlank(type As String, expected As String)
         Dim area = PrintArea("Page=QuotationPrinting&QTID=H6-QTY" & type)

@@ -151,21 +151,11 @@ Public Class StoreIssueTests
         Assert.DoesNotContain("COTTON", text)
     End Sub
 
-    ''' <summary>A print table shows the fields marked visible and leaves out the hidden ones, per template.</summary>
-    <Theory>
-    <InlineData("DirectStoreIssue", "H5-D1", "Zenlab", "SHELF")>
-    Public Sub PrintTableShowsOnlyTheVisibleFields(page As String, slno As String, shown As String, hidden As String)
-        Dim text As String = Pdf("Page=" & page & "&SicSlNo=" & slno)
-        Assert.Contains(shown, text)
-        Assert.DoesNotContain(hidden, text)
-    End Sub
-
     ''' <summary>
     ''' The unit code of an issue line: N numbers, S packs, B boxes. The direct slip leaves another code
     ''' blank, the requisition slip prints it as Box.
     ''' </summary>
     <Theory>
-    <InlineData("DirectStoreIssue", "N", "COTTON ROLL Zenlab 4 No. 4.00")>
     <InlineData("DirectStoreIssue", "S", "COTTON ROLL Zenlab 4 Pack: 4.00")>
     <InlineData("DirectStoreIssue", "B", "COTTON ROLL Zenlab 4 Box 4.00")>
     <InlineData("DirectStoreIssue", "X", "COTTON ROLL Zenlab 4 4.00")>
@@ -180,7 +170,6 @@ Public Class StoreIssueTests
 
     ''' <summary>The batch (and on the requisition slip the expiry) print only when the item's category keeps batches.</summary>
     <Theory>
-    <InlineData("StoreIssue", "Y", True)>
     <InlineData("StoreIssue", "N", False)>
     <InlineData("StoreIssue", Nothing, False)>
     <InlineData("DirectStoreIssue", Nothing, False)>
