@@ -201,8 +201,8 @@ Partial Class Store_StorePrint
                                 If IGstBillCount = 0 Then
                                     sresult.AppendLine("        <th style='" & printfield.HeaderStyle + printTable.HeaderDefaultCellStyle & "'>" & printfield.Title & "</th>")
                                 End If
-                            Case "CGST"
-                                If IGstBillCount = 0 Then
+                            Case "IGST"
+                                If IGstBillCount > 0 Then
                                     sresult.AppendLine("        <th style='" & printfield.HeaderStyle + printTable.HeaderDefaultCellStyle & "'>" & printfield.Title & "</th>")
                                 End If
                             Case "SGST%"
@@ -329,10 +329,10 @@ Partial Class Store_StorePrint
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False)) & "</td>")
                                 j1 = j1 + 1
                             Case "Unit Price"
-                                sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_rate")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_rate")), iQtyDecimal, , , False)) & "</td>")
+                                sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_rate")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_rate")), iRateDecimal, , , False)) & "</td>")
                                 j1 = j1 + 1
                             Case "MRP"
-                                sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iQtyDecimal, , , False)) & "</td>")
+                                sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iRateDecimal, , , False)) & "</td>")
                                 j1 = j1 + 1
                             Case "Amount"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & FormatNumber(pdnQty * pdnRate, iRateDecimal, , , False) & "</td>")
@@ -384,7 +384,7 @@ Partial Class Store_StorePrint
                                 End If
                             Case "IGST%"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
-                                    sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)) & "</td>")
+                                    sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)) & "</td>")
                                     j1 = j1 + 1
                                 End If
                             Case "TaxIncAmt"
@@ -424,41 +424,41 @@ Partial Class Store_StorePrint
                                             Case "Qty"
                                                 str2 = pdnQty
                                             Case "Free"
-                                                str2 = FormatNumber(If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False)), iRateDecimal, , , False)
+                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False))
                                             Case "MRP"
-                                                str2 = FormatNumber(If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iQtyDecimal, , , False)), iRateDecimal, , , False)
+                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iRateDecimal, , , False))
                                             Case "CGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                                         TCgstVal = TCgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                                     End If
                                                 End If
                                             Case "CGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
                                                 End If
                                             Case "SGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTamount")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")))) Then
                                                         TSgstVal = TSgstVal + Val(dtPODetailData.Rows(index).Item("SGSTamount"))
                                                     End If
                                                 End If
                                             Case "SGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTper")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTper")), iRateDecimal, , , False))
                                                 End If
                                             Case "IGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                                         TIgstVal = TIgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                                     End If
                                                 End If
                                             Case "IGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
-                                                    str2 = FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)
+                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
                                                 End If
                                         End Select
                                         If str2 <> "" Then
@@ -621,7 +621,7 @@ Partial Class Store_StorePrint
 
                 For Each lstItem As String In lstString
                     sBillContent.AppendLine("      <tr  style='" & printTable1.ItemRowStyle & "'>")
-                    Dim dr() As DataRow = dtPODetailData.[Select]("Tx_Code='" + lstItem + "'")
+                    Dim dr() As DataRow = dtPODetailData.[Select]("ISNULL(Tx_Code, '')='" + lstItem + "'")
                     For Each printfield As PrintField In printTable1.Fields
                         If printfield.Visible Then
                             Select Case printfield.Id
@@ -630,7 +630,7 @@ Partial Class Store_StorePrint
                                 Case "Taxable"
                                     ' Compute returns DBNull when no row matches or every value is
                                     ' null. In that case the cell prints 0.
-                                    Dim SumTaxAmount As Object = dtPODetailData.Compute("sum(taxAmount)", "Tx_Code = '" + lstItem + "'")
+                                    Dim SumTaxAmount As Object = dtPODetailData.Compute("sum(taxAmount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumTaxAmount), 0, FormatNumber(Val(SumTaxAmount), iRateDecimal, , , TriState.UseDefault)) & "</td>")
                                 Case "Tax%"
                                     ' The tax percent is taken from the first line carrying this
@@ -638,13 +638,13 @@ Partial Class Store_StorePrint
                                     ' txn_purper.
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & (dr(0).Item("txn_purper").ToString) + "%" & "</td>")
                                 Case "Cgst"
-                                    Dim SumCgst As Object = dtPODetailData.Compute("sum(CGSTamount)", "Tx_Code = '" + lstItem + "'")
+                                    Dim SumCgst As Object = dtPODetailData.Compute("sum(CGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumCgst), 0, FormatNumber(Val(SumCgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
                                 Case "Sgst"
-                                    Dim SumSgst As Object = dtPODetailData.Compute("sum(SGSTamount)", "Tx_Code = '" + lstItem + "'")
+                                    Dim SumSgst As Object = dtPODetailData.Compute("sum(SGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
                                 Case "Total"
-                                    Dim SumSgst As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "Tx_Code = '" + lstItem + "'")
+                                    Dim SumSgst As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
 
                             End Select

@@ -196,7 +196,7 @@ Partial Class Store_StorePrint
 
                     Else
                         Select Case fld.Id
-                            Case "IGST"
+                            Case "IGST", "IGST%"
                                 If iCountIGSTVal > 0 Then
                                     strBuildString.AppendLine("        <th style='" + fld.HeaderStyle + objPrintTable.HeaderDefaultCellStyle & "'>" & fld.Title & "</th>")
                                 End If
@@ -390,7 +390,7 @@ Partial Class Store_StorePrint
                                     strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("PDN_IGSTPER")), intDecimal, , , False) & "</td>")
                                 End If
                             Case "CESS"
-                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("PUN_CESS")), intDecimal, , , False) & "</td>")
+                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(Val(dtGRNdetailInfo.Rows(iCount)("PUN_CESS").ToString()), intDecimal, , , False) & "</td>")
                             Case "Amount"
                                 ' Row amount is taxable value plus this row's GST plus cess.
                                 ' Example: qty 10 × rate 5.50 − discount 5 = 50; CGST 1.50 + SGST
@@ -471,9 +471,9 @@ Partial Class Store_StorePrint
                                             End If
                                         End If
                                     Next
-                                    ' If every part of a combined field is empty, no cell is
-                                    ' written, and this row has one cell fewer than the header.
-                                    If featureText1 <> "" Then
+                                    ' If every part of a combined tax field that the header left out
+                                    ' is empty, no cell is written; any other field gets its cell.
+                                    If featureText1 <> "" OrElse (fld.Id <> "IGST||IGST%" AndAlso fld.Id <> "CGST||CGST%" AndAlso fld.Id <> "SGST||SGST%") Then
                                         strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'><p>" + featureText1 + "</p></td>")
                                     End If
                                 End If
@@ -485,18 +485,15 @@ Partial Class Store_StorePrint
                 strBuildString.AppendLine("      </tr>")
 
                 If (Not IsDBNull(dtGRNdetailInfo.Rows(iCount)("GR_NO"))) Then
-                    ' Duplicate GRN numbers are caught by a substring test on the joined list. A
-                    ' number that appears inside one already listed is therefore also left out,
-                    ' for example 12 after 112.
-                    If (Not strGRNNo.Contains(dtGRNdetailInfo.Rows(iCount)("GR_NO").ToString())) Then
+                    ' A GRN number already in the joined list is not added again.
+                    If (Not strGRNNo.Split(","c).Contains(dtGRNdetailInfo.Rows(iCount)("GR_NO").ToString())) Then
                         strGRNNo = strGRNNo + IIf(strGRNNo = "", "", ",") + dtGRNdetailInfo.Rows(iCount)("GR_NO").ToString()
                     End If
                 End If
                 If (Not IsDBNull(dtGRNdetailInfo.Rows(iCount)("GR_NO"))) Then
-                    ' The date list holds "GRNo-GRDate" entries joined by commas. It is
-                    ' deduplicated by GRN number in the same substring way. GR_DATE is turned to
-                    ' text with the current culture's default format.
-                    If (Not strGRNDate.Contains(dtGRNdetailInfo.Rows(iCount)("GR_NO").ToString())) Then
+                    ' The date list holds "GRNo-GRDate" entries joined by commas, each entry
+                    ' once. GR_DATE is turned to text with the current culture's default format.
+                    If (Not strGRNDate.Split(","c).Contains(dtGRNdetailInfo.Rows(iCount)("GR_NO").ToString() + "-" + dtGRNdetailInfo.Rows(iCount)("GR_DATE").ToString())) Then
                         If strGRNDate <> "" Then
                             strGRNDate = strGRNDate + ","
                         End If
@@ -512,10 +509,10 @@ Partial Class Store_StorePrint
                         For Each drw As DataRow In drExp
                             If Not IsDBNull(drw("PO_No")) Then
 
-                                If (Not strPONo.Contains(drw("PO_No").ToString())) Then
+                                If (Not strPONo.Split(","c).Contains(drw("PO_No").ToString())) Then
                                     strPONo = strPONo + IIf(strPONo = "", "", ",") + drw("PO_No").ToString()
                                 End If
-                                If (Not strPODate.Contains(drw("PO_No").ToString())) Then
+                                If (Not strPODate.Split(","c).Contains(drw("PO_No").ToString() + "-" + drw("Poddate").ToString())) Then
                                     If strPODate <> "" Then
                                         strPODate = strPODate + ","
                                     End If
@@ -551,9 +548,7 @@ Partial Class Store_StorePrint
                         Case "Free"
                             strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'>" & dFreeTot & "</td>")
                         Case "GST"
-                            If iCountIGSTVal = 0 Then
-                                strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dGST, intDecimal, , , False) & "</td>")
-                            End If
+                            strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dGST, intDecimal, , , False) & "</td>")
                         Case "Discount"
                             strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dTotalDiscount, intDecimal, , , False) & "</td>")
                         Case "CGST||CGST%"
@@ -571,6 +566,14 @@ Partial Class Store_StorePrint
 
                         Case "CESS"
                             strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dTotalCESSAmount, intDecimal, , , False) & "</td>")
+                        Case "CGST", "CGST%", "SGST", "SGST%"
+                            If iCountIGSTVal = 0 Then
+                                strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'></td>")
+                            End If
+                        Case "IGST", "IGST%"
+                            If iCountIGSTVal > 0 Then
+                                strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'></td>")
+                            End If
                         Case Else
                             strBuildString.AppendLine("<td style='" + fld.FooterStyle + objPrintTable.FooterDefaultCellStyle & "'></td>")
 
@@ -677,16 +680,18 @@ Partial Class Store_StorePrint
             ' If the generator reports an error, the full filled HTML is logged so the failing
             ' page can be rebuilt.
             If (pdf.ErrorString <> "") Then
-                objGR.AddToLogFile("GSTStorePurchaseReturn ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Html Content: " & strHTMLString, Nothing, "", "")
+                objGR.AddToLogFile("GSTStorePurchaseReturn ; Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ", Exception Name: " & pdf.ErrorString & ", Html Content: " & strHTMLString, Nothing, "", "")
             End If
             pdf.DebugMode = False
-            ' These scripts show the parent's main div and hide its loader. An exception skips
-            ' them, so the loader stays visible.
+            ' These scripts show the parent's main div and hide its loader.
             objGenFun.RunScript(Me, "window.parent.$('#DivMainPage').css('display','');", True)
             objGenFun.RunScript(Me, "window.parent.$('#divPageLoad').css('display','none');", True)
         Catch ex As Exception
-            ' Exceptions are logged and not raised again, so the caller gets no PDF and no error.
+            ' Exceptions are logged and not raised again; the caller gets no PDF, the loader is
+            ' hidden and the error is shown.
             objGR.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message + " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGenFun.RunScript(Me, "window.parent.$('#divPageLoad').css('display','none');", True)
+            objGenFun.RunScript(Me, "ShowError('Error','Print Failed ');", True)
         End Try
     End Sub
 

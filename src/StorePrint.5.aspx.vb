@@ -167,7 +167,7 @@ Partial Class Store_StorePrint
                         End Select
                     Else
                         Select Case field.Id
-                            Case "IGST"
+                            Case "IGST", "IGST%"
                                 If grndDTO.GRC_IGSTBILL = "Y" Then
                                     sb.AppendLine("        <th style='" & field.HeaderStyle & PrintTable.HeaderDefaultCellStyle & "'>" & field.Title & "</th>")
                                 End If
@@ -431,10 +431,9 @@ Partial Class Store_StorePrint
                                             End If
                                         End If
                                     Next
-                                    ' A cell is written for a combined field only when at least
-                                    ' one of its parts produced text. If every part is empty, this
-                                    ' row gets no cell for that field.
-                                    If strValue <> "" Then
+                                    ' A combined tax field that the header left out gets no cell
+                                    ' when every part is empty; any other field gets its cell.
+                                    If strValue <> "" OrElse (field.Id <> "IGST||IGST%" AndAlso field.Id <> "CGST||CGST%" AndAlso field.Id <> "SGST||SGST%") Then
                                         sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'><p>" & strValue & "</p></td>")
                                     End If
 
@@ -445,25 +444,21 @@ Partial Class Store_StorePrint
 
                 sb.AppendLine("      </tr>")
                 If IsDBNull(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
-                    ' Contains is a substring test on the comma-joined list. A PO number already
-                    ' present inside a longer one is therefore not added again, for example 12
-                    ' after 112 has been listed. A repeated PO number on later lines is listed
-                    ' once.
-                    If _ponoo.Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
+                    ' A repeated PO number on later lines is listed once.
+                    If _ponoo.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
                         _ponoo += If(_ponoo <> "", ",", "") & grndDTO.ListDetailDTO(i).PONO.ToString
                     End If
                 End If
 
                 If IsDBNull(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
-                    If _ponodatee.Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
+                    If _ponodatee.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString) = False Then
 
 
                         If _ponodatee <> "" Then
                             _ponodatee += ","
                         End If
                         ' Each entry reads PONO-PODATE, and entries are joined by commas. The
-                        ' duplicate test above checks the PO number against this combined text,
-                        ' which also contains the dates.
+                        ' duplicate test above checks the whole entry.
                         _ponodatee += grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString
                     End If
 
@@ -499,7 +494,7 @@ Partial Class Store_StorePrint
                             sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dDiscTotAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                         ' Tax totals appear in the footer only for the combined ids CGST||CGST%,
                         ' SGST||SGST%, IGST||IGST%. A layout that uses the single CGST, SGST or
-                        ' IGST ids gets empty footer cells there.
+                        ' IGST ids gets empty footer cells there, where the bill shows them.
                         Case "CGST||CGST%"
                             If grndDTO.GRC_IGSTBILL = "N" Then
                                 sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_CGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
@@ -512,6 +507,14 @@ Partial Class Store_StorePrint
                         Case "IGST||IGST%"
                             If grndDTO.GRC_IGSTBILL = "Y" Then
                                 sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_IGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                            End If
+                        Case "CGST", "CGST%", "SGST", "SGST%"
+                            If grndDTO.GRC_IGSTBILL = "N" Then
+                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
+                            End If
+                        Case "IGST", "IGST%"
+                            If grndDTO.GRC_IGSTBILL = "Y" Then
+                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
                             End If
                         Case Else
                             sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
@@ -570,23 +573,25 @@ Partial Class Store_StorePrint
             Dim errstr As String
             errstr = oPdfGen.ErrorString
 
-            ' A generator error is only logged, along with the full HTML. The response has already
+            ' A generator error is logged, along with the full HTML. The response has already
             ' been written at this point.
             If oPdfGen.ErrorString <> "" Then
-                objGenFunc.AddToLogFile("TemporaryGRNPrintingWithGSTformat ; Method Name : " & MethodBase.GetCurrentMethod().Name & ", Html Content: " & HTMLStr, Nothing, "", "")
+                objGenFunc.AddToLogFile("TemporaryGRNPrintingWithGSTformat ; Method Name : " & MethodBase.GetCurrentMethod().Name & ", Exception Name: " & oPdfGen.ErrorString & ", Html Content: " & HTMLStr, Nothing, "", "")
             End If
 
             oPdfGen.DebugMode = False
             ' These scripts show the main page again and hide the loading panel in the parent
-            ' frame. The Catch below only logs, so after an exception neither script runs.
+            ' frame. After an exception the Catch below hides the panel and shows the error.
             objGenFun.RunScript(Me, "window.parent.$('#DivMainPage').css('display','');", True)
             objGenFun.RunScript(Me, "window.parent.$('#divPageLoad').css('display','none');", True)
 
         Catch objException As Exception
 
-            ' The log entry holds the exception message and the requested URL. Nothing is written
+            ' The log entry holds the exception message and the requested URL. No PDF is written
             ' to the response on failure.
             objGenFunc.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & objException.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, objException, "", "")
+            objGenFun.RunScript(Me, "window.parent.$('#divPageLoad').css('display','none');", True)
+            objGenFun.RunScript(Me, "ShowError('Error','Print Failed ');", True)
 
         End Try
 

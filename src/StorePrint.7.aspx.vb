@@ -156,12 +156,12 @@ Partial Class Store_StorePrint
 
                     tempOtherCharges = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
 
-                    achtml = achtml.Replace("[CLIENTNAME]", gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & "))
+                    achtml = achtml.Replace("[CLIENTNAME]", HtmlText(gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
 
-                    achtml = achtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD1")), " ", tempOtherCharges.Rows(0)("SUC_ADD1").ToString.Replace("&", " & ")))
-                    achtml = achtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD2")), " ", tempOtherCharges.Rows(0)("SUC_ADD2").ToString.Replace("&", " & ")))
-                    achtml = achtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD3")), " ", tempOtherCharges.Rows(0)("SUC_ADD3").ToString.Replace("&", " & ")))
-                    achtml = achtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD4")), " ", tempOtherCharges.Rows(0)("SUC_ADD4").ToString.Replace("&", " & ")))
+                    achtml = achtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD1")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD2")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD3")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD4")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
 
                 Else
 
@@ -175,7 +175,7 @@ Partial Class Store_StorePrint
             Else
                 If Not IsDBNull(gridData.Rows(0)("SUC_NAME")) Then
                     tempOtherCharges = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
-                    achtml = achtml.Replace("[CLIENTNAME]", gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & "))
+                    achtml = achtml.Replace("[CLIENTNAME]", HtmlText(gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
                 Else
                     ' The supplier block is hidden only when no supplier name is stored and
                     ' address printing is off.
@@ -200,7 +200,7 @@ Partial Class Store_StorePrint
                 StrString.AppendLine("<td style='text-align:right;padding-right:2px;'>" & tempData.Rows(rowCount)("Sl") & "</td>")
                 StrString.AppendLine("<td style='text-align:left;word-break:break-all;width:20%;'>" & tempData.Rows(rowCount)("ITC_DESC").ToString.Replace("&", " & ") & "</td>")
                 StrString.AppendLine("<td style='text-align:right'>" & If(IsDBNull(tempData.Rows(rowCount)("pdn_qty")), "", FormatNumber(CDbl(tempData.Rows(rowCount)("pdn_qty")), 2, , , TriState.False)) & "</td>")
-                StrString.AppendLine("<td style='text-align:left'> " & tempData.Rows(rowCount)("qtyType") & "</td>")
+                StrString.AppendLine("<td style='text-align:left'> " & HtmlText(tempData.Rows(rowCount)("qtyType")) & "</td>")
                 If RateType = "Y" Then
                     StrString.AppendLine("<td style='text-align:right'>" & If(IsDBNull(tempData.Rows(rowCount)("pdn_rate")), "", FormatNumber(CDbl(tempData.Rows(rowCount)("pdn_rate")), 2, , , TriState.False)) & "</td>")
                 Else

@@ -133,6 +133,8 @@ Partial Class Store_StorePrint
                             Else
                                 _FileData = _FileData.Replace("[TermsAndConditions]", "")
                             End If
+                        Else
+                            _FileData = _FileData.Replace("[TermsAndConditions]", "")
                         End If
                     Else
                         _FileData = _FileData.Replace("[TermsAndConditions]", "")

@@ -140,11 +140,11 @@ Partial Class Store_StorePrint
 
                 If Not IsDBNull(dtBody.Rows(0)("SUC_NAME")) Then
                     dtAddress = objSt.GetSupplier(Session("StoreCounter"), dtBody.Rows(0)("SUC_NAME"), "")
-                    strBody = strBody.Replace("[CLIENTNAME]", dtBody.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))
-                    strBody = strBody.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD1")), " ", dtAddress.Rows(0)("SUC_ADD1").ToString().Replace("&", " & ")))
-                    strBody = strBody.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD2")), " ", dtAddress.Rows(0)("SUC_ADD2").ToString().Replace("&", " & ")))
-                    strBody = strBody.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD3")), " ", dtAddress.Rows(0)("SUC_ADD3").ToString().Replace("&", " & ")))
-                    strBody = strBody.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD4")), " ", dtAddress.Rows(0)("SUC_ADD4").ToString().Replace("&", " & ")))
+                    strBody = strBody.Replace("[CLIENTNAME]", HtmlText(dtBody.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
+                    strBody = strBody.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD1")), " ", HtmlText(dtAddress.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
+                    strBody = strBody.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD2")), " ", HtmlText(dtAddress.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
+                    strBody = strBody.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD3")), " ", HtmlText(dtAddress.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
+                    strBody = strBody.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtAddress.Rows(0)("SUC_ADD4")), " ", HtmlText(dtAddress.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
                 Else
                     strBody = strBody.Replace("[CLIENTNAME]", " ")
                     strBody = strBody.Replace("[CLIENTADDRESS1]", " ")
@@ -156,7 +156,7 @@ Partial Class Store_StorePrint
 
                 If Not IsDBNull(dtBody.Rows(0)("SUC_NAME")) Then
                     dtAddress = objSt.GetSupplier(Session("StoreCounter"), dtBody.Rows(0)("SUC_NAME"), "")
-                    strBody = strBody.Replace("[CLIENTNAME]", dtBody.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))
+                    strBody = strBody.Replace("[CLIENTNAME]", HtmlText(dtBody.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
 
                 Else
                     ' [displaySupAdd] is replaced only here, when there is no supplier name
@@ -183,15 +183,15 @@ Partial Class Store_StorePrint
                 strPurchaseOrder.AppendLine("<tr>")
                 strPurchaseOrder.AppendLine("<td style='text-align:right'>" & dtGrandTotal.Rows(count)("Sl") & "</td><td style='width:15%;text-align:left;word-break:break-all;'>" & dtGrandTotal.Rows(count)("ITC_DESC").ToString().Replace("&", " & "))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & dtGrandTotal.Rows(count)("MCC_ALIAS") & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("ITN_QOH")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("ITN_QOH")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & HtmlText(dtGrandTotal.Rows(count)("MCC_ALIAS")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("ITN_QOH")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("ITN_QOH")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & dtGrandTotal.Rows(count)("qtyType") & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_qty")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_qty")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtGrandTotal.Rows(count)("qtyType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_qty")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_qty")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & dtGrandTotal.Rows(count)("FreeType") & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_free")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_free")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtGrandTotal.Rows(count)("FreeType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_free")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_free")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
 
                 strPurchaseOrder.AppendLine("<td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_rate")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_rate")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
 
-                strPurchaseOrder.AppendLine("<td style='text-align:left'>" & dtGrandTotal.Rows(count)("TXC_DESC"))
+                strPurchaseOrder.AppendLine("<td style='text-align:left'>" & HtmlText(dtGrandTotal.Rows(count)("TXC_DESC")))
                 strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("taxAmount")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("taxAmount")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
                 strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_disper")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_disper")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
                 strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_disamt")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_disamt")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
@@ -202,11 +202,9 @@ Partial Class Store_StorePrint
 
                 strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_exvalue")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_exvalue")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & dtGrandTotal.Rows(count)("t_dlydate") & "</td><td style='text-align:left'  >" & dtGrandTotal.Rows(count)("UNC_ALIAS") & "</td>")
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & dtGrandTotal.Rows(count)("t_dlydate") & "</td><td style='text-align:left'  >" & HtmlText(dtGrandTotal.Rows(count)("UNC_ALIAS")) & "</td>")
                 strPurchaseOrder.AppendLine("</tr>")
-                ' pdn_value must not be null. A DBNull value cannot be added to a Decimal, so the
-                ' whole print would come back empty.
-                GrandTotal = CDec(GrandTotal + dtGrandTotal.Rows(count)("pdn_value"))
+                GrandTotal = CDec(GrandTotal + If(IsDBNull(dtGrandTotal.Rows(count)("pdn_value")), 0, dtGrandTotal.Rows(count)("pdn_value")))
             Next
             ' FormatNumber rounds to two places and returns grouped text, which is converted back
             ' to Decimal. For example, 1234.567 becomes "1,234.57" and then 1234.57.

@@ -258,9 +258,7 @@ Partial Class Store_StorePrint
                 sbpo.AppendLine("</td>")
 
                 sbpo.AppendLine("</tr>")
-                ' pdn_value must be non-null on every line. The cell above prints blank for null,
-                ' but adding DBNull here throws, and the whole print fails.
-                subTotal = subTotal + detailData.Rows(iLoop)("pdn_value")
+                subTotal = subTotal + If(IsDBNull(detailData.Rows(iLoop)("pdn_value")), 0, detailData.Rows(iLoop)("pdn_value"))
             Next
 
             ' FormatNumber returns text that is converted back to Decimal. This rounds the total

@@ -137,11 +137,11 @@ Partial Class Store_StorePrint
                     dtSupplier = objStoreBLL.GetSupplier(Session("StoreCounter"), dtMaster.Rows(0)("SUC_NAME"), "")
                     ' Ampersands are padded with spaces wherever supplier or item text is written
                     ' into the page.
-                    srr5 = srr5.Replace("[CLIENTNAME]", dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))
-                    srr5 = srr5.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")) = True, " ", dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & ")))
-                    srr5 = srr5.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")) = True, " ", dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & ")))
-                    srr5 = srr5.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")) = True, " ", dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & ")))
-                    srr5 = srr5.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")) = True, " ", dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & ")))
+                    srr5 = srr5.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
+                    srr5 = srr5.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
+                    srr5 = srr5.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
+                    srr5 = srr5.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
+                    srr5 = srr5.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
                 Else
                     srr5 = srr5.Replace("[CLIENTNAME]", " ")
 
@@ -153,7 +153,7 @@ Partial Class Store_StorePrint
             Else
                 If Not IsDBNull(dtMaster.Rows(0)("SUC_NAME")) Then
                     dtSupplier = objStoreBLL.GetSupplier(Session("StoreCounter"), dtMaster.Rows(0)("SUC_NAME"), "")
-                    srr5 = srr5.Replace("[CLIENTNAME]", dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))
+                    srr5 = srr5.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
                 Else
                     ' The supplier address section is hidden only when the order has no supplier
                     ' name.
@@ -172,7 +172,7 @@ Partial Class Store_StorePrint
 
                 sb.AppendLine("<tr>")
 
-                sb.AppendLine("<td style='text-align:right;width:3%;'>" & dtDetails.Rows(loopIndex)("Sl") & "</td><td style='text-align:left;width:10%;'>" & dtDetails.Rows(loopIndex)("ITC_DESC").ToString().Replace("&", " & ") & "</td>")
+                sb.AppendLine("<td style='text-align:right;width:3%;'>" & dtDetails.Rows(loopIndex)("Sl") & "</td><td style='text-align:left;width:10%;'>" & HtmlText(dtDetails.Rows(loopIndex)("ITC_DESC").ToString().Replace("&", " & ")) & "</td>")
 
                 ' Quantities, rates and values always show two decimals without grouping, unlike
                 ' the GST amounts, which follow the hospital setting.
@@ -188,9 +188,7 @@ Partial Class Store_StorePrint
 
                 sb.AppendLine("</tr>")
 
-                ' A null pdn_value is printed as blank above, but adding it here throws, so the
-                ' whole page is lost.
-                total = total + dtDetails.Rows(loopIndex)("pdn_value")
+                total = total + If(IsDBNull(dtDetails.Rows(loopIndex)("pdn_value")), 0, dtDetails.Rows(loopIndex)("pdn_value"))
 
             Next
 

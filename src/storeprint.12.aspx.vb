@@ -244,7 +244,7 @@ Partial Class Store_StorePrint
 
                 strHTMLStringB.AppendLine("<td style='text-align:right;width:5%;'>" & If(IsDBNull(dtpod.Rows(i)("pdn_value")), "", FormatNumber(CDbl(dtpod.Rows(i)("pdn_value")), 2, , , TriState.False)) & "</td>")
                 strHTMLStringB.AppendLine("</tr>")
-                totalvalue = totalvalue + dtpod.Rows(i)("pdn_value")
+                totalvalue = totalvalue + If(IsDBNull(dtpod.Rows(i)("pdn_value")), 0, dtpod.Rows(i)("pdn_value"))
             Next
 
             ' Formatting with -1 digits and converting back into the Decimal rounds the sum to the

@@ -330,10 +330,8 @@ Partial Class Store_StorePrint
             If Not IsDBNull(dtGrnMaster.Rows(0)("PUN_AMOUNT")) Then
                 lstrPrintingContents = lstrPrintingContents.Replace("[GrossValue]", FormatNumber((dtGrnMaster.Rows(0)("PUN_AMOUNT")), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                ' A null gross value empties the whole document. Every later Replace then works on
-                ' an empty string, so only a blank div is printed. The same applies to each total
-                ' below.
-                lstrPrintingContents = ""
+                ' A null gross value leaves its place blank. The same applies to each total below.
+                lstrPrintingContents = lstrPrintingContents.Replace("[GrossValue]", "")
             End If
 
 
@@ -341,27 +339,27 @@ Partial Class Store_StorePrint
                 lstrPrintingContents = lstrPrintingContents.Replace("[TaxAmount]", FormatNumber((dtGrnMaster.Rows(0)("PUN_TAX")), lintPoint, TriState.True, TriState.False, TriState.False))
 
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[TaxAmount]", "")
             End If
             If Not IsDBNull(dtGrnMaster.Rows(0)("PUN_OTHRAMTEXCTCS")) Then
                 lstrPrintingContents = lstrPrintingContents.Replace("[OtherCharges]", FormatNumber((dtGrnMaster.Rows(0)("PUN_OTHRAMTEXCTCS")), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[OtherCharges]", "")
             End If
             If Not IsDBNull(dtGrnMaster.Rows(0)("PUN_TCSCHARGE")) Then
                 lstrPrintingContents = lstrPrintingContents.Replace("[TcsCharges]", FormatNumber((dtGrnMaster.Rows(0)("PUN_TCSCHARGE")), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[TcsCharges]", "")
             End If
             If Not IsDBNull(dtGrnMaster.Rows(0)("PUN_CESS")) Then
                 lstrPrintingContents = lstrPrintingContents.Replace("[CessAmount]", FormatNumber((dtGrnMaster.Rows(0)("PUN_CESS")), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[CessAmount]", "")
             End If
             If Not IsDBNull(dtGrnMaster.Rows(0)("pun_cashdiscount")) Then
                 lstrPrintingContents = lstrPrintingContents.Replace("[CashDiscount]", FormatNumber((dtGrnMaster.Rows(0)("pun_cashdiscount")), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[CashDiscount]", "")
             End If
             Dim dblNetamount As Double = 0
             If Not IsDBNull(dtGrnMaster.Rows(0)("PUN_AMOUNT")) Then
@@ -372,7 +370,7 @@ Partial Class Store_StorePrint
                 dblNetamount = FormatNumber((Decimal.Add(Decimal.Add(Decimal.Add(If(IsDBNull(dtGrnMaster.Rows(0)("PUN_AMOUNT")), [Decimal].Zero, [Decimal].Parse(Trim(dtGrnMaster.Rows(0)("PUN_AMOUNT")))), If(IsDBNull(dtGrnMaster.Rows(0)("PUN_TAX")), [Decimal].Zero, [Decimal].Parse(Trim(dtGrnMaster.Rows(0)("PUN_TAX"))))), If(IsDBNull(dtGrnMaster.Rows(0)("PUN_CESS")), [Decimal].Zero, [Decimal].Parse(Trim(dtGrnMaster.Rows(0)("PUN_CESS"))))), If(IsDBNull(dtGrnMaster.Rows(0)("PUN_OTHRAMT")), [Decimal].Zero, [Decimal].Parse(Trim(dtGrnMaster.Rows(0)("PUN_OTHRAMT")))))), 3, TriState.True, TriState.False, TriState.False)
                 lstrPrintingContents = lstrPrintingContents.Replace("[NetAmount]", FormatNumber((dblNetamount), lintPoint, TriState.True, TriState.False, TriState.False))
             Else
-                lstrPrintingContents = ""
+                lstrPrintingContents = lstrPrintingContents.Replace("[NetAmount]", "")
 
             End If
             ' Item rows are inserted before [RupeeWords], [User] and the GST placeholders are
@@ -420,11 +418,12 @@ Partial Class Store_StorePrint
                 lstrPrintingContents = lstrPrintingContents.Replace("[GSTTAX]", "")
             End If
             ' The output is assigned only after every step succeeds. Any exception leaves
-            ' PrintAreaDiv unchanged and only logs the error.
+            ' PrintAreaDiv unchanged, logs the error and shows it.
             PrintAreaDiv.InnerHtml = lstrPrintingContents
         Catch ex As Exception
             ' The log entry records the method name, the message and the requested URL.
             objGenFunc.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , " + "Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGenFun.RunScript(Me, "ShowError('Error','Print Failed ');", True)
         End Try
 
     End Sub

@@ -60,7 +60,7 @@ Partial Class Store_StorePrint
                 strBody = strBody.Replace("[DATE]", " ")
             End If
             If Not (IsDBNull(dtMaster.Rows(0)("POC_BUDGET"))) Then
-                strBody = strBody.Replace("[REF]", dtMaster.Rows(0)("POC_BUDGET"))
+                strBody = strBody.Replace("[REF]", HtmlText(dtMaster.Rows(0)("POC_BUDGET")))
             Else
                 strBody = strBody.Replace("[REF]", "")
             End If
@@ -124,16 +124,16 @@ Partial Class Store_StorePrint
                 ' The supplier is looked up by name and at least one row is expected. Each "&" in
                 ' names and addresses is padded with spaces, so "A&B" becomes "A & B".
                 dtSuplier = PharmStoreTrans.GetSupplier(Session("StoreCounter"), dtMaster.Rows(0)("SUC_NAME"), "")
-                strBody = strBody.Replace("[CLIENTNAME]", dtMaster.Rows(0)("SUC_NAME").ToString.Replace("&", " & "))
-                strBody = strBody.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD1")), " ", dtSuplier.Rows(0)("SUC_ADD1").ToString.Replace("&", " & ")))
-                strBody = strBody.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD2")), " ", dtSuplier.Rows(0)("SUC_ADD2").ToString.Replace("&", " & ")))
-                strBody = strBody.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD3")), " ", dtSuplier.Rows(0)("SUC_ADD3").ToString.Replace("&", " & ")))
-                strBody = strBody.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD4")), " ", dtSuplier.Rows(0)("SUC_ADD4").ToString.Replace("&", " & ")))
-                strBody = strBody.Replace("[emailid]", If(IsDBNull(dtSuplier.Rows(0)("SUC_EMAIL")), " ", dtSuplier.Rows(0)("SUC_EMAIL").ToString.ToLower()))
-                strBody = strBody.Replace("[Telephone]", If(IsDBNull(dtSuplier.Rows(0)("SUC_MOBILE")), " ", dtSuplier.Rows(0)("SUC_MOBILE")))
-                strBody = strBody.Replace("[Fax]", If(IsDBNull(dtSuplier.Rows(0)("SUC_FAX")), " ", dtSuplier.Rows(0)("SUC_FAX")))
+                strBody = strBody.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
+                strBody = strBody.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD1")), " ", HtmlText(dtSuplier.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
+                strBody = strBody.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD2")), " ", HtmlText(dtSuplier.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
+                strBody = strBody.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD3")), " ", HtmlText(dtSuplier.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
+                strBody = strBody.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSuplier.Rows(0)("SUC_ADD4")), " ", HtmlText(dtSuplier.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
+                strBody = strBody.Replace("[emailid]", If(IsDBNull(dtSuplier.Rows(0)("SUC_EMAIL")), " ", HtmlText(dtSuplier.Rows(0)("SUC_EMAIL").ToString.ToLower())))
+                strBody = strBody.Replace("[Telephone]", If(IsDBNull(dtSuplier.Rows(0)("SUC_MOBILE")), " ", HtmlText(dtSuplier.Rows(0)("SUC_MOBILE"))))
+                strBody = strBody.Replace("[Fax]", If(IsDBNull(dtSuplier.Rows(0)("SUC_FAX")), " ", HtmlText(dtSuplier.Rows(0)("SUC_FAX"))))
 
-                strBody = strBody.Replace("[ContactPerson]", If(IsDBNull(dtSuplier.Rows(0)("SUC_PERSON")), " ", dtSuplier.Rows(0)("SUC_PERSON")))
+                strBody = strBody.Replace("[ContactPerson]", If(IsDBNull(dtSuplier.Rows(0)("SUC_PERSON")), " ", HtmlText(dtSuplier.Rows(0)("SUC_PERSON"))))
             Else
                 strBody = strBody.Replace("[CLIENTNAME]", " ")
                 strBody = strBody.Replace("[CLIENTADDRESS1]", " ")
@@ -150,10 +150,10 @@ Partial Class Store_StorePrint
             For i = 0 To dtDetailed.Rows.Count - 1
                 str.AppendLine("<tr>")
                 str.AppendLine("<td style='text-align:right' >" & dtDetailed.Rows(i)("Sl") & "</td>")
-                str.AppendLine("<td style='text-align:left;width:25%;'>" & dtDetailed.Rows(i)("ITC_DESC").ToString.Replace("&", " & "))
-                str.AppendLine(If(IsDBNull(dtDetailed.Rows(i)("PDN_SPECIFICATION")), " ", "(" & dtDetailed.Rows(i)("PDN_SPECIFICATION") & ")") & "</td>")
-                str.AppendLine("<td style='text-align:left'>" & dtDetailed.Rows(i)("ITC_ALIAS") & "</td>")
-                str.AppendLine("<td style='text-align:left'>" & If(IsDBNull(dtDetailed.Rows(i)("UNC_ALIAS")), "", dtDetailed.Rows(i)("UNC_ALIAS")) & "</td>")
+                str.AppendLine("<td style='text-align:left;width:25%;'>" & HtmlText(dtDetailed.Rows(i)("ITC_DESC").ToString.Replace("&", " & ")))
+                str.AppendLine(If(IsDBNull(dtDetailed.Rows(i)("PDN_SPECIFICATION")), " ", "(" & HtmlText(dtDetailed.Rows(i)("PDN_SPECIFICATION")) & ")") & "</td>")
+                str.AppendLine("<td style='text-align:left'>" & HtmlText(dtDetailed.Rows(i)("ITC_ALIAS")) & "</td>")
+                str.AppendLine("<td style='text-align:left'>" & HtmlText(dtDetailed.Rows(i)("UNC_ALIAS")) & "</td>")
                 str.AppendLine("<td style='text-align:right'>" & If(IsDBNull(dtDetailed.Rows(i)("pdn_qty")), "", FormatNumber(CDbl(dtDetailed.Rows(i)("pdn_qty")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                 str.AppendLine("<td>" & dtDetailed.Rows(i)("qtyType") & "</td>")
                 str.AppendLine("<td style='text-align:right'>" & If(IsDBNull(dtDetailed.Rows(i)("pdn_free")), "", FormatNumber(CDbl(dtDetailed.Rows(i)("pdn_free")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
@@ -165,7 +165,7 @@ Partial Class Store_StorePrint
                 ' Raw line values are summed and rounded only once at the end, while each
                 ' displayed line is rounded to two places. The printed lines therefore need not
                 ' add up exactly to the total.
-                grandtotal = grandtotal + dtDetailed.Rows(i)("pdn_value")
+                grandtotal = grandtotal + If(IsDBNull(dtDetailed.Rows(i)("pdn_value")), 0, dtDetailed.Rows(i)("pdn_value"))
 
             Next
             ' The round trip through FormatNumber rounds to two places and keeps the scale:
@@ -186,9 +186,9 @@ Partial Class Store_StorePrint
             Else
                 strBody = strBody.Replace("[GrandTotalWords]", NumberToWords(grandtotal))
             End If
-            strBody = strBody.Replace("[delivery]", If(IsDBNull(dtMaster.Rows(0)("POC_DELIVERY")), " ", dtMaster.Rows(0)("POC_DELIVERY")))
-            strBody = strBody.Replace("[paymenterms]", If(IsDBNull(dtMaster.Rows(0)("POC_PAYMENT")), " ", dtMaster.Rows(0)("POC_PAYMENT")))
-            strBody = strBody.Replace("[remarks]", If(IsDBNull(dtMaster.Rows(0)("POC_REMARK")), " ", dtMaster.Rows(0)("POC_REMARK")))
+            strBody = strBody.Replace("[delivery]", If(IsDBNull(dtMaster.Rows(0)("POC_DELIVERY")), " ", HtmlText(dtMaster.Rows(0)("POC_DELIVERY"))))
+            strBody = strBody.Replace("[paymenterms]", If(IsDBNull(dtMaster.Rows(0)("POC_PAYMENT")), " ", HtmlText(dtMaster.Rows(0)("POC_PAYMENT"))))
+            strBody = strBody.Replace("[remarks]", If(IsDBNull(dtMaster.Rows(0)("POC_REMARK")), " ", HtmlText(dtMaster.Rows(0)("POC_REMARK"))))
             strBody = strBody.Replace("[origin]", "")
             Dim sirGodSir As Boolean = False
             Dim HOSystemSettings As HospitalSettingsDto = New SettingsBLL().GetHospitalSettings()
@@ -216,7 +216,7 @@ Partial Class Store_StorePrint
                 End If
             Else
                 If Not IsDBNull(dtMaster.Rows(0)("poc_dispatch")) Then
-                    strBody = strBody.Replace("[DeliveryLocation]", dtMaster.Rows(0)("poc_dispatch"))
+                    strBody = strBody.Replace("[DeliveryLocation]", HtmlText(dtMaster.Rows(0)("poc_dispatch")))
                 Else
                     strBody = strBody.Replace("[DeliveryLocation]", "")
                 End If

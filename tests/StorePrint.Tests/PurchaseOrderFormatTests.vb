@@ -43,4 +43,19 @@ Public Class PurchaseOrderFormatTests
             Assert.Contains(part, text)
         Next
     End Sub
+
+    ''' <summary>Item and order text holding "&lt;" prints as written, not taken for markup.</summary>
+    <Theory>
+    <InlineData("Type3")>
+    <InlineData("Type5")>
+    Public Sub ItemAndRemarkTextPrintAsWritten(format As String)
+        PurchaseOrderTests.InsertOrder("H3-PO6", "H3/PO/0006", approved:=True, igst:=False)
+        TestDb.Exec("INSERT IGNORE INTO item (IT_CODE, ITC_DESC, ITC_ALIAS, UN_CODE, MF_CODE, MC_CODE) VALUES ('H3-IT9', 'Gauze Swab <Sterile>', 'H3-IT9', 'H3-UN', 'H0-MF', 'H3-MC')")
+        TestDb.Exec("UPDATE podetail SET IT_CODE = 'H3-IT9' WHERE POC_SLNO = 'H3-PO6' AND PDN_SLNO = 3")
+        TestDb.Exec("UPDATE pomaster SET POC_REMARK = 'Deliver to <Ward 3>' WHERE POC_SLNO = 'H3-PO6'")
+        Dim text As String = New PrintClient(url:=FormatsUrl & format & "/").
+            GetPdfText("Page=PurchaseOrderPrinting&POrderSno=H3-PO6&RateType=Y&SupAdrs=Y&pono=H3%2FPO%2F0006")
+        Assert.Contains("Gauze Swab <Sterile>", text)
+        If format = "Type3" Then Assert.Contains("Deliver to <Ward 3>", text)
+    End Sub
 End Class

@@ -50,6 +50,7 @@ Public Class ReceiptReturnTests
             "H4-SUP2", "NORTHERN PHARMA", "5 RING ROAD", "NEW DELHI", "07XYZAB9876K1Z2", "DL-20B-777", "Delhi", "07")
         TestDb.Insert("users", "USC_CODE, USC_NAME, USC_REALNAME", "H4U1", "storeclerk", "Anita Varghese")
         TestDb.Insert("pomaster", "POC_SLNO, POC_PONO, POD_DATE, SU_CODE", "H4-PO1", "PO-4101", #2026-11-20#, "H4-SUP1")
+        TestDb.Insert("pomaster", "POC_SLNO, POC_PONO, POD_DATE, SU_CODE", "H4-PO2", "PO-41", #2026-11-21#, "H4-SUP1")
 
         ' Temporary GRN 41001 (CGST): the second line has no batch, expiry, free, discount, MRP or order.
         TestDb.Insert("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, GRC_DELNO, GRD_DELDATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_CGSTAMT, GRN_SGSTAMT, USC_CODE",
@@ -60,6 +61,10 @@ Public Class ReceiptReturnTests
         TestDb.Insert("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, GRN_IGSTAMT, USC_CODE",
             "H4-TG2", "41002", #2026-11-26#, "H4-SUP2", "ST1", "Y", 18, "H4U1")
         TestDb.Insert("tempgrndetail", TgCols, "H4-TG2", 1, "H4-IT3", Nothing, "T303", #2028-01-31#, 5, 0, 20, 0, 0, 18, 0, 0, 18, 0, 0, 18, 30)
+        ' Temporary GRN 1001, whose number stands inside 41001, from order PO-4101 and order PO-41, which stands inside it.
+        TestDb.Insert("tempgrnmaster", "GRC_SLNO, GR_NO, GRD_DATE, SU_CODE, PSC_CODE, GRC_IGSTBILL, USC_CODE", "H4-TG3", "1001", #2026-11-27#, "H4-SUP1", "ST1", "N", "H4U1")
+        TestDb.Insert("tempgrndetail", TgCols, "H4-TG3", 1, "H4-IT1", "H4-PO1", "T111", #2027-05-31#, 2, 0, 50, 0, 0, 12, 6, 6, 0, 6, 6, 0, 75)
+        TestDb.Insert("tempgrndetail", TgCols, "H4-TG3", 2, "H4-IT2", "H4-PO2", "T222", #2027-07-31#, 4, 0, 12.5, 0, 0, 5, 2.5, 2.5, 0, 1.25, 1.25, 0, 18)
 
         ' GRN 42001 (CGST): a line from temporary GRN H4-TG1 (its order H4-PO1), one from the order
         ' itself with no batch, expiry, free, discount or MRP, and a direct one with cess.
@@ -72,6 +77,10 @@ Public Class ReceiptReturnTests
         TestDb.Insert("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, PUC_BILLNO, PUC_TYPE, SU_CODE, PSC_CODE, PUN_AMOUNT, PUN_TAX, PUN_IGSTAMT, USC_CODE",
             "H4-GRN2", "42002", #2026-12-02#, "NP-17", "C", "H4-SUP2", "ST1", 200, 24, 24, "H4U1")
         TestDb.Insert("grndetail", GrnCols, "H4-GRN2", 1, "D", Nothing, "H4-IT1", "H4-B4", "B404", #2027-08-31#, 4, 0, 50, 0, 0, "Y", 0, 0, 12, 0, 0, 24, 0, 75)
+        ' GRN 42003 from temporary GRNs 41001 and 1001 (orders PO-4101 and PO-41); its second line has no cess.
+        TestDb.Insert("grnmaster", "PUC_SLNO, PU_NO, PUD_DATE, SU_CODE, PSC_CODE, USC_CODE", "H4-GRN3", "42003", #2026-12-03#, "H4-SUP1", "ST1", "H4U1")
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN3", 1, "G", "H4-TG1", "H4-IT1", "H4-B5", "B501", #2027-06-30#, 2, 0, 50, 0, 0, "N", 6, 6, 0, 6, 6, 0, 0, 75)
+        TestDb.Insert("grndetail", GrnCols, "H4-GRN3", 2, "G", "H4-TG3", "H4-IT2", "H4-B6", "B601", #2027-07-31#, 4, 0, 12.5, 0, 0, "N", 2.5, 2.5, 0, 1.25, 1.25, 0, Nothing, 18)
 
         ' Purchase returns: 43001 (CGST, the second line without batch and expiry), 43002 (no GST,
         ' store ST2), 43003 (IGST).
@@ -160,6 +169,17 @@ Public Class ReceiptReturnTests
         Assert.DoesNotContain("Cancelled", html)
     End Sub
 
+    ''' <summary>
+    ''' Every temporary GRN and order is listed once, with its date, even where its number stands inside
+    ''' another listed number or date; a GRN line without cess prints.
+    ''' </summary>
+    <Theory>
+    <InlineData("Page=Grn&PucSlno=H4-GRN3", "41001,1001|41001-25/11/2026,1001-27/11/2026|B601|PO-4101,PO-41|PO-4101-20/11/2026,PO-41-21/11/2026")>
+    <InlineData("Page=TempGR&GrnSlnoCode=H4-TG3", "T222|PO-4101,PO-41|PO-4101-20/11/2026,PO-41-21/11/2026")>
+    Public Sub ReceiptsListEveryTempGrnAndOrder(query As String, expected As String)
+        ContainsAll(New PrintClient().GetPdfText(query), expected.Split("|"c))
+    End Sub
+
     ''' <summary>An IGST bill prints IGST in place of the CGST and SGST columns, with the IGST total.</summary>
     <Theory>
     <InlineData("Page=Grn&PucSlno=H4-GRN2", "24.00", "224.00")>
@@ -185,8 +205,8 @@ Public Class ReceiptReturnTests
 
     ''' <summary>A number that does not exist prints no document and does not break the page.</summary>
     <Theory>
-    <InlineData("ST1", "Page=Grn&PucSlno=H4-NONE", "")>
-    <InlineData("ST1", "Page=TempGR&GrnSlnoCode=H4-NONE", "")>
+    <InlineData("ST1", "Page=Grn&PucSlno=H4-NONE", "Print Failed")>
+    <InlineData("ST1", "Page=TempGR&GrnSlnoCode=H4-NONE", "Print Failed")>
     <InlineData("ST1", "Page=StorePurchaseReturn&Purslno=H4-NONE", "Print Failed")>
     <InlineData("ST2", "Page=StorePurchaseReturn&Purslno=H4-NONE", "Print Failed")>
     <InlineData("ST1", "Page=DamageEntry&counter=ST1&slno=H4-NONE&No=1&canceld=N", "")>
