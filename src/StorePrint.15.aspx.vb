@@ -377,7 +377,7 @@ Partial Class Store_StorePrint
                 End If
                 sTinNo = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetTinNumber()
                 sDrugLicenseNo = "DL.No.:" & sDrugLIcenceNo & " DT: "
-                If Not IsDBNull(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE")) Then
+                If dtDrugLicenceNo.Rows.Count > 0 AndAlso Not IsDBNull(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE")) Then
                     sDrugLicenseNo = sDrugLicenseNo & " DT: " & New GenFunction().GetDateString(CDate(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE").ToString), "dd/MM/yyyy")
                 End If
                 If sTinNo <> "" Then

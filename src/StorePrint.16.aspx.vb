@@ -83,9 +83,9 @@ Partial Class Store_StorePrint
                 If Not IsNothing(dtlicPhar) And dtlicPhar.Rows.Count > 0 Then
                     strlicencePhar = IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO1")), "", dtlicPhar.Rows(0)("PHC_DLNO1")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO2")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO2")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO3")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO3")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO4")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO4")) & " "
                     If Not IsDBNull(dtlicPhar.Rows(0)("PHD_DLDATE")) Then
-                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar) + " DT: " + New GenFunction().GetDateString(dtlicPhar.Rows(0)("PHD_DLDATE"), "dd/MM/yyyy")
+                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(",")) + " DT: " + New GenFunction().GetDateString(dtlicPhar.Rows(0)("PHD_DLDATE"), "dd/MM/yyyy")
                     Else
-                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar)
+                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(","))
                     End If
                 End If
                 ' The same type rule applies to the outlet licence placeholder.

@@ -90,7 +90,7 @@ Partial Class Store_StorePrint
                                     sb.AppendLine("<td style='" & printField.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(dtStoreIssueDtls.Rows(i)("MFC_DESC").ToString(), VbStrConv.ProperCase) & "</td>")
                                 Case "Batch"
                                     ' A batch number only prints when it is present and BATCHRQD
-                                    ' is not "N". A null batch gives an empty cell.
+                                    ' is not "N". A null batch or flag gives an empty cell.
                                     If Not IsDBNull(dtStoreIssueDtls.Rows(i)("BATCHNO")) Then
                                         If Not IsDBNull(dtStoreIssueDtls.Rows(i)("BATCHRQD")) Then
                                             If dtStoreIssueDtls.Rows(i)("BATCHRQD") = "N" Then
@@ -98,6 +98,8 @@ Partial Class Store_StorePrint
                                             Else
                                                 sb.AppendLine("<td style='" & printField.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(dtStoreIssueDtls.Rows(i)("BATCHNO").ToString(), VbStrConv.Uppercase) & "</td>")
                                             End If
+                                        Else
+                                            sb.AppendLine("<td style='" & printField.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                         End If
                                     Else
                                         sb.AppendLine("<td style='" & printField.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
@@ -218,15 +220,15 @@ Partial Class Store_StorePrint
                 _FileData = _FileData.Replace("[Item List]", sb.ToString())
             End If
             ' The indent number comes from the first row only, and the other rows are not read. A
-            ' null value clears the placeholder.
-            If Not IsDBNull(dtStoreIssueDtls.Rows(0)("INDENTNO")) Then
+            ' null value, or no rows, clears the placeholder.
+            If dtStoreIssueDtls.Rows.Count > 0 AndAlso Not IsDBNull(dtStoreIssueDtls.Rows(0)("INDENTNO")) Then
                 _FileData = _FileData.Replace("[IndentNo]", StrConv(CStr(dtStoreIssueDtls.Rows(0)("INDENTNO")), VbStrConv.ProperCase))
             Else
                 _FileData = _FileData.Replace("[IndentNo]", "")
             End If
             ' "[ReqDate]" is only filled for requisition issues. For "SS" and direct issues the
             ' placeholder stays in the output as written.
-            If type = "S" Then
+            If type = "S" AndAlso dtStoreIssueDtls.Rows.Count > 0 Then
                 If Not IsDBNull(dtStoreIssueDtls.Rows(0)("REQDATE")) Then
                     ' Uses a 12-hour clock. Upper-casing makes the AM/PM marker capital, e.g.
                     ' "05/03/2024 02:30 PM".

@@ -61,7 +61,8 @@ Partial Class Store_StorePrint
             printTable = printTableList.GetPrintTable("[Item List]")
 
             ' sbalance "Y" prints the outstanding balance, meaning the Issued='N' rows. Any other
-            ' value prints only the issued rows (Issued='Y').
+            ' value prints only the issued rows (Issued='Y'). The skip check below sums over all rows.
+            Dim dtIssAll As DataTable = dtIssItm
             If sbalance = "Y" Then
                 ' Select returns an empty array when nothing matches, and CopyToDataTable throws
                 ' on an empty source, hence the length check before each copy. The ITEMNAME sort
@@ -103,13 +104,14 @@ Partial Class Store_StorePrint
                 For irow As Integer = 0 To dtIssItm.Rows.Count - 1
 
                     ' Sums ISSUEDQTY over every row with the same ITC_ALIAS, meaning all batches
-                    ' of the item, for the skip check below. Single quotes are doubled so an alias
-                    ' containing an apostrophe still forms a valid filter expression.
-                    dtIssItmP = dtIssItm.Select("itc_alias='" & dtIssItm.Rows(irow)("ITC_ALIAS").ToString().Replace("'", "''") & "'").CopyToDataTable
+                    ' of the item, issued or not, for the skip check below. Single quotes are doubled
+                    ' so an alias containing an apostrophe still forms a valid filter expression; a
+                    ' null alias matches the other rows without one.
+                    dtIssItmP = dtIssAll.Select("ISNULL(itc_alias, '')='" & dtIssItm.Rows(irow)("ITC_ALIAS").ToString().Replace("'", "''") & "'").CopyToDataTable
                     ' Reset for every row, because the sum belongs to the current row's item only.
                     totalIssueQty = 0
                     For jrow As Integer = 0 To dtIssItmP.Rows.Count - 1
-                        totalIssueQty = totalIssueQty + CDbl(dtIssItmP.Rows(jrow)("ISSUEDQTY"))
+                        totalIssueQty = totalIssueQty + If(IsDBNull(dtIssItmP.Rows(jrow)("ISSUEDQTY")), 0, CDbl(dtIssItmP.Rows(jrow)("ISSUEDQTY")))
                     Next
 
 
@@ -137,7 +139,7 @@ Partial Class Store_StorePrint
                                     ' equal aliases being adjacent after the ITEMNAME sort, and
                                     ' SlNo counts items rather than rows.
                                     If irow <> 0 Then
-                                        If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                        If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                             sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                         Else
                                             SlNo = SlNo + 1
@@ -151,7 +153,7 @@ Partial Class Store_StorePrint
                                 Case "ItemCode"
                                     If Not IsDBNull(dtIssItm.Rows(irow)("ITC_ALIAS")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(StrConv(dtIssItm.Rows(irow)("ITC_ALIAS"), VbStrConv.Uppercase)) & "</td>")
@@ -173,7 +175,7 @@ Partial Class Store_StorePrint
 
                                 Case "Description"
                                     If irow <> 0 Then
-                                        If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                        If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                             sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                         Else
                                             sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(StrConv(dtIssItm.Rows(irow)("ITEMNAME").ToString(), VbStrConv.Uppercase)) & "</td>")
@@ -190,7 +192,7 @@ Partial Class Store_StorePrint
                                         If dtIssItm.Rows(irow)("ITC_ALIAS").ToString().ToUpper().Trim() = dtIssItm.Rows(irow)("ISSITALIAS").ToString().ToUpper().Trim() Then
                                             sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                         ElseIf irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(StrConv(dtIssItm.Rows(irow)("ISSITEM").ToString(), VbStrConv.Uppercase)) & "</td>")
@@ -237,7 +239,7 @@ Partial Class Store_StorePrint
                                 Case "Req.Unit"
                                     If Not IsDBNull(dtIssItm.Rows(irow)("SRC_UOMTYPE")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 Dim Issueunit As String = ""
@@ -274,7 +276,7 @@ Partial Class Store_StorePrint
                                 Case "Req.Qty"
                                     If Not IsDBNull(dtIssItm.Rows(irow)("SRN_UOMQTY")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 ' tota goes out without FormatNumber, so this cell
@@ -296,7 +298,7 @@ Partial Class Store_StorePrint
                                 Case "Req.Qty(No.)"
                                     If Not IsDBNull(dtIssItm.Rows(irow)("REQQTY")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 tota = dtIssItm.Rows(irow)("REQQTY")
@@ -316,7 +318,7 @@ Partial Class Store_StorePrint
 
                                     If Not IsDBNull(dtIssItm.Rows(irow)("SIC_UOMTYPE")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 Dim Issueunit As String = ""
@@ -402,7 +404,7 @@ Partial Class Store_StorePrint
                                 Case "Issued"
                                     If Not IsDBNull(dtIssItm.Rows(irow)("Issued")) Then
                                         If irow <> 0 Then
-                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS") = dtIssItm.Rows(irow).Item("ITC_ALIAS") Then
+                                            If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
                                                 If dtIssItm.Rows(irow).Item("Issued") = "Y" Then

@@ -141,10 +141,10 @@ Partial Class Store_StorePrint
                     ' Issued quantity is summed over every row of this item's alias, not just this
                     ' batch row. A requested quantity of 10 split into batches of 6 and 4 gives
                     ' IssuedQtyT = 10.
-                    Dim dtdetl As DataTable = dtIssuedetls.Select("ISSITALIAS='" & dtIssuedetls.Rows(i).Item("ISSITALIAS") & "'").CopyToDataTable
+                    Dim dtdetl As DataTable = dtIssuedetls.Select("ISNULL(ISSITALIAS, '')='" & dtIssuedetls.Rows(i).Item("ISSITALIAS").ToString().Replace("'", "''") & "'").CopyToDataTable
                     IssuedQtyT = 0
                     For s As Integer = 0 To dtdetl.Rows.Count - 1
-                        IssuedQtyT = IssuedQtyT + CDbl(dtdetl.Rows(s).Item("ISSUEDQTY"))
+                        IssuedQtyT = IssuedQtyT + If(IsDBNull(dtdetl.Rows(s).Item("ISSUEDQTY")), 0, CDbl(dtdetl.Rows(s).Item("ISSUEDQTY")))
                     Next
                     ' A row is left out when its requested quantity is fully covered by the item's
                     ' total issued quantity and the row is flagged Issued = "N". Val turns a blank
@@ -162,7 +162,7 @@ Partial Class Store_StorePrint
                                     ' Further batch rows of the same item get an empty cell, so
                                     ' three batches of one item share a single number.
                                     If i <> 0 Then
-                                        If (dtIssuedetls.Rows(i - 1).Item("ISSITALIAS") = dtIssuedetls.Rows(i).Item("ISSITALIAS")) Then
+                                        If (dtIssuedetls.Rows(i - 1).Item("ISSITALIAS").ToString() = dtIssuedetls.Rows(i).Item("ISSITALIAS").ToString()) Then
                                             sbfItemDetail.AppendLine("<td style='" & objField.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'></td>")
                                         Else
                                             r = r + 1
@@ -240,7 +240,7 @@ Partial Class Store_StorePrint
                                     ' when those columns are visible, and the whole print fails.
                                     Dim str As String = dtIssuedetls.Rows(i).Item("PurRate").ToString()
                                     PurRate = str.Split("@".ToCharArray)
-                                    If Not IsDBNull(PurRate(0)) Then
+                                    If PurRate(0) <> "" Then
                                         sbfItemDetail.AppendLine("<td style='" & objField.ItemStyle & objPrintTable.ItemDefaultCellStyle & "'> " & StrConv(FormatNumber(PurRate(0), ReadInvDecimalpoints, , , TriState.False), VbStrConv.ProperCase) & "</td>")
                                     Else
                                         sbfItemDetail.AppendLine("<td style='" & objField.ItemStyle & objPrintTable.ItemDefaultCellStyle & "'></td>")
@@ -426,9 +426,8 @@ Partial Class Store_StorePrint
                     Currency = dt.Rows(0)("CURRANCY") & ""
                     CoinNotation = dt.Rows(0)("COINNOTATION") & ""
                 End If
-                ' The words use the inventory decimal setting, while the printed totals use the
-                ' amount decimal setting. The two can round differently when the settings differ.
-                NumberToWords = GenFun.NumberToWords(TotTotal, ReadInvDecimalpoints, Currency, CoinNotation)
+                ' The words use the amount decimal setting, as the printed totals do.
+                NumberToWords = GenFun.NumberToWords(TotTotal, ReadDecimalpoints, Currency, CoinNotation)
                 _FileData = _FileData.Replace("[TotalAmountInWords]", NumberToWords)
 
                 ' Header fields are taken from the first issue row only. All rows are assumed to

@@ -53,6 +53,17 @@ Public Class StoreIssueTests
         AddIssue("H5-SS1", "SSI-H5-1", "SS", Nothing, "ST2")
         AddLine("H5-SS1", 1, Nothing, "H5-IT2", "A55", "2027-03-31", "S", 3, 30, 30, 5, 6, 0)
         AddLine("H5-SS1", 2, Nothing, "H5-IT3", Nothing, Nothing, "N", 2, 2, 2, 10, 12, 0)
+
+        ' Issue H5-S2 against requisition H5-R2: Arnica Drops, which has no item code, and Dettol Soap, whose
+        ' code holds an apostrophe and whose issued quantity was not recorded.
+        TestDb.Exec("INSERT INTO item (IT_CODE, ITC_DESC, ITC_ALIAS, ITC_HSNCODE, MF_CODE, MC_CODE, RK_CODE) VALUES " &
+                    "('H5-IT4', 'Arnica Drops', NULL, '300490', 'H5-MF1', 'H5-SUR', 'H5-RK1'), ('H5-IT5', 'Dettol Soap', 'H5D''S', '340111', 'H5-MF1', 'H5-SUR', 'H5-RK1')")
+        TestDb.Exec("INSERT INTO storerequisition (SRC_SLNO, SR_NO, SRD_DATE, PSC_CODE, OU_CODE, SRC_REQUEST) VALUES ('H5-R2', 'REQ-H5-2', '2026-12-10 11:00:00', 'ST1', 'H5-OU1', 'Dr Rao')")
+        TestDb.Exec("INSERT INTO storerequisitiondetail (SRC_SLNO, SRN_LINENO, IT_CODE, SRC_UOMTYPE, SRN_UOMQTY, SRN_QTY) VALUES ('H5-R2', 1, 'H5-IT4', 'N', 5, 5), ('H5-R2', 2, 'H5-IT5', 'N', 2, 2)")
+        AddIssue("H5-S2", "ISS-H5-2", "S", "H5-R2", Nothing)
+        AddLine("H5-S2", 1, 1, "H5-IT4", Nothing, Nothing, "N", 3, 3, Nothing, 4, 5, 0)
+        AddLine("H5-S2", 2, 2, "H5-IT5", Nothing, Nothing, "N", 2, 2, Nothing, 20, 25, 0)
+        TestDb.Exec("UPDATE storeissuedetail SET SIN_QTY = NULL WHERE SIC_SLNO = 'H5-S2' AND SIN_LINENO = 2")
     End Sub
 
     Private Shared Sub AddIssue(slno As String, no As String, type As String, requisition As String, toStore As String)
@@ -141,6 +152,16 @@ Public Class StoreIssueTests
     End Sub
 
     ' ---- the rules the prints rest on ----
+
+    ''' <summary>An item without a code, a code with an apostrophe and a line without its issued quantity still print.</summary>
+    <Theory>
+    <InlineData("StoreIssue")>
+    <InlineData("StoreIssueDeliveryChellan")>
+    Public Sub IssueOfItemsWithoutCodeOrQuantityPrints(page As String)
+        Dim text As String = Pdf("Page=" & page & "&SicSlNo=H5-S2")
+        Assert.Contains("ARNICA DROPS", text)
+        Assert.Contains("DETTOL SOAP", text)
+    End Sub
 
     ''' <summary>With Balance=Y the requisition issue prints the lines still owed (Issued 'N') and their balance only.</summary>
     <Fact>
