@@ -198,12 +198,12 @@ Partial Public Class Store_StorePrint
                 bodydetails.AppendLine("<tr>")
                 ' Row numbers are 1-based and follow the order of the remark rows.
                 bodydetails.AppendLine("<td style='text-align:right'>" + CStr(i + 1) + "</td>")
-                If Not IsDBNull(dt.Rows(i)("IT_CODE")) Then bodydetails.AppendLine("<td style='text-align:left'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("IT_CODE"))) & "</td>")
-                ' Spaces are put around "&" before encoding. For example, "A&B" prints as "A &amp;
-                ' B".
-                If Not IsDBNull(dt.Rows(i)("itc_desc")) Then bodydetails.AppendLine("<td style='text-align:left'>" + Server.HtmlEncode(dt.Rows(i)("itc_desc").ToString.Replace("&", " & ")) + "</td>")
-                If Not IsDBNull(dt.Rows(i)("UOM")) Then bodydetails.AppendLine("<td style='text-align:left'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("UOM"))) & "</td>")
-                If Not IsDBNull(dt.Rows(i)("SRN_QTY")) Then bodydetails.AppendLine("<td style='text-align:right'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("SRN_QTY"))) & "</td>")
+                bodydetails.AppendLine("<td style='text-align:left'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("IT_CODE"))) & "</td>")
+                ' A null value gives an empty cell. Spaces are put around "&" before encoding. For
+                ' example, "A&B" prints as "A &amp; B".
+                bodydetails.AppendLine("<td style='text-align:left'>" + Server.HtmlEncode(dt.Rows(i)("itc_desc").ToString.Replace("&", " & ")) + "</td>")
+                bodydetails.AppendLine("<td style='text-align:left'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("UOM"))) & "</td>")
+                bodydetails.AppendLine("<td style='text-align:right'>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("SRN_QTY"))) & "</td>")
                 bodydetails.AppendLine("</tr>")
             Next
             ' The date comes from the first remark row, so a requisition with no item rows throws

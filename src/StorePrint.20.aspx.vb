@@ -49,8 +49,9 @@ Partial Class Store_StorePrint
         ' ------------------------------------------ initialization -------- 
         '-------------- main logic--------------- 
         If intWhole = 0 Then
-            ' Returns before the fraction and the currency table are read.
-            Return "Zero"
+            ' With no coins either, returns before the fraction and the currency table are read.
+            If decFrac = 0 Then Return "Zero"
+            Words.Append("Zero ")
         End If
         Dim str1to999 As Int32
         ' Splits the amount into Indian groups. Example: 123456789 gives GroupCount(3)=12 crore,
@@ -107,9 +108,9 @@ Partial Class Store_StorePrint
                         ' The array starts at Twenty, so a tens digit of 2 maps to index 0.
                         Words.Append(strGroup20to99(str10to99 - 2) & str1to9(str1to999))
                     End If
-                    ' Group 0 has no suffix, so suffix j uses strGroup3(j - 1).
-                    If j <> 0 Then Words.Append(strGroup3(j - 1))
                 End If
+                ' Group 0 has no suffix, so suffix j uses strGroup3(j - 1).
+                If j <> 0 Then Words.Append(strGroup3(j - 1))
             End If
         Next
         '~~~~~~~~~~~~~~~~~~ main logic ending-------------

@@ -132,6 +132,7 @@ Partial Class Store_StorePrint
         Catch ex As Exception
             Dim objLogFun As New GenFunction()
             objLogFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objLogFun.RunScript(Me, "ShowError('Error','Print Failed ');", True)
         End Try
     End Sub
 

@@ -126,7 +126,7 @@ Partial Class Store_StorePrint
                         End Select
                     Else
                         Select Case prop.Id
-                            Case "IGST"
+                            Case "IGST", "IGST%"
                                 If igstcount > 0 Then
                                     sbStoreTransferItems.AppendLine("        <th style='" & prop.HeaderStyle & PrintTable.HeaderDefaultCellStyle & "'>" & prop.Title & "</th>")
                                 Else
@@ -166,10 +166,11 @@ Partial Class Store_StorePrint
             ' 112.00.
             For count As Integer = 0 To dtStoreTransferItems.Rows.Count - 1
                 TaxAmt = 0
+                Qty = 0
                 Counter = Counter + 1
                 sSplFields = dtStoreTransferItems.Rows(count)("IGST").ToString
 
-                ' A null quantity is left out of TotalQty.
+                ' A null quantity counts as 0 and is left out of TotalQty.
                 If Not IsDBNull(dtStoreTransferItems.Rows(count)("PRN_QTY")) Then
                     ' FormatNumber rounds to DecimalPrecision digits with digit grouping off, so
                     ' the value converts back to a Double. Sums then use the rounded figures. At 2
@@ -239,16 +240,16 @@ Partial Class Store_StorePrint
                             Case "Expiry Date"
                                 sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & StrConv(dtStoreTransferItems.Rows(count)("expirydate").ToString, vbProperCase) & "</td>")
                             Case "Qty"
-                                ' CType on a DBNull value throws. A null in any column shown by a
-                                ' visible field (quantity, free, rate, MRP, tax) ends the whole
-                                ' print in the Catch block.
-                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_QTY"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                ' CType on a DBNull value throws. A null quantity, free quantity
+                                ' or MRP prints an empty cell; a null in any other column shown by
+                                ' a visible field (rate, tax) ends the whole print in the Catch block.
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtStoreTransferItems.Rows(count)("PRN_QTY")), "", FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_QTY"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "Free"
-                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_FREE"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtStoreTransferItems.Rows(count)("PRN_FREE")), "", FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_FREE"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "Rate"
                                 sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("ITN_PRATE"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                             Case "MRP"
-                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("ITN_MRP"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtStoreTransferItems.Rows(count)("ITN_MRP")), "", FormatNumber(CType(dtStoreTransferItems.Rows(count)("ITN_MRP"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "CGST"
                                 If igstcount = 0 Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
@@ -269,16 +270,19 @@ Partial Class Store_StorePrint
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_SGSTPER"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 Else
                                 End If
-                            ' The IGST cells test the row's own flag, not igstcount.
+                            ' The IGST cells test the row's own flag; a row without it gets an
+                            ' empty cell where the header shows IGST.
                             Case "IGST"
                                 If sSplFields = "Y" Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
-                                Else
+                                ElseIf igstcount > 0 Then
+                                    sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'></td>")
                                 End If
                             Case "IGST%"
                                 If sSplFields = "Y" Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTPER"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
-                                Else
+                                ElseIf igstcount > 0 Then
+                                    sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'></td>")
                                 End If
                             Case "Tax%"
                                 sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_TAXPER"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
@@ -355,8 +359,10 @@ Partial Class Store_StorePrint
                                     Next
                                     ' If every part is blank, no cell is written. For example,
                                     ' "CGST||CGST%" writes no cell when igstcount > 0, which
-                                    ' matches the header leaving that column out.
-                                    If merge <> "" Then
+                                    ' matches the header leaving that column out. A row without
+                                    ' the IGST flag gets an empty IGST cell where the header shows
+                                    ' it, and any other combined field always gets its cell.
+                                    If merge <> "" OrElse (prop.Id = "IGST||IGST%" AndAlso igstcount > 0) OrElse (prop.Id <> "IGST||IGST%" AndAlso prop.Id <> "CGST||CGST%" AndAlso prop.Id <> "SGST||SGST%") Then
                                         sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'><p>" & merge & "</p></td>")
                                     End If
                                 End If
@@ -398,6 +404,14 @@ Partial Class Store_StorePrint
                         ' figure that is printed in words.
                         Case "Total"
                             sbStoreTransferItems.AppendLine("<td style='" & prop.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(TotalTaxAmount, DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                        Case "CGST", "CGST%", "SGST", "SGST%"
+                            If igstcount = 0 Then
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
+                            End If
+                        Case "IGST", "IGST%"
+                            If igstcount > 0 Then
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
+                            End If
                         Case Else
                             sbStoreTransferItems.AppendLine("<td style='" & prop.FooterStyle & PrintTable.FooterDefaultCellStyle & "'></td>")
                     End Select

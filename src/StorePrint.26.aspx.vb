@@ -19,7 +19,7 @@ Partial Class Store_StorePrint
             Using ms As New MemoryStream(bytes)
                 ' Decoding is the check: empty, null or undecodable bytes raise an
                 ' ArgumentException, which is logged and reported as invalid.
-                Image.FromStream(ms)
+                Image.FromStream(ms).Dispose()
             End Using
         Catch ex As ArgumentException
             str.AddToLogFile("Method Name : " & System.Reflection.MethodInfo.GetCurrentMethod().Name() & " , Exception Name: " + ex.Message() + " Exception Source : " + ex.Source(), Nothing, "", "")

@@ -399,10 +399,11 @@ Partial Class Store_StorePrint
                             Case Else
                                 ' Combined ids such as "HSN||UOM" print every non-empty part in
                                 ' one cell, separated by <br/>. The empty piece between the two
-                                ' bars leaves str2 as "" and is skipped. If every part comes out
-                                ' empty, no cell is written at all. For example, "CGST||CGST%" on
-                                ' an IGST bill writes nothing, which matches its header, also left
-                                ' out when IGstBillCount > 0.
+                                ' bars leaves str2 as "" and is skipped. If every part of a tax
+                                ' pair comes out empty, no cell is written at all. For example,
+                                ' "CGST||CGST%" on an IGST bill writes nothing, which matches its
+                                ' header, also left out when IGstBillCount > 0. Any other combined
+                                ' field always gets its cell.
                                 If printfield1.Id.Contains("||") Then
                                     Dim printTitle As String = ""
                                     Dim str2 As String = ""
@@ -469,7 +470,7 @@ Partial Class Store_StorePrint
                                             End If
                                         End If
                                     Next
-                                    If printTitle <> "" Then
+                                    If printTitle <> "" OrElse (printfield1.Id <> "IGST||IGST%" AndAlso printfield1.Id <> "CGST||CGST%" AndAlso printfield1.Id <> "SGST||SGST%") Then
                                         sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'><p>" & printTitle & "</p></td>")
                                         j1 = j1 + 1
                                     End If
@@ -537,7 +538,7 @@ Partial Class Store_StorePrint
                             Case "TaxIncAmt"
                                 sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "'>" & FormatNumber(BillTotalVal, iRateDecimal, , , TriState.UseDefault) & "</td>")
 
-                            Case "CGST"
+                            Case "CGST", "CGST%"
                                 If IGstBillCount = 0 Then
                                     sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "' ></td>")
                                 End If
@@ -548,7 +549,7 @@ Partial Class Store_StorePrint
                             Case "Qty||Free"
                                 sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "' ></td>")
 
-                            Case "SGST"
+                            Case "SGST", "SGST%"
                                 If IGstBillCount = 0 Then
                                     sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "' ></td>")
                                 End If
@@ -556,7 +557,7 @@ Partial Class Store_StorePrint
                                 If IGstBillCount = 0 Then
                                     sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "' ></td>")
                                 End If
-                            Case "IGST"
+                            Case "IGST", "IGST%"
                                 If IGstBillCount > 0 Then
                                     sresult.AppendLine("<td style='" & printfield.FooterStyle & printTable.FooterDefaultCellStyle & "' ></td>")
                                 End If

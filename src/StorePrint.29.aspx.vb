@@ -106,6 +106,8 @@ Partial Class Store_StorePrint
                     ' A null tax amount fails this conversion, and the print ends in the Catch
                     ' block.
                     decTaxAmount = dtData.Rows(i).Item("Pdn_Taxamt")
+                    ' The row amount is rate times all three quantities (C/N, Rep and Rej).
+                    GrossTotal = Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Crn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rpn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rjn_Qty").ToString)
 
                     strPrintData.AppendLine("      <tr  style='" & tblFields.ItemRowStyle & "'>")
                     For Each field As PrintField In tblFields.Fields
@@ -137,15 +139,9 @@ Partial Class Store_StorePrint
                                 Case "MRP"
                                     strPrintData.AppendLine("<td style='" & field.ItemStyle & tblFields.ItemDefaultCellStyle & "'>" & FormatNumber(Val(dtData.Rows(i).Item("Itn_Mrp").ToString), decimalValue) & "</td>")
                                 Case "TaxAmount"
-                                    ' This column shows rate times all three quantities (C/N, Rep
-                                    ' and Rej), not Pdn_Taxamt. For example, rate 10 with
-                                    ' quantities 5, 1 and 2 prints 80.00, the same figure as the
-                                    ' Amount column.
-                                    Dim TotalAmount As Double = Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Crn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rpn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rjn_Qty").ToString)
-                                    strPrintData.AppendLine("<td style='" & field.ItemStyle & tblFields.ItemDefaultCellStyle & "'>" & FormatNumber(TotalAmount, decimalValue) & "</td>")
+                                    ' This column shows the row's Pdn_Taxamt.
+                                    strPrintData.AppendLine("<td style='" & field.ItemStyle & tblFields.ItemDefaultCellStyle & "'>" & FormatNumber(decTaxAmount, decimalValue) & "</td>")
                                 Case "Amount"
-                                    GrossTotal = Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Crn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rpn_Qty").ToString) + Val(dtData.Rows(i).Item("Pdn_Rate").ToString) * Val(dtData.Rows(i).Item("Rjn_Qty").ToString)
-
                                     strPrintData.AppendLine("<td style='" & field.ItemStyle & tblFields.ItemDefaultCellStyle & "'>" & FormatNumber(GrossTotal, decimalValue) & "</td>")
                             End Select
                         End If
@@ -156,9 +152,7 @@ Partial Class Store_StorePrint
                     ' Despite the name, this sums each row's Pdn_Taxamt. The total fills
                     ' [TaxAmount] and is part of [NetAmount].
                     decTotalQty = decTotalQty + decTaxAmount
-                    ' GrossTotal is assigned only in the Amount case. This sum therefore follows
-                    ' each row only while the Amount column is visible; otherwise it repeats the
-                    ' previous row's value or adds 0.
+                    ' GrossTotal holds this row's amount, whether or not the Amount column is visible.
                     decDiscValue = decDiscValue + GrossTotal
 
                     strPrintData.AppendLine("</tr>")

@@ -46,10 +46,9 @@ Partial Class Store_StorePrint
                 Else
                     _FileData = _FileData.Replace("[SUPPLIER]", "")
                 End If
-                If Not IsDBNull(QuotationDetlDt.Rows(0).Item("SU_CODE")) Then
-                    ' Rows(0) is read without a count check, so an empty supplier result throws
-                    ' and ends in the Catch.
-                    dtItemDeatils = ObjPharmacyBLL.GetSupplier(Session("StoreCounter"), QuotationDetlDt.Rows(0).Item("SU_CODE"), "T")
+                If Not IsDBNull(QuotationDetlDt.Rows(0).Item("SU_CODE")) Then dtItemDeatils = ObjPharmacyBLL.GetSupplier(Session("StoreCounter"), QuotationDetlDt.Rows(0).Item("SU_CODE"), "T")
+                ' A supplier code that the lookup does not find leaves the address blank.
+                If dtItemDeatils.Rows.Count > 0 Then
                     Dim strSuppAdrress As String = ""
                     If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_ADD1")) Then
                         strSuppAdrress = HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD1").ToString().Replace("&", " & ")) + "<div class='clear'></div>"

@@ -334,7 +334,7 @@ Partial Class Store_StorePrint
 
                             ' A null GST amount prints as a zero so the row keeps the same number
                             ' of cells as the header.
-                            _str.AppendLine(FormatNumber(0, InveDecimal, , , TriState.False))
+                            _str.AppendLine(FormatNumber(0, ADecimal, , , TriState.False))
 
                         End If
 
@@ -350,7 +350,7 @@ Partial Class Store_StorePrint
                         Else
 
 
-                            _str.AppendLine(FormatNumber(0, InveDecimal, , , TriState.False))
+                            _str.AppendLine(FormatNumber(0, ADecimal, , , TriState.False))
 
                         End If
 
@@ -364,7 +364,7 @@ Partial Class Store_StorePrint
                         Else
 
 
-                            _str.AppendLine(FormatNumber(0, InveDecimal, , , TriState.False))
+                            _str.AppendLine(FormatNumber(0, ADecimal, , , TriState.False))
 
                         End If
 

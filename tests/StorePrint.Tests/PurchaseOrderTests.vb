@@ -154,3 +154,24 @@ Public Class PurchaseOrderTests
         Next
     End Sub
 End Class
+
+''' <summary>Runs alone, after the others: its test changes the hospital's decimal settings that every print reads.</summary>
+<CollectionDefinition("Hospital decimals", DisableParallelization:=True)>
+Public Class HospitalDecimalsCollection
+End Class
+
+''' <summary>The Type8 order of a hospital whose quantity decimals (3) differ from its rate decimals (2).</summary>
+<Collection("Hospital decimals")>
+Public Class PurchaseOrderDecimalTests
+    <Fact>
+    Public Sub UnitPriceFollowsTheRateDecimals()
+        PurchaseOrderTests.InsertOrder("H3-PO7", "H3/PO/0007", approved:=True, igst:=False)
+        TestDb.Exec("UPDATE hospital SET HON_INVENTORYDECIMAL = 3")
+        Try
+            Dim text = New PrintClient().GetPdfText("Page=PurchaseOrderPrinting&POrderSno=H3-PO7&RateType=Y&SupAdrs=Y&pono=H3%2FPO%2F0007")
+            Assert.Contains("10 2.00 12.50 125.00", text)
+        Finally
+            TestDb.Exec("UPDATE hospital SET HON_INVENTORYDECIMAL = 2")
+        End Try
+    End Sub
+End Class

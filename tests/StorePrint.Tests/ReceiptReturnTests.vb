@@ -92,6 +92,10 @@ Public Class ReceiptReturnTests
         TestDb.Insert("purreturndetail", PrCols, "H4-PR2", 2, "H4-IT3", Nothing, Nothing, "X", Nothing, 2.5, Nothing, 20, Nothing, 5, Nothing, Nothing, Nothing, Nothing, 2.5, 50)
         TestDb.Insert("purreturnmaster", PrmCols, "H4-PR3", "43003", #2026-12-05#, "NP-17", #2026-12-02#, "C", "H4-SUP2", "ST1", "Y", 125, 15, 15, 0, "H4U1")
         TestDb.Insert("purreturndetail", PrCols, "H4-PR3", 1, "H4-IT2", "A205", #2027-03-31#, "D", "B", 10, 0, 12.5, 18, 12, 12, 0, 15, 0, 15, 125)
+        ' 43004 (CGST): the second line has no quantity, free quantity or MRP.
+        TestDb.Insert("purreturnmaster", PrmCols, "H4-PR4", "43004", #2026-12-06#, "INV-5700", #2026-11-30#, "R", "H4-SUP1", "ST1", "N", 100, 12, 6, 6, "H4U1")
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR4", 1, "H4-IT1", "B101", #2027-06-30#, "D", "B", 2, 0, 50, 75, 12, 6, 6, 6, 6, 12, 100)
+        TestDb.Insert("purreturndetail", PrCols, "H4-PR4", 2, "H4-IT3", "B303", #2028-01-31#, "E", "P", Nothing, Nothing, 20, Nothing, 0, 0, 0, 0, 0, 0, 0)
 
         ' Return statement 44001: the second line has no batch and no MRP.
         TestDb.Insert("returnstmtmaster", "CRC_SLNO, CR_NO, CRD_DATE, CRC_BILLNO, SU_CODE, PSC_CODE, CRN_OTHAMT", "H4-CR1", "44001", #2026-12-06 14:30:00#, "INV-7788", "H4-SUP1", "ST1", 5)
@@ -141,6 +145,13 @@ Public Class ReceiptReturnTests
                     "Strip", "100.00", "60.00", "11.40", "160.00", "182.80",
                     "One Hundred and Eighty Two Rupees and Eighty Paise Only", "storeclerk")
         Assert.DoesNotContain("[", pdf)
+    End Sub
+
+    ''' <summary>A line without a quantity prints and adds nothing, after a line with one.</summary>
+    <Fact>
+    Public Sub StorePurchaseReturn_OnGstStore_LineWithoutQuantityAddsNothing()
+        Dim pdf = New PrintClient("ST1").GetPdfText("Page=StorePurchaseReturn&Purslno=H4-PR4")
+        ContainsAll(pdf, "43004", "Ors Sachet", "112.00", "One Hundred and Twelve Rupees")
     End Sub
 
     <Fact>
