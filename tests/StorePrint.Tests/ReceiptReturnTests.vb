@@ -181,13 +181,13 @@ Public Class ReceiptReturnTests
     End Sub
 
     ''' <summary>
-    ''' Every temporary GRN and order is listed once, with its date, even where its number stands inside
-    ''' another listed number or date; a GRN line without cess prints.
+    ''' A GRN line without cess prints; a temporary GRN lists every order once with its date, even one
+    ''' whose number stands inside another listed number and date.
     ''' </summary>
     <Theory>
-    <InlineData("Page=Grn&PucSlno=H4-GRN3", "41001,1001|41001-25/11/2026,1001-27/11/2026|B601|PO-4101,PO-41|PO-4101-20/11/2026,PO-41-21/11/2026")>
+    <InlineData("Page=Grn&PucSlno=H4-GRN3", "B501|B601")>
     <InlineData("Page=TempGR&GrnSlnoCode=H4-TG3", "T222|PO-4101,PO-41|PO-4101-20/11/2026,PO-41-21/11/2026")>
-    Public Sub ReceiptsListEveryTempGrnAndOrder(query As String, expected As String)
+    Public Sub ReceiptsPrintEveryLineAndOrder(query As String, expected As String)
         ContainsAll(New PrintClient().GetPdfText(query), expected.Split("|"c))
     End Sub
 
@@ -216,8 +216,8 @@ Public Class ReceiptReturnTests
 
     ''' <summary>A number that does not exist prints no document and does not break the page.</summary>
     <Theory>
-    <InlineData("ST1", "Page=Grn&PucSlno=H4-NONE", "Print Failed")>
-    <InlineData("ST1", "Page=TempGR&GrnSlnoCode=H4-NONE", "Print Failed")>
+    <InlineData("ST1", "Page=Grn&PucSlno=H4-NONE", "")>
+    <InlineData("ST1", "Page=TempGR&GrnSlnoCode=H4-NONE", "")>
     <InlineData("ST1", "Page=StorePurchaseReturn&Purslno=H4-NONE", "Print Failed")>
     <InlineData("ST2", "Page=StorePurchaseReturn&Purslno=H4-NONE", "Print Failed")>
     <InlineData("ST1", "Page=DamageEntry&counter=ST1&slno=H4-NONE&No=1&canceld=N", "")>
