@@ -443,14 +443,14 @@ Partial Class Store_StorePrint
                 Next
 
                 sb.AppendLine("      </tr>")
-                If IsDBNull(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
+                If IsDBNull(grndDTO.ListDetailDTO(i).PONO) = False Then
                     ' A repeated PO number on later lines is listed once.
                     If _ponoo.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
                         _ponoo += If(_ponoo <> "", ",", "") & grndDTO.ListDetailDTO(i).PONO.ToString
                     End If
                 End If
 
-                If IsDBNull(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
+                If IsDBNull(grndDTO.ListDetailDTO(i).PONO) = False Then
                     If _ponodatee.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString) = False Then
 
 
