@@ -551,11 +551,11 @@ Partial Class Store_StorePrint
             Response.ContentType = "application/pdf"
             Response.AddHeader("content-disposition", "inline;filename=" & strFileName)
             ' The PDF bytes go straight into the response. The error string is read only after
-            ' generation, and when it is set, the full HTML is logged.
+            ' generation, and when it is set, it is logged with the full HTML.
             Response.Write(PDFGenerator.GeneratePdfDocument(True))
             strData = PDFGenerator.ErrorString
             If PDFGenerator.ErrorString <> "" Then
-                objGenFN.AddToLogFile("GSTStorePurchaseReturn ; " & "Method Name : " & MethodBase.GetCurrentMethod().Name & ", " & "Html Content: " & HtmlContent, Nothing, "", "")
+                objGenFN.AddToLogFile("GSTStorePurchaseReturn ; " & "Method Name : " & MethodBase.GetCurrentMethod().Name & ", Exception Name: " & PDFGenerator.ErrorString & ", " & "Html Content: " & HtmlContent, Nothing, "", "")
             End If
             'Set the debug mode false or remove it
             PDFGenerator.DebugMode = False
