@@ -92,12 +92,10 @@ Partial Class Store_StorePrint
             HospitalInformationIncReport(strReadHTML, "")
 
             Dim dtInvSettings As DataTable
-            Dim iQtyDecimal As Integer
             Dim iRateDecimal As Integer
             dtInvSettings = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
-            ' Only the first settings row is read. The quantity and rate decimal counts drive
-            ' every FormatNumber call below.
-            iQtyDecimal = dtInvSettings.Rows(0).Item("HON_INVENTORYDECIMAL") 'Desimal for Quantity
+            ' Only the first settings row is read. The rate decimal count drives every
+            ' FormatNumber call below.
             iRateDecimal = dtInvSettings.Rows(0).Item("HON_DECIMAL") 'Desimal for Rate
 
             ' Almost everything below reads Rows(0) without checking the row count. If the order
