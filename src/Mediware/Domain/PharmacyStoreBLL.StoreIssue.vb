@@ -13,7 +13,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             " LEFT JOIN manufacturer mf ON mf.MF_CODE = iit.MF_CODE" &
             " LEFT JOIN rack rk ON rk.RK_CODE = iit.RK_CODE"
 
-        ' Row set of a direct or store-to-store issue line (StorePrint.17). {0} is the parameter that
+        ' Row set of a direct or store-to-store issue line (GetStoreIssueDetails). {0} is the parameter that
         ' holds the price flag: "M" prices the amount at MRP, anything else at the purchase rate.
         ' A line whose category has no batch flag counts as not kept by batch, as on the request prints.
         Private Const DirectLineColumns As String =
@@ -37,7 +37,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             " CONCAT_WS('@', COALESCE(d.ITN_PRATE, 0), 0, COALESCE(d.SIN_DISPER, 0), 0, COALESCE(tx.TXN_PURPER, 0)," &
             " COALESCE(tx.TXN_PURPER, 0) / 2, COALESCE(tx.TXN_PURPER, 0) / 2, 0) AS PurRate"
 
-        ' Rows of an issue against a requisition (StorePrint.18, .19): one 'Y' row per issued batch and
+        ' Rows of an issue against a requisition (GetStoreIssueDetailsFromRequest, GetDeliveryChellan): one 'Y' row per issued batch and
         ' one 'N' row per requisition line that still has a balance, all keyed by the requested item
         ' (ITEMNAME, ITC_ALIAS) and the issued item (ISSITEM, ISSITALIAS). {0} adds columns to the
         ' 'Y' rows, {1} the same columns to the 'N' rows. Parameter @p0 = issue serial.
