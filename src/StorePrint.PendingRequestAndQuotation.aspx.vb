@@ -11,16 +11,11 @@ Partial Public Class Store_StorePrint
 
     Private Function HospitalInformationIncReport(ByRef _FileData As String, processType As String) As Boolean
 
-        Dim _boHospital As OpConsultDto = New OpConsultDto
-        Dim objopcBLL As New OpConsultBLL()
         Dim hospdt As New DataTable()
         Dim objHospitalBLL As New HospitalBLL()
         hospdt = objHospitalBLL.RetrieveAsDt()
 
-        Dim objPat As New PatientBLL
-        Dim patdt As New DataTable()
         Dim strAdress As String = ""
-        Dim address As String = ""
         _FileData = _FileData.Replace("[HospitalName]", hospdt.Rows(0)("HospitalName"))
         If Not IsDBNull(hospdt.Rows(0)("HospitalAddress1")) Then strAdress = hospdt.Rows(0)("HospitalAddress1")
         If Not IsDBNull(hospdt.Rows(0)("HospitalAddress2")) Then
@@ -128,8 +123,7 @@ Partial Public Class Store_StorePrint
 
             objReader.Close()
 
-            Dim IncReport As Boolean
-            IncReport = HospitalInformationIncReport(FileData, "P")
+            HospitalInformationIncReport(FileData, "P")
             ' If the session has no counter name, the [Store] placeholder is removed rather than
             ' filled.
             FileData = FileData.Replace("[Store]", Session("CounterName"))
@@ -227,14 +221,9 @@ Partial Public Class Store_StorePrint
     End Sub
 
     Public Sub QuotationPrinting(QTID As String)
-        Dim dt As New DataTable, dtItm As New DataTable
-        Dim dtSrc As New DataTable
-        Dim bodydetails As New System.Text.StringBuilder
-        Dim gen As New GenFunction, addres As String = ""
-        Dim objStoreBLL As New PharmacyStoreBLL, dtTemp As New DataTable
+        Dim gen As New GenFunction
         Try
             Dim FileData As String = ""
-            Dim filter As String = ""
 
             Dim folderPath As String = Server.MapPath("~") + "/PharmacyStore/html/"
             Dim fi As New IO.FileInfo(folderPath + "QuotationPrint.html")
@@ -244,8 +233,7 @@ Partial Public Class Store_StorePrint
 
             ' LoadQutation receives the template before the hospital placeholders are replaced.
             LoadQutation(FileData, QTID)
-            Dim IncReport As Boolean
-            IncReport = HospitalInformationIncReport(FileData, "P")
+            HospitalInformationIncReport(FileData, "P")
             FileData = FileData.Replace("[Store]", Session("CounterName"))
 
             PrintAreaDiv.InnerHtml = FileData

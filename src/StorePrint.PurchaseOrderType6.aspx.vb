@@ -44,12 +44,11 @@ Partial Class Store_StorePrint
         Dim netValue As Decimal = 0
         Dim FormatedWordDec As String = ""
         Dim strFileData As String
-        Dim mailstatus As Boolean
         Dim fieldName As String
         Try
             Dim strGSTtax As String
             fieldName = ""
-            Dim crctr As Integer
+            Dim decimalPlaces As Integer
             Dim IsGstNumICondition As Boolean
 
             Dim strGstNum As String
@@ -119,7 +118,7 @@ Partial Class Store_StorePrint
 
             'Hospital Information Region
             'Start
-            crctr = 2
+            decimalPlaces = 2
             Dim dts As New DataTable
             IsGstNumICondition = False
             strGSTtax = ""
@@ -140,7 +139,7 @@ Partial Class Store_StorePrint
                     ' HON_DECIMAL overrides the default of 2 decimals only when it is above zero.
                     ' For example, with 3, FormatNumber(1234.5, 3, True, False, False) gives
                     ' "1234.500" with no grouping and no parentheses.
-                    crctr = Val(dtHosInfo.Rows(0).Item("HON_DECIMAL"))
+                    decimalPlaces = Val(dtHosInfo.Rows(0).Item("HON_DECIMAL"))
                 End If
             End If
 
@@ -170,12 +169,12 @@ Partial Class Store_StorePrint
                              "<tr>"
                     If iTaxAmount > 0 Then
                         strGSTtax &= "<td>IGST&nbsp;:&nbsp;</td>" & _
-                             "<td>" & FormatNumber(iTaxAmount, crctr, TriState.True, TriState.False, TriState.False) & "</td>"
+                             "<td>" & FormatNumber(iTaxAmount, decimalPlaces, TriState.True, TriState.False, TriState.False) & "</td>"
                     Else
                         strGSTtax &= "<td>CGST&nbsp;:&nbsp;</td>" & _
-                             "<td>" & FormatNumber(iCgstAmount, crctr, TriState.True, TriState.False, TriState.False) & "</td>"
+                             "<td>" & FormatNumber(iCgstAmount, decimalPlaces, TriState.True, TriState.False, TriState.False) & "</td>"
                         strGSTtax &= "<td>SGST&nbsp;:&nbsp;</td>" & _
-                             "<td>" & FormatNumber(iSgstAmount, crctr, TriState.True, TriState.False, TriState.False) & "</td>"
+                             "<td>" & FormatNumber(iSgstAmount, decimalPlaces, TriState.True, TriState.False, TriState.False) & "</td>"
                     End If
                     strGSTtax &= "</tr>" & _
                              "</table></div>"
@@ -271,7 +270,7 @@ Partial Class Store_StorePrint
                 fieldName = fieldName.Replace("[GrandTotalWords]", "(Rupees " & NumberToWords(totalvalue) & ")")
             End If
 
-            mailstatus = HospitalInformationIncReport(fieldName, "P")
+            HospitalInformationIncReport(fieldName, "P")
 
             strFileData = fieldName
 
@@ -287,16 +286,9 @@ Partial Class Store_StorePrint
     ''' </summary>
     Private Function HospitalInformationForpotype4(ByRef _FileData As String, ByVal processType As String) As Boolean
         Dim HospitalDt As DataTable
-        Dim opConsultDto As New Cylaza.Mediware.CAS.Core.OpConsultDto
-        Dim opConsultBll As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
-        HospitalDt = New DataTable
         Dim objHosBll As New Cylaza.Mediware.CAS.Domain.HospitalBLL
         HospitalDt = objHosBll.RetrieveAsDt
-        Dim objPatient_bll As New Cylaza.Mediware.CAS.Domain.PatientBLL
-        Dim patientDt As New DataTable
-        Dim mailstatus As Boolean
         Dim strHospitalName As String = ""
-        Dim strHospitalLen As String = ""
         ' This expects at least one hospital row. A null name becomes an empty string through
         ' HtmlText instead of throwing.
         _FileData = _FileData.Replace("[HospitalName]", HtmlText(CType(HospitalDt.Rows(0)("HospitalName"), String)))
@@ -346,8 +338,7 @@ Partial Class Store_StorePrint
         End If
 
         _FileData = _FileData.Replace("[HospitalAddress]", strHospitalName)
-        mailstatus = True
-        Return mailstatus
+        Return True
     End Function
 
     ''' <summary>
