@@ -21,7 +21,7 @@ Partial Class Store_StorePrint
     ''' </summary>
     Function PurchaseOrderPrinting(ByVal POrderSno As String, Optional ByVal RateType As String = "", Optional ByVal SupAddress As String = "") As String
         Dim dtCompany As System.Data.DataTable = New System.Data.DataTable
-        Dim dtBody As System.Data.DataTable, dtAddress As System.Data.DataTable, dtGrandTotal As System.Data.DataTable
+        Dim dtBody As System.Data.DataTable, dtAddress As System.Data.DataTable, dtDetail As System.Data.DataTable
 
         Dim objGen As GenFunction
         Dim objSt As Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
@@ -32,7 +32,6 @@ Partial Class Store_StorePrint
         objGen = New GenFunction
         objSt = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
         dtBody = New System.Data.DataTable
-        dtGrandTotal = New System.Data.DataTable
         dtAddress = New System.Data.DataTable
         GrandTotal = 0.0
         Dim POC_CESS As Decimal = 0.0
@@ -177,34 +176,34 @@ Partial Class Store_StorePrint
 
             ' Each detail row becomes one table row. The nullable numeric columns print as blank,
             ' and the others print with 2 decimals and no grouping, so 1500 prints as 1500.00.
-            dtGrandTotal = objSt.GetPurchaseOrderDetailData(POrderSno, "E"c, False)
-            For count = 0 To dtGrandTotal.Rows.Count - 1
+            dtDetail = objSt.GetPurchaseOrderDetailData(POrderSno, "E"c, False)
+            For count = 0 To dtDetail.Rows.Count - 1
 
                 strPurchaseOrder.AppendLine("<tr>")
-                strPurchaseOrder.AppendLine("<td style='text-align:right'>" & dtGrandTotal.Rows(count)("Sl") & "</td><td style='width:15%;text-align:left;word-break:break-all;'>" & dtGrandTotal.Rows(count)("ITC_DESC").ToString().Replace("&", " & "))
+                strPurchaseOrder.AppendLine("<td style='text-align:right'>" & dtDetail.Rows(count)("Sl") & "</td><td style='width:15%;text-align:left;word-break:break-all;'>" & dtDetail.Rows(count)("ITC_DESC").ToString().Replace("&", " & "))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & HtmlText(dtGrandTotal.Rows(count)("MCC_ALIAS")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("ITN_QOH")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("ITN_QOH")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & HtmlText(dtDetail.Rows(count)("MCC_ALIAS")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("ITN_QOH")), "", FormatNumber(CDbl(dtDetail.Rows(count)("ITN_QOH")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtGrandTotal.Rows(count)("qtyType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_qty")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_qty")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtDetail.Rows(count)("qtyType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_qty")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_qty")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtGrandTotal.Rows(count)("FreeType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_free")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_free")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'> " & HtmlText(dtDetail.Rows(count)("FreeType")) & "</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_free")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_free")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
 
-                strPurchaseOrder.AppendLine("<td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_rate")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_rate")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                strPurchaseOrder.AppendLine("<td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_rate")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_rate")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
 
-                strPurchaseOrder.AppendLine("<td style='text-align:left'>" & HtmlText(dtGrandTotal.Rows(count)("TXC_DESC")))
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("taxAmount")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("taxAmount")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_disper")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_disper")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_disamt")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_disamt")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("<td style='text-align:left'>" & HtmlText(dtDetail.Rows(count)("TXC_DESC")))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("taxAmount")), "", FormatNumber(CDbl(dtDetail.Rows(count)("taxAmount")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_disper")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_disper")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_disamt")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_disamt")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_value")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_value")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_value")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_value")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_originalmrp")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_originalmrp")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_originalmrp")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_originalmrp")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtGrandTotal.Rows(count)("pdn_exvalue")), "", FormatNumber(CDbl(dtGrandTotal.Rows(count)("pdn_exvalue")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
+                strPurchaseOrder.AppendLine("</td><td style='text-align:right'>" & If(IsDBNull(dtDetail.Rows(count)("pdn_exvalue")), "", FormatNumber(CDbl(dtDetail.Rows(count)("pdn_exvalue")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)))
 
-                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & dtGrandTotal.Rows(count)("t_dlydate") & "</td><td style='text-align:left'  >" & HtmlText(dtGrandTotal.Rows(count)("UNC_ALIAS")) & "</td>")
+                strPurchaseOrder.AppendLine("</td><td style='text-align:left'>" & dtDetail.Rows(count)("t_dlydate") & "</td><td style='text-align:left'  >" & HtmlText(dtDetail.Rows(count)("UNC_ALIAS")) & "</td>")
                 strPurchaseOrder.AppendLine("</tr>")
-                GrandTotal = CDec(GrandTotal + If(IsDBNull(dtGrandTotal.Rows(count)("pdn_value")), 0, dtGrandTotal.Rows(count)("pdn_value")))
+                GrandTotal = CDec(GrandTotal + If(IsDBNull(dtDetail.Rows(count)("pdn_value")), 0, dtDetail.Rows(count)("pdn_value")))
             Next
             ' FormatNumber rounds to two places and returns grouped text, which is converted back
             ' to Decimal. For example, 1234.567 becomes "1,234.57" and then 1234.57.
@@ -224,10 +223,9 @@ Partial Class Store_StorePrint
             End If
 
             strBody = strBody.Replace("[TBLDATA]", strPurchaseOrder.ToString())
-            Dim Christ As Boolean = False
 
 
-            Christ = HospitalInformationIncReport(strBody, "P")
+            HospitalInformationIncReport(strBody, "P")
             ' If CounterName is not in the session, the value is Nothing. String.Replace with
             ' Nothing removes the [Store] marker rather than failing.
             strBody = strBody.Replace("[Store]", CType(Session("CounterName"), String))

@@ -29,10 +29,10 @@ Partial Class Store_StorePrint
             Dim nPurOrd As Decimal = Decimal.Zero
             Dim nCessAmt As Decimal = Decimal.Zero
             Dim sqty As Double = 0
-            Dim dblorde As Double = 0.0
+            Dim dbldiscamt As Double = 0.0
             Dim nTotVatamt As Decimal = Decimal.Zero
             Dim nPOC_PRIORTYPE As String = ""
-            Dim snewtaxamt As Double = 0.0
+            Dim sgrossamt As Double = 0.0
             Dim svatamt As Double = 0.0
             Dim spdnrate As Double = 0.0
             Dim lyn As String = "Y"
@@ -83,11 +83,10 @@ Partial Class Store_StorePrint
                 achtml = achtml.Replace("[DATE]", " ")
             End If
 
-            Dim nrenttax As Double = 0.0
-            Dim nrenttaxamt As Double = 0.0
-            Dim ntaxamt As Double = 0.0
+            Dim nTotGrossAmt As Double = 0.0
+            Dim nTotDiscAmt As Double = 0.0
 
-            Dim tempOtherCharges As New DataTable
+            Dim dtSupplier As New DataTable
 
             Dim dtHosGstDetails As New DataTable
             Dim isHosGstEnabled As Boolean = False
@@ -154,14 +153,14 @@ Partial Class Store_StorePrint
             If SupAddress = "Y" Then
                 If Not IsDBNull(gridData.Rows(0)("SUC_NAME")) Then
 
-                    tempOtherCharges = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
+                    dtSupplier = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
 
                     achtml = achtml.Replace("[CLIENTNAME]", HtmlText(gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
 
-                    achtml = achtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD1")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
-                    achtml = achtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD2")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
-                    achtml = achtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD3")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
-                    achtml = achtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(tempOtherCharges.Rows(0)("SUC_ADD4")), " ", HtmlText(tempOtherCharges.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")), " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")), " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")), " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
+                    achtml = achtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")), " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
 
                 Else
 
@@ -174,7 +173,7 @@ Partial Class Store_StorePrint
                 End If
             Else
                 If Not IsDBNull(gridData.Rows(0)("SUC_NAME")) Then
-                    tempOtherCharges = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
+                    dtSupplier = objBLL.GetSupplier(Session("StoreCounter"), gridData.Rows(0)("SUC_NAME"), "")
                     achtml = achtml.Replace("[CLIENTNAME]", HtmlText(gridData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
                 Else
                     ' The supplier block is hidden only when no supplier name is stored and
@@ -275,11 +274,11 @@ Partial Class Store_StorePrint
                     ' The gross line value is rate times quantity plus the line tax. For example,
                     ' 12.50 × 4 + 6.00 = 56. It is appended without number formatting, unlike the
                     ' other cells.
-                    snewtaxamt = (spdnrate * sqty) + svatamt
-                    StrString.AppendLine("<td style='text-align:right'>" & snewtaxamt & "</td>")
+                    sgrossamt = (spdnrate * sqty) + svatamt
+                    StrString.AppendLine("<td style='text-align:right'>" & sgrossamt & "</td>")
                     ' This gross total only grows when RateType is "Y". Otherwise it stays 0, and
                     ' the discount percentage below stays 0.
-                    nrenttaxamt += snewtaxamt
+                    nTotGrossAmt += sgrossamt
                 Else
                     achtml = achtml.Replace("[display]", "display:none;")
                 End If
@@ -295,12 +294,11 @@ Partial Class Store_StorePrint
                 ' The line discount is rounded to 2 places before it is added, so the printed
                 ' total discount matches the sum of the printed line values.
                 If IsDBNull(tempData.Rows(rowCount)("pdn_disamt")) = True Then
-                    dblorde = 0
+                    dbldiscamt = 0
                 Else
-                    dblorde = FormatNumber(CDbl(tempData.Rows(rowCount)("pdn_disamt")), 2, , , TriState.False)
+                    dbldiscamt = FormatNumber(CDbl(tempData.Rows(rowCount)("pdn_disamt")), 2, , , TriState.False)
                 End If
-                nrenttax += svatamt
-                ntaxamt += dblorde
+                nTotDiscAmt += dbldiscamt
                 ' pdn_value must be present on every line. Unlike the cells above, this sum does
                 ' not allow null.
                 nPurOrd += tempData.Rows(rowCount)("pdn_value")
@@ -309,11 +307,11 @@ Partial Class Store_StorePrint
 
 
             Dim ndDiscountPer As Double = 0.0
-            If nrenttaxamt <> 0 Then
+            If nTotGrossAmt <> 0 Then
                 ' The discount percentage is the total line discount over the total gross value.
                 ' For example, 5 / 200 × 100 = 2.5. It is rounded to 2 places through
                 ' FormatNumber, so a non-zero value prints without trailing zeros, as "2.5%".
-                ndDiscountPer = ntaxamt / nrenttaxamt * 100
+                ndDiscountPer = nTotDiscAmt / nTotGrossAmt * 100
             End If
             ndDiscountPer = FormatNumber(ndDiscountPer, 2, , , TriState.False)
 
@@ -367,10 +365,10 @@ Partial Class Store_StorePrint
                 achtml = achtml.Replace("[discountper]", ndDiscountPer & "%")
             End If
 
-            If ntaxamt = 0 Then
+            If nTotDiscAmt = 0 Then
                 achtml = achtml.Replace("[discountamt]", "0.00")
             Else
-                achtml = achtml.Replace("[discountamt]", FormatNumber(ntaxamt, 2, , , TriState.False))
+                achtml = achtml.Replace("[discountamt]", FormatNumber(nTotDiscAmt, 2, , , TriState.False))
 
             End If
             achtml = achtml.Replace("[otheramt]", If(IsDBNull(gridData.Rows(0)("PON_OTHRAMT")), "", FormatNumber(CDbl(gridData.Rows(0)("PON_OTHRAMT")), 2, , , TriState.False)))

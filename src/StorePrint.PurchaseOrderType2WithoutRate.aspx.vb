@@ -18,7 +18,7 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Function PurchaseOrderPrintwithoutRate(ByVal POrderSno As String, Optional ByVal RateType As String = "", Optional ByVal SupAddress As String = "") As String
         Dim dtPOMaster As New DataTable, Str As New System.Text.StringBuilder, sGRC_Header As String = ""
-        Dim p_objecthelpper1 As New GenFunction
+        Dim objGen As New GenFunction
         Dim pharmacyStorebll As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
 
         Dim dataPO As New DataTable, dtPO_Detail_E As New DataTable, dt_Supdetails As New DataTable : Dim dblExTaxAmount As Decimal = 0, dTotalAmount As Decimal = 0
@@ -139,13 +139,13 @@ Partial Class Store_StorePrint
             ' data is touched only by the [Store] replace below.
             TmpStr = TmpStr.Replace("[TBLDATA]", Str.ToString())
 
-            Dim Boolvaribale = HospitalInformationIncReport(TmpStr, "P")
+            HospitalInformationIncReport(TmpStr, "P")
             TmpStr = TmpStr.Replace("[Store]", Server.HtmlEncode(CStr(Session("CounterName"))))
             sGRC_Header = TmpStr
 
             PurchaseOrderPrintwithoutRate = sGRC_Header
         Catch ex As Exception
-            p_objecthelpper1.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Function

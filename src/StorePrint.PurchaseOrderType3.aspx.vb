@@ -20,7 +20,6 @@ Partial Class Store_StorePrint
         Dim dtMaster, dtDetailed As New DataTable()
         Dim dtSuplier As New DataTable()
         Dim dtOrderData As New DataTable()
-        Dim dtSupplier As New DataTable()
         Dim str As StringBuilder = New StringBuilder()
         Dim attachment_name As String = ""
         Dim GF As New GenFunction
@@ -67,12 +66,12 @@ Partial Class Store_StorePrint
 
             'GST
             Dim decLimit As Integer = 2
-            Dim decValue As DataTable = New DataTable
+            Dim dtGstParams As DataTable
             Dim boolGST As Boolean = False
             GSTTax = ""
-            decValue = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetGRNbasedParameters(Trim(HttpContext.Current.Session("StoreCounter")))
-            If Not IsDBNull(decValue.Rows(0)("MHC_GST")) Then
-                If Trim(decValue.Rows(0)("MHC_GST")) = "Y" Then boolGST = True
+            dtGstParams = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetGRNbasedParameters(Trim(HttpContext.Current.Session("StoreCounter")))
+            If Not IsDBNull(dtGstParams.Rows(0)("MHC_GST")) Then
+                If Trim(dtGstParams.Rows(0)("MHC_GST")) = "Y" Then boolGST = True
             End If
 
             'Settings Decimal limit
@@ -190,20 +189,20 @@ Partial Class Store_StorePrint
             strBody = strBody.Replace("[paymenterms]", If(IsDBNull(dtMaster.Rows(0)("POC_PAYMENT")), " ", HtmlText(dtMaster.Rows(0)("POC_PAYMENT"))))
             strBody = strBody.Replace("[remarks]", If(IsDBNull(dtMaster.Rows(0)("POC_REMARK")), " ", HtmlText(dtMaster.Rows(0)("POC_REMARK"))))
             strBody = strBody.Replace("[origin]", "")
-            Dim sirGodSir As Boolean = False
+            Dim isCentralStore As Boolean = False
             Dim HOSystemSettings As HospitalSettingsDto = New SettingsBLL().GetHospitalSettings()
             If Not IsNothing(HOSystemSettings) Then
-                sirGodSir = HOSystemSettings.CentralStore
+                isCentralStore = HOSystemSettings.CentralStore
             End If
             Dim objMultiHospitalBLL As MultiHospitalBLL
             Dim ctrCriteria As Criteria
             objMultiHospitalBLL = New MultiHospitalBLL
             ctrCriteria = New Criteria
 
-            ' With sirGodSir set, the delivery location is the hospital name looked up by
+            ' With isCentralStore set, the delivery location is the hospital name looked up by
             ' POC_MHCODE; otherwise the poc_dispatch text is printed as is. In both cases a null
             ' poc_dispatch leaves the location blank.
-            If sirGodSir Then
+            If isCentralStore Then
 
                 If Not IsDBNull(dtMaster.Rows(0)("poc_dispatch")) Then
 
@@ -226,7 +225,7 @@ Partial Class Store_StorePrint
             ' appearing inside item text would be replaced too.
             strBody = strBody.Replace("[TBLDATA]", str.ToString())
 
-            Dim boolReg As Boolean = HospitalInformationIncReport(strBody, "P")
+            HospitalInformationIncReport(strBody, "P")
 
             strBody = strBody.Replace("[Store]", Session("CounterName"))
 

@@ -36,12 +36,11 @@ Partial Class Store_StorePrint
         Dim hsBLL As HospitalBLL
         Dim storeparameters As StoreParameterDto
         Dim storeBLL As PharmacyStoreBLL
-        Dim RptPathM As Boolean
         Dim fil As IO.FileInfo
         Dim FilePath As String
         Dim sr As IO.StreamReader
-        Dim fileReaderM2, fileReader2 As String
-        Dim dttot As DataTable
+        Dim sStoreAddress As String
+        Dim dtGstParams As DataTable
         Dim strGSTdis As String
         Dim Decimalpoints As Integer
         Dim fiIGst As Double
@@ -57,7 +56,6 @@ Partial Class Store_StorePrint
         Dim aryVatwrdtokens() As String
         Try
             poType4 = ""
-            fileReader2 = ""
             '-----------------hospitalheading------------
             FilePath = Server.MapPath("~") + "/PharmacyStore/html/"
             ''The FileInfo class exposes information about and provides access to the file itself.
@@ -169,14 +167,13 @@ Partial Class Store_StorePrint
                 End If
 
                 Decimalpoints = 2
-                dttot = New DataTable()
                 bGSTAplicable = False
                 strGSTdis = ""
                 ' GST figures are shown only when the store's MHC_GST parameter is exactly "Y"
                 ' after trimming.
-                dttot = New PharmacyStoreBLL().GetGRNbasedParameters(Trim(System.Web.HttpContext.Current.Session.Item("StoreCounter")))
-                If Not IsDBNull(dttot.Rows(0)("MHC_GST")) Then
-                    If Trim(dttot.Rows(0)("MHC_GST")) = "Y" Then
+                dtGstParams = New PharmacyStoreBLL().GetGRNbasedParameters(Trim(System.Web.HttpContext.Current.Session.Item("StoreCounter")))
+                If Not IsDBNull(dtGstParams.Rows(0)("MHC_GST")) Then
+                    If Trim(dtGstParams.Rows(0)("MHC_GST")) = "Y" Then
                         bGSTAplicable = True
                     End If
                 End If
@@ -318,13 +315,13 @@ Partial Class Store_StorePrint
             ' matches a later token would also be replaced.
             poType4 = poType4.Replace("[TBLDATA]", sbpo.ToString)
 
-            RptPathM = HospitalInformationForpotype4(poType4, "P")
+            HospitalInformationForpotype4(poType4, "P")
 
             poType4 = poType4.Replace("[Store]", Session("CounterName"))
 
             storeBLL = New PharmacyStoreBLL()
             storeparameters = storeBLL.LoadCommonParameters(Session("StoreCounter"), Session("HoCode"))
-            fileReaderM2 = ""
+            sStoreAddress = ""
             With storeparameters
                 ' The first address line is always placed. Later lines appear only when they are
                 ' non-empty, each on its own line.
@@ -333,24 +330,24 @@ Partial Class Store_StorePrint
 
                 ''display in sections. if section values are null or empty, it will not show 
                 If .PSN_ADDRESS2 <> "" Then
-                    fileReaderM2 = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS2) & "<div class='clear'></div>"
+                    sStoreAddress = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS2) & "<div class='clear'></div>"
                 End If
                 If .PSN_ADDRESS3 <> "" Then
-                    If fileReaderM2.Trim.Length > 0 Then
-                        fileReaderM2 = fileReaderM2 & "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS3) & "<div class='clear'></div>"
+                    If sStoreAddress.Trim.Length > 0 Then
+                        sStoreAddress = sStoreAddress & "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS3) & "<div class='clear'></div>"
                     Else
-                        fileReaderM2 = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS3) & "<div class='clear'></div>"
+                        sStoreAddress = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS3) & "<div class='clear'></div>"
                     End If
                 End If
                 If .PSN_ADDRESS4 <> "" Then
-                    If fileReaderM2.Trim.Length > 0 Then
-                        fileReaderM2 = fileReaderM2 & "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS4) & "<div class='clear'></div>"
+                    If sStoreAddress.Trim.Length > 0 Then
+                        sStoreAddress = sStoreAddress & "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS4) & "<div class='clear'></div>"
                     Else
-                        fileReaderM2 = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS4) & "<div class='clear'></div>"
+                        sStoreAddress = "&nbsp;&nbsp;&nbsp;" & HtmlText(.PSN_ADDRESS4) & "<div class='clear'></div>"
                     End If
                 End If
             End With
-            poType4 = poType4.Replace("[storeaddress]", fileReaderM2)
+            poType4 = poType4.Replace("[storeaddress]", sStoreAddress)
             PurchaseOrderPrint4 = poType4
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")

@@ -46,7 +46,7 @@ Partial Class Store_StorePrint
             Dim strRead5 As StreamReader = physicalPath5.OpenText()
             ' The template is HTML-decoded before any replacement, so entities in the file are
             ' already literal characters by the time placeholders are filled.
-            Dim srr5 As String = Server.HtmlDecode(strRead5.ReadToEnd())
+            Dim strTemplateHtml As String = Server.HtmlDecode(strRead5.ReadToEnd())
             strRead5.Close()
             'need to replace all the options and formate the Html
 
@@ -55,12 +55,12 @@ Partial Class Store_StorePrint
             dtMaster = objStoreBLL.GetPurchaseOrderMasterData(POrderSno.Trim())
 
             ' Only the first master row is used. If the order number matches no row, this throws.
-            srr5 = srr5.Replace("[POID]", dtMaster.Rows(0)("po_no"))
+            strTemplateHtml = strTemplateHtml.Replace("[POID]", dtMaster.Rows(0)("po_no"))
             If Not IsDBNull(dtMaster.Rows(0)("pod_date")) Then
                 ' Invariant culture keeps the "/" separators whatever the server culture is.
-                srr5 = srr5.Replace("[PODATE]", CDate(dtMaster.Rows(0)("pod_date")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
+                strTemplateHtml = strTemplateHtml.Replace("[PODATE]", CDate(dtMaster.Rows(0)("pod_date")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             Else
-                srr5 = srr5.Replace("[PODATE]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[PODATE]", " ")
             End If
 
 
@@ -128,7 +128,7 @@ Partial Class Store_StorePrint
                 End If
             End If
             ' This is replaced even when empty, so the placeholder never reaches the printed page.
-            srr5 = srr5.Replace("[GSTTAX]", strGSTtaxPrintHTML)
+            strTemplateHtml = strTemplateHtml.Replace("[GSTTAX]", strGSTtaxPrintHTML)
 
             ' Only "Y" prints the supplier address lines. Any other value leaves them blank.
             If SupAddress = "Y" Then
@@ -137,33 +137,33 @@ Partial Class Store_StorePrint
                     dtSupplier = objStoreBLL.GetSupplier(Session("StoreCounter"), dtMaster.Rows(0)("SUC_NAME"), "")
                     ' Ampersands are padded with spaces wherever supplier or item text is written
                     ' into the page.
-                    srr5 = srr5.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
-                    srr5 = srr5.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
-                    srr5 = srr5.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
-                    srr5 = srr5.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
-                    srr5 = srr5.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")) = True, " ", HtmlText(dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
                 Else
-                    srr5 = srr5.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
 
-                    srr5 = srr5.Replace("[CLIENTADDRESS1]", " ")
-                    srr5 = srr5.Replace("[CLIENTADDRESS2]", " ")
-                    srr5 = srr5.Replace("[CLIENTADDRESS3]", " ")
-                    srr5 = srr5.Replace("[CLIENTADDRESS4]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
                 End If
             Else
                 If Not IsDBNull(dtMaster.Rows(0)("SUC_NAME")) Then
                     dtSupplier = objStoreBLL.GetSupplier(Session("StoreCounter"), dtMaster.Rows(0)("SUC_NAME"), "")
-                    srr5 = srr5.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", HtmlText(dtMaster.Rows(0)("SUC_NAME").ToString().Replace("&", " & ")))
                 Else
                     ' The supplier address section is hidden only when the order has no supplier
                     ' name.
-                    srr5 = srr5.Replace("[displaySupAdd]", "display:none;")
-                    srr5 = srr5.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[displaySupAdd]", "display:none;")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
                 End If
-                srr5 = srr5.Replace("[CLIENTADDRESS1]", " ")
-                srr5 = srr5.Replace("[CLIENTADDRESS2]", " ")
-                srr5 = srr5.Replace("[CLIENTADDRESS3]", " ")
-                srr5 = srr5.Replace("[CLIENTADDRESS4]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
             End If
 
             dtDetails = objStoreBLL.GetPurchaseOrderDetailData(POrderSno, "E"c, False)
@@ -204,15 +204,15 @@ Partial Class Store_StorePrint
 
             sb.AppendLine("</tr>")
 
-            srr5 = srr5.Replace("[TBLDATA]", sb.ToString())
+            strTemplateHtml = strTemplateHtml.Replace("[TBLDATA]", sb.ToString())
 
 
-            IsLogo = HospitalInformationIncReport(srr5, "P")
+            IsLogo = HospitalInformationIncReport(strTemplateHtml, "P")
 
             ' The store name comes from the session's CounterName.
-            srr5 = srr5.Replace("[Store]", Session("CounterName"))
+            strTemplateHtml = strTemplateHtml.Replace("[Store]", Session("CounterName"))
 
-            result = srr5
+            result = strTemplateHtml
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try

@@ -38,10 +38,9 @@ Partial Class Store_StorePrint
         Dim prtPaper As Boolean = False
         Dim AllowPrint As String = ""
         Try
-            Dim str101 As String
-            Dim str102 As String = ""
+            Dim strTemplateHtml As String
 
-            str101 = ""
+            strTemplateHtml = ""
             ' The template path is fixed under the site root. If the file is missing, the
             ' exception is caught and Nothing is returned.
             Dim HFileName As String = Server.MapPath("~") & "/PharmacyStore/html/" & "POPrintType7.html"
@@ -50,9 +49,9 @@ Partial Class Store_StorePrint
             hsr = hfile.OpenText()
             ' The template is decoded once, before any values go in. Values inserted afterwards
             ' are HTML-encoded and stay encoded in the result.
-            str101 = Server.HtmlDecode(hsr.ReadToEnd())
+            strTemplateHtml = Server.HtmlDecode(hsr.ReadToEnd())
             hsr.Close()
-            Dim blnheader As Boolean = HospitalInformationIncReport(str101, "P")
+            Dim blnheader As Boolean = HospitalInformationIncReport(strTemplateHtml, "P")
             dtPurchaseOrderData = PharmBal.GetPurchaseOrderMasterData(POrderSno.Trim)
             dtPOparam = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetGRNbasedParameters(Trim(HttpContext.Current.Session("StoreCounter")))
             '17Nov2015 (Software usage)
@@ -354,14 +353,14 @@ Partial Class Store_StorePrint
             If SupAddress = "Y" Then
                 If Not IsDBNull(dtPurchaseOrderData.Rows(0)("SUC_NAME")) Then
                     dtSupplier = PharmBal.GetSupplier(Session("StoreCounter"), dtPurchaseOrderData.Rows(0)("SUC_NAME").ToString.Replace("&", " & "), "")
-                    str101 = str101.Replace("[displaySupAdd]", "")
-                    str101 = str101.Replace("[CLIENTNAME]", Server.HtmlEncode(CStr(dtPurchaseOrderData.Rows(0)("SUC_NAME"))))
+                    strTemplateHtml = strTemplateHtml.Replace("[displaySupAdd]", "")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", Server.HtmlEncode(CStr(dtPurchaseOrderData.Rows(0)("SUC_NAME"))))
                     ' Rows(0) assumes the supplier lookup found a match. If none is found, the
                     ' catch block runs and Nothing is returned.
-                    str101 = str101.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
-                    str101 = str101.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
-                    str101 = str101.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
-                    str101 = str101.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD1").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD2").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD3").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")), " ", Server.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD4").ToString.Replace("&", " & "))))
                     ' Phone and mobile are joined with ", ", then a leading comma is stripped.
                     ' Phone "" with mobile "98" gives "98". Both empty gives "", and the Telephone
                     ' placeholder is removed.
@@ -369,54 +368,53 @@ Partial Class Store_StorePrint
                     SupAddress1 += ", " + If(IsDBNull(dtSupplier.Rows(0)("SUC_MOBILE")), "", dtSupplier.Rows(0)("SUC_MOBILE"))
                     SupAddress1 = Trim(SupAddress1.TrimStart(","c))
                     If Len(SupAddress1) > 0 Then
-                        str101 = str101.Replace("[Telephone]", "<b>Telephone&nbsp;:&nbsp;</b>" & Server.HtmlEncode(SupAddress1))
+                        strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "<b>Telephone&nbsp;:&nbsp;</b>" & Server.HtmlEncode(SupAddress1))
                     Else
-                        str101 = str101.Replace("[Telephone]", "")
+                        strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "")
                     End If
                     ' A null fax or GSTIN leaves a single space. A non-null empty value still
                     ' prints the label.
-                    str101 = str101.Replace("[Fax]", If(IsDBNull(dtSupplier.Rows(0)("SUC_FAX")), " ", "<b>Fax&nbsp;:&nbsp;</b>" & Server.HtmlEncode(dtSupplier.Rows(0)("SUC_FAX").ToString)))
-                    str101 = str101.Replace("[SUPPLIERGSTIN]", If(IsDBNull(dtSupplier.Rows(0)("SUC_GSTIN")), " ", "<b>GSTIN&nbsp;:&nbsp;</b>" & Server.HtmlEncode(dtSupplier.Rows(0)("SUC_GSTIN").ToString)))
+                    strTemplateHtml = strTemplateHtml.Replace("[Fax]", If(IsDBNull(dtSupplier.Rows(0)("SUC_FAX")), " ", "<b>Fax&nbsp;:&nbsp;</b>" & Server.HtmlEncode(dtSupplier.Rows(0)("SUC_FAX").ToString)))
+                    strTemplateHtml = strTemplateHtml.Replace("[SUPPLIERGSTIN]", If(IsDBNull(dtSupplier.Rows(0)("SUC_GSTIN")), " ", "<b>GSTIN&nbsp;:&nbsp;</b>" & Server.HtmlEncode(dtSupplier.Rows(0)("SUC_GSTIN").ToString)))
                     ' The contact person is only set here. In every other branch [ContactPerson]
                     ' ends up empty.
                     Supplier_contact = If(IsDBNull(dtSupplier.Rows(0)("SUC_PERSON")), " ", dtSupplier.Rows(0)("SUC_PERSON"))
                 Else
-                    str101 = str101.Replace("[CLIENTNAME]", " ")
-                    str101 = str101.Replace("[CLIENTADDRESS1]", " ")
-                    str101 = str101.Replace("[CLIENTADDRESS2]", " ")
-                    str101 = str101.Replace("[CLIENTADDRESS3]", " ")
-                    str101 = str101.Replace("[CLIENTADDRESS4]", " ")
-                    str101 = str101.Replace("[Telephone]", "")
-                    str101 = str101.Replace("[Fax]", "")
-                    str101 = str101.Replace("[SUPPLIERGSTIN]", "")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "")
+                    strTemplateHtml = strTemplateHtml.Replace("[Fax]", "")
+                    strTemplateHtml = strTemplateHtml.Replace("[SUPPLIERGSTIN]", "")
                 End If
             Else
                 If Not IsDBNull(dtPurchaseOrderData.Rows(0)("SUC_NAME")) Then
                     dtSupplier = PharmBal.GetSupplier(Session("StoreCounter"), dtPurchaseOrderData.Rows(0)("SUC_NAME"), "")
-                    str101 = str101.Replace("[CLIENTNAME]", Server.HtmlEncode(dtPurchaseOrderData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", Server.HtmlEncode(dtPurchaseOrderData.Rows(0)("SUC_NAME").ToString.Replace("&", " & ")))
                 Else
                     ' This is the only branch that hides the supplier block: no supplier name and
                     ' no address requested.
-                    str101 = str101.Replace("[displaySupAdd]", "display:none;")
-                    str101 = str101.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[displaySupAdd]", "display:none;")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
                 End If
-                str101 = str101.Replace("[CLIENTADDRESS1]", " ")
-                str101 = str101.Replace("[CLIENTADDRESS2]", " ")
-                str101 = str101.Replace("[CLIENTADDRESS3]", " ")
-                str101 = str101.Replace("[CLIENTADDRESS4]", " ")
-                str101 = str101.Replace("[Telephone]", "")
-                str101 = str101.Replace("[Fax]", "")
-                str101 = str101.Replace("[SUPPLIERGSTIN]", "")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "")
+                strTemplateHtml = strTemplateHtml.Replace("[Fax]", "")
+                strTemplateHtml = strTemplateHtml.Replace("[SUPPLIERGSTIN]", "")
             End If
             ' CStr of a missing session value gives an empty string, so the store name prints
             ' blank rather than failing.
-            str101 = str101.Replace("[Store]", Server.HtmlEncode(CStr(Session("CounterName"))))
-            str101 = str101.Replace("[DrawInformation]", strPurchasePrint1)
+            strTemplateHtml = strTemplateHtml.Replace("[Store]", Server.HtmlEncode(CStr(Session("CounterName"))))
+            strTemplateHtml = strTemplateHtml.Replace("[DrawInformation]", strPurchasePrint1)
             ' [ContactPerson] sits in the generated table markup rather than the template, so this
             ' replace must run after the table has been inserted into the template.
-            str101 = str101.Replace("[ContactPerson]", Server.HtmlEncode(Supplier_contact))
-            str102 = str101
-            Return str102
+            strTemplateHtml = strTemplateHtml.Replace("[ContactPerson]", Server.HtmlEncode(Supplier_contact))
+            Return strTemplateHtml
         Catch ex As Exception
             ' After logging, the function falls through to End Function and returns Nothing.
             ' Callers must handle a Nothing result.

@@ -21,48 +21,27 @@ Partial Class Store_StorePrint
     ''' assigned only on the last line of the Try.
     ''' </summary>
     Function PurchaseOrderPrint8(ByVal POrderSno As String, Optional ByVal RateType As String = "", Optional ByVal SupAddress As String = "") As String
-        Dim ChkTable As New DataTable
-        Dim StoreItemIssueData As DataTable
         Dim dtPOMasterData As DataTable
         Dim dtPODetailData As DataTable
-        Dim dtSuppIssData As DataTable
         Dim dtAddress As DataTable
 
         Dim gf As New GenFunction
-        Dim HtmlString As String
         Dim PharmacyStoreBLL As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
-        Dim j As Integer
-        Dim dvGridItems As DataView
-        Dim tblGridItems As New DataTable
-        Dim blnRecordAdded As Boolean
 
         Dim sresult As New StringBuilder
         Dim sBillContent As New StringBuilder
-        Dim strEncryptedText As String = ""
-        Dim iCounter As Integer
-        Dim bCancelStatus As Boolean
-        Dim printedQuantity As Decimal
-        Dim totalDiscountAmt As Decimal
-        Dim totalCGSTAmt As Decimal
         Dim BillTotalVal, Othamount, TGrossVal As Double
         Dim TDiscamt As Double
         Dim TCgstVal, TSgstVal, TIgstVal As Double
         Dim totalTaxAmount As Decimal = 0
-        Dim dec As Integer = 2
         Dim SupplierPinCode, SupplierGstIn As String
         Dim DataVal_PONo, dataval_Quno, SupplierContPerson As String
-        Dim Terms_Conditions As New DataTable
-        Dim dr_Terms() As DataRow
-        Dim ind As Integer
-        Dim flagReturn As Boolean
         SupplierPinCode = ""
         SupplierContPerson = ""
         Dim printTableList As New PrintTableList
         Dim printTable As New PrintTable
         Dim printTable1 As New PrintTable
-        Dim dtCST As New DataTable
 
-        Dim lstrStoreCrit As String = ""
         Dim objHSettings As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim objMHDalc As Cylaza.Mediware.CAS.Domain.MultiHospitalBLL
         Dim lstrCentralStore As Boolean
@@ -74,7 +53,6 @@ Partial Class Store_StorePrint
 
         Try
             Dim strReadHTML As String = ""
-            Dim strHtml As String = ""
             Dim strFilepath As String
             strFilepath = Server.MapPath("~") & "/PharmacyStore/html/"
             Dim fi As FileInfo = New FileInfo(strFilepath & "POPrintType8.html")
@@ -87,8 +65,7 @@ Partial Class Store_StorePrint
             strReadHTML = Server.HtmlDecode(stream.ReadToEnd())
             stream.Close()
             ''--Get Hospital Information ----
-            Dim TaxAmtbln As Boolean
-            TaxAmtbln = HospitalInformationIncReport(strReadHTML, "P")
+            HospitalInformationIncReport(strReadHTML, "P")
             HospitalInformationIncReport(strReadHTML, "")
 
             Dim dtInvSettings As DataTable
@@ -233,7 +210,7 @@ Partial Class Store_StorePrint
             Dim iSerialNo As Integer = 0
             Dim iModalPrintCount As Integer
             iModalPrintCount = (From x In printTable.Fields Where x.Visible = True).Count
-            Dim j1 As Integer = 0
+            Dim iCellCount As Integer = 0
             Dim sSupQuNo As String = ""
             Dim sSupQuDate As String = ""
             If dtPODetailData.Rows.Count > 0 Then
@@ -282,17 +259,17 @@ Partial Class Store_StorePrint
                 End If
 
                 sresult.AppendLine("      <tr  style='" & printTable.ItemRowStyle & "'>")
-                ' j1 counts the cells written for this row, except Sl#, which never adds to it.
+                ' iCellCount counts the cells written for this row, except Sl#, which never adds to it.
                 ' The Remarks row below uses it as a colspan beside one blank leading cell, so
                 ' both rows stay the same width. For example, visible Sl#, Description, Qty and
-                ' Amount give j1 = 3, and the Remarks row is 1 cell plus colspan 3, which makes 4.
-                j1 = 0
+                ' Amount give iCellCount = 3, and the Remarks row is 1 cell plus colspan 3, which makes 4.
+                iCellCount = 0
                 For Each printfield1 As PrintField In printTable.Fields
                     If printfield1.Visible Then
                         Select Case printfield1.Id
                             Case "Sl#"
                                 ' The serial number is the row position plus 1. It does not add to
-                                ' j1, because the Remarks row writes its own blank cell in its
+                                ' iCellCount, because the Remarks row writes its own blank cell in its
                                 ' place.
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & index + 1 & "</td>")
                             Case "Description"
@@ -304,40 +281,40 @@ Partial Class Store_StorePrint
                                 ' it is capitalised as its own word ("A&b" becomes "A & B").
                                 ' HtmlEncode then turns the '&' into "&amp;".
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(StrConv(dtPODetailData.Rows(index).Item("ITC_DESC").ToString.Replace("&", " & "), VbStrConv.ProperCase)) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "HSN Code"
                                 Dim HSNcode As String = ""
                                 If (Not (IsDBNull(dtPODetailData.Rows(index).Item("HSNCode")))) Then
                                     HSNcode = UCase(dtPODetailData.Rows(index).Item("HSNCode").ToString())
                                 End If
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(HSNcode) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Item Code"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("ITC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("ITC_ALIAS").ToString())) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "UOM"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("UNC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("UNC_ALIAS").ToString())) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Qty"
                                 ' Quantity is printed as the raw Double, without the decimal
                                 ' settings used for other numbers.
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & pdnQty & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Free"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False)) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Unit Price"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_rate")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_rate")), iRateDecimal, , , False)) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "MRP"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iRateDecimal, , , False)) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Amount"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & FormatNumber(pdnQty * pdnRate, iRateDecimal, , , False) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Discount"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_disamt")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_disamt")), iRateDecimal, , , False)) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
 
                             ' TCgstVal, TSgstVal and TIgstVal grow only where a tax column is
                             ' actually printed: here, or in the combined-field branch below. The
@@ -346,7 +323,7 @@ Partial Class Store_StorePrint
                             Case "CGST"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                         TCgstVal = TCgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                     End If
@@ -354,12 +331,12 @@ Partial Class Store_StorePrint
                             Case "CGST%"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                 End If
                             Case "SGST"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTamount")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")))) Then
                                         TSgstVal = TSgstVal + Val(dtPODetailData.Rows(index).Item("SGSTamount"))
                                     End If
@@ -367,7 +344,7 @@ Partial Class Store_StorePrint
                             Case "SGST%"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTper")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                 End If
                             Case "IGST"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
@@ -375,7 +352,7 @@ Partial Class Store_StorePrint
                                     ' CGSTamount and CGSTper columns. No separate IGST columns are
                                     ' read.
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                         TIgstVal = TIgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                     End If
@@ -383,94 +360,94 @@ Partial Class Store_StorePrint
                             Case "IGST%"
                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
                                     sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False)) & "</td>")
-                                    j1 = j1 + 1
+                                    iCellCount = iCellCount + 1
                                 End If
                             Case "TaxIncAmt"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_value")), iRateDecimal, , , False) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Tax%"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & FormatNumber(CDbl(dtPODetailData.Rows(index).Item("taxper")), iRateDecimal, , , False) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case "Tax Amount"
                                 sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & FormatNumber(CDbl(dtPODetailData.Rows(index).Item("taxAmount")), iRateDecimal, , , False) & "</td>")
-                                j1 = j1 + 1
+                                iCellCount = iCellCount + 1
                             Case Else
                                 ' Combined ids such as "HSN||UOM" print every non-empty part in
                                 ' one cell, separated by <br/>. The empty piece between the two
-                                ' bars leaves str2 as "" and is skipped. If every part of a tax
+                                ' bars leaves strCellPart as "" and is skipped. If every part of a tax
                                 ' pair comes out empty, no cell is written at all. For example,
                                 ' "CGST||CGST%" on an IGST bill writes nothing, which matches its
                                 ' header, also left out when IGstBillCount > 0. Any other combined
                                 ' field always gets its cell.
                                 If printfield1.Id.Contains("||") Then
                                     Dim printTitle As String = ""
-                                    Dim str2 As String = ""
+                                    Dim strCellPart As String = ""
                                     Dim strHeaderSplit() As String = printfield1.Id.Split("|"c)
                                     For i As Integer = 0 To strHeaderSplit.Length - 1
-                                        str2 = ""
+                                        strCellPart = ""
                                         Select Case strHeaderSplit(i).ToString
                                             Case "HSN"
                                                 Dim HSNcode As String = ""
                                                 If (Not (IsDBNull(dtPODetailData.Rows(index).Item("HSNCode")))) Then
                                                     HSNcode = UCase(dtPODetailData.Rows(index).Item("HSNCode").ToString())
                                                 End If
-                                                str2 = HttpUtility.HtmlEncode(HSNcode)
+                                                strCellPart = HttpUtility.HtmlEncode(HSNcode)
 
                                             Case "UOM"
-                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("UNC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("UNC_ALIAS").ToString()))
+                                                strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("UNC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("UNC_ALIAS").ToString()))
                                             Case "Item Code"
-                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("ITC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("ITC_ALIAS").ToString()))
+                                                strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("ITC_ALIAS")), "", HttpUtility.HtmlEncode(dtPODetailData.Rows(index).Item("ITC_ALIAS").ToString()))
                                             Case "Qty"
-                                                str2 = pdnQty
+                                                strCellPart = pdnQty
                                             Case "Free"
-                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False))
+                                                strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_free")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_free")), iRateDecimal, , , False))
                                             Case "MRP"
-                                                str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iRateDecimal, , , False))
+                                                strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("pdn_originalmrp")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("pdn_originalmrp")), iRateDecimal, , , False))
                                             Case "CGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                                         TCgstVal = TCgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                                     End If
                                                 End If
                                             Case "CGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
                                                 End If
                                             Case "SGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTamount")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("SGSTamount")))) Then
                                                         TSgstVal = TSgstVal + Val(dtPODetailData.Rows(index).Item("SGSTamount"))
                                                     End If
                                                 End If
                                             Case "SGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "N" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTper")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("SGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("SGSTper")), iRateDecimal, , , False))
                                                 End If
                                             Case "IGST"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTamount")), iRateDecimal, , , False))
                                                     If (Not (IsDBNull(dtPODetailData.Rows(index).Item("CGSTamount")))) Then
                                                         TIgstVal = TIgstVal + Val(dtPODetailData.Rows(index).Item("CGSTamount"))
                                                     End If
                                                 End If
                                             Case "IGST%"
                                                 If dtPOMasterData.Rows(0).Item("POC_IGSTBILL").ToString = "Y" Then
-                                                    str2 = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
+                                                    strCellPart = If(IsDBNull(dtPODetailData.Rows(index).Item("CGSTper")), "", FormatNumber(CDbl(dtPODetailData.Rows(index).Item("CGSTper")), iRateDecimal, , , False))
                                                 End If
                                         End Select
-                                        If str2 <> "" Then
+                                        If strCellPart <> "" Then
                                             If printTitle <> "" Then
-                                                printTitle = printTitle & " <br/><span>" & str2 & "</span> "
+                                                printTitle = printTitle & " <br/><span>" & strCellPart & "</span> "
                                             Else
-                                                printTitle = "<span>" & str2 & "</span>"
+                                                printTitle = "<span>" & strCellPart & "</span>"
                                             End If
                                         End If
                                     Next
                                     If printTitle <> "" OrElse (printfield1.Id <> "IGST||IGST%" AndAlso printfield1.Id <> "CGST||CGST%" AndAlso printfield1.Id <> "SGST||SGST%") Then
                                         sresult.AppendLine("<td style='" + printfield1.ItemStyle & printTable.ItemDefaultCellStyle & "'><p>" & printTitle & "</p></td>")
-                                        j1 = j1 + 1
+                                        iCellCount = iCellCount + 1
                                     End If
 
                                 End If
@@ -484,13 +461,13 @@ Partial Class Store_StorePrint
                 sresult.AppendLine("      </tr>")
 
                 ' ToString of a DBNull value gives "", so a null specification also skips the
-                ' Remarks row. j1 is reset once it has been used as the colspan.
+                ' Remarks row. iCellCount is reset once it has been used as the colspan.
                 If Not dtPODetailData.Rows(index).Item("PDN_SPECIFICATION").ToString = "" Then
                     sresult.AppendLine("      <tr>")
                     sresult.AppendLine("<td style='" & strStyleDescription & "'></td>")
-                    sresult.AppendLine("<td colspan='" & j1 & "' style='" & strStyleDescription & "'>" & "Remarks :- " & HttpUtility.HtmlEncode(StrConv(dtPODetailData.Rows(index).Item("PDN_SPECIFICATION").ToString.Replace("&", " & "), VbStrConv.ProperCase)) & "</td>")
+                    sresult.AppendLine("<td colspan='" & iCellCount & "' style='" & strStyleDescription & "'>" & "Remarks :- " & HttpUtility.HtmlEncode(StrConv(dtPODetailData.Rows(index).Item("PDN_SPECIFICATION").ToString.Replace("&", " & "), VbStrConv.ProperCase)) & "</td>")
                     sresult.AppendLine("      </tr>")
-                    j1 = 0
+                    iCellCount = 0
                 End If
             Next
 

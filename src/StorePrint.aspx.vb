@@ -48,7 +48,6 @@ Partial Class Store_StorePrint
 
         Try
 
-            TbGrnMarigin = New DataTable
             TbGrnMarigin = New PharmacyStoreBLL().GetGRNbasedParameters(Trim(Context.Current.Session("StoreCounter")))
             If TbGrnMarigin.Rows.Count > 0 Then
                 If Not IsDBNull(TbGrnMarigin.Rows(0).Item("MHC_GST")) Then
