@@ -14,35 +14,26 @@ Partial Class Store_StorePrint
         Dim dtSupp As New DataTable
         Dim strBuildString As New System.Text.StringBuilder
 
-        Dim dblValue1 As Double = 0
-        Dim dblTotalDiscount As Double = 0
-        Dim dblTotalCGST As Double = 0
-        Dim dblTotalSGST As Double = 0
         Dim intDecimal As Integer
 
         Dim objPrintTable As PrintTable
         Dim objPrintTableList As PrintTableList
         Dim itemCount As Int32 = 0
-        Dim bPreview As Boolean = False
         objPrintTableList = New PrintTableList()
         objPrintTable = New PrintTable()
         Dim dtPODet As New DataTable
         Try
-            Dim intPos As Integer = 0
             Dim strHTMLString As String = ""
-            Dim sst As String = ""
             Dim bMain As Boolean
-            Dim MarginValue = ""
-            Dim bMarginShow As Boolean = False
             ' The inventory decimal places are used for rates and MRP values. They stay 2 unless
             ' the setting is present and positive.
-            Dim vatSTAPdfProperties = 2
+            Dim intInventoryDecimal = 2
             ' The code assumes the settings table has at least one row. If it has none, the error
             ' goes to the Catch below, where it is only logged and no PDF is written.
             Dim dtGenInfo As DataTable = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
             If IsDBNull(dtGenInfo.Rows(0)("HON_INVENTORYDECIMAL")) = False Then
                 If Val(dtGenInfo.Rows(0)("HON_INVENTORYDECIMAL")) > 0 Then
-                    vatSTAPdfProperties = dtGenInfo.Rows(0)("HON_INVENTORYDECIMAL")
+                    intInventoryDecimal = dtGenInfo.Rows(0)("HON_INVENTORYDECIMAL")
                 End If
             End If
             If IsDBNull(dtGenInfo.Rows(0)("HON_DECIMAL")) = False Then
@@ -357,11 +348,11 @@ Partial Class Store_StorePrint
                             Case "PurchaseRate"
                                 ' Rates and MRP values use the inventory decimal places, while
                                 ' discounts, taxes and amounts use intDecimal.
-                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), vatSTAPdfProperties, , , False)) & "</td>")
+                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), intInventoryDecimal, , , False)) & "</td>")
                             Case "MRP"
-                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), vatSTAPdfProperties, , , False)) & "</td>")
+                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), intInventoryDecimal, , , False)) & "</td>")
                             Case "OriginalMRP"
-                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("ITN_ORIGINALMRP")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("ITN_ORIGINALMRP")), vatSTAPdfProperties, , , False)) & "</td>")
+                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("ITN_ORIGINALMRP")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("ITN_ORIGINALMRP")), intInventoryDecimal, , , False)) & "</td>")
                             Case "Taxable Amount"
                                 'Taxable Amount = ((Pur . Rate * Qty) - Discount)
                                 strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & FormatNumber((dQty * dRate - dDiscount), intDecimal, , , False) & "</td>")
@@ -424,13 +415,13 @@ Partial Class Store_StorePrint
                                             Case "Discount"
                                                 ' In a combined field, the discount uses the
                                                 ' inventory decimal places rather than intDecimal.
-                                                featureText = FormatNumber(dDiscount, vatSTAPdfProperties, , , False)
+                                                featureText = FormatNumber(dDiscount, intInventoryDecimal, , , False)
                                             Case "Discount%"
                                                 featureText = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_disper")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("pdn_disper")), intDecimal, , , False))
                                             Case "PurchaseRate"
-                                                featureText = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), vatSTAPdfProperties, , , False))
+                                                featureText = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("pdn_rate")), intInventoryDecimal, , , False))
                                             Case "MRP"
-                                                featureText = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), vatSTAPdfProperties, , , False))
+                                                featureText = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), "", FormatNumber(CDbl(dtGRNdetailInfo.Rows(iCount)("itn_mrp")), intInventoryDecimal, , , False))
                                             Case "OriginalMRP"
                                                 ' In a combined field, the original MRP always uses
                                                 ' 2 decimals.

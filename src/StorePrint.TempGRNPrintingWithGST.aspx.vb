@@ -21,12 +21,10 @@ Partial Class Store_StorePrint
         PrintTable = New PrintTable()
         Try
             Dim HTMLStr As String = ""
-            Dim sPrintDate As String = ""
-            Dim strUserID As String = ""
             Dim bolIsTemperoryGRN As Boolean = False
-            ' PageSize is passed to FormatNumber as the number of digits after the decimal point.
+            ' DecimalPlaces is passed to FormatNumber as the number of digits after the decimal point.
             ' It stays 2 unless the hospital settings give a positive HON_DECIMAL.
-            Dim PageSize As Integer = 2
+            Dim DecimalPlaces As Integer = 2
 
             Dim ds As System.Data.DataTable
             ds = (New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL).GetInventorySettingsForHospital()
@@ -35,7 +33,7 @@ Partial Class Store_StorePrint
             ' control lands in the Catch at the end, and no PDF is written.
             If IsDBNull(ds.Rows(0)("HON_DECIMAL")) = False Then
                 If Val(ds.Rows(0)("HON_DECIMAL")) > 0 Then
-                    PageSize = ds.Rows(0)("HON_DECIMAL")
+                    DecimalPlaces = ds.Rows(0)("HON_DECIMAL")
                 End If
             End If
 
@@ -57,16 +55,14 @@ Partial Class Store_StorePrint
             PrintTableList = objGenFunc.GetPrintTable(HTMLStr)
 
             PrintTable = PrintTableList.GetPrintTable("[Item List]")
-            Dim BUSUSERS As New DataTable
+            Dim StoreDT As New DataTable
             Dim strStoreName As String = ""
-            Dim StorePoDT As New DataTable
-            Dim POInfoDt As New DataTable
 
             ' The store lookup uses the session store counter and must return at least one row.
-            BUSUSERS = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetStore(Session("HoCode"), Session("StoreCounter"), "", "")
-            If IsDBNull(BUSUSERS.Rows(0)("PSC_DESC")) = False Then
+            StoreDT = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetStore(Session("HoCode"), Session("StoreCounter"), "", "")
+            If IsDBNull(StoreDT.Rows(0)("PSC_DESC")) = False Then
                 ' A null store description leaves the store name empty.
-                strStoreName = StrConv(BUSUSERS.Rows(0)("PSC_DESC"), VbStrConv.ProperCase)
+                strStoreName = StrConv(StoreDT.Rows(0)("PSC_DESC"), VbStrConv.ProperCase)
             End If
             HTMLStr = HTMLStr.Replace("[StoreName]", strStoreName)
 
@@ -200,7 +196,6 @@ Partial Class Store_StorePrint
             sb.AppendLine("     <tbody>")
             Dim _TotalAmount As Double = 0
             Dim _TotalTaxAmount As Double = 0
-            Dim _ponoo1 As String = ""
             Dim _ponoo As String = ""
             Dim _QtyNetTotal As Double = 0
             Dim _FreeNetTotal As Double = 0
@@ -215,10 +210,7 @@ Partial Class Store_StorePrint
                 Dim FreeValue As Double = 0
                 Dim Rate As Double = 0
                 Dim DiscAmt As Double = 0
-                Dim Amt As Double = 0
                 Dim TaxAmt As Double = 0
-                Dim CGSTAmt As Double = 0
-                Dim SGSTAmt As Double = 0
                 RowNumber = RowNumber + 1
                 ' A null quantity, free quantity, discount or rate counts as 0 in every total.
                 QtyValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_QTY), 0, grndDTO.ListDetailDTO(i).GRN_QTY)
@@ -226,7 +218,6 @@ Partial Class Store_StorePrint
                 Dim PurType As String = If(IsDBNull(grndDTO.ListDetailDTO(i).PurType), "N", grndDTO.ListDetailDTO(i).PurType)
                 Dim FreeType As String = If(IsDBNull(grndDTO.ListDetailDTO(i).FreeType), "N", grndDTO.ListDetailDTO(i).FreeType)
                 DiscAmt = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_DISAMT), 0, grndDTO.ListDetailDTO(i).GRN_DISAMT)
-                Dim dtTaxDetails As New DataTable
                 Rate = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_RATE), 0, grndDTO.ListDetailDTO(i).GRN_RATE)
                 ' The taxable amount of a line is quantity times rate less the discount amount.
                 ' For example, 10 × 12.50 − 5 = 120. The free quantity never enters any amount,
@@ -309,52 +300,52 @@ Partial Class Store_StorePrint
                                 ' with two decimals prints as 12345.60. The footer and the summary
                                 ' placeholders pass TriState.UseDefault, so the same value there
                                 ' follows the regional grouping setting.
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(DiscAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(DiscAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
 
                             Case "Discount%"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_DISPER), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_DISPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_DISPER), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_DISPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "PurchaseRate"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_RATE), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_RATE, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_RATE), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_RATE, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
 
                             Case "MRP"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_MRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_MRP, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_MRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_MRP, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "OriginalMRP"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>")
                             Case "Taxable Amount"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber((QtyValue * Rate) - DiscAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber((QtyValue * Rate) - DiscAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
 
                             Case "CGST"
                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "CGST%"
                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "SGST"
                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "SGST%"
                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "IGST"
                                 If grndDTO.GRC_IGSTBILL = "Y" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "IGST%"
                                 If grndDTO.GRC_IGSTBILL = "Y" Then
-                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                    sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 End If
                             Case "Amount"
                                 ' The line amount is taxable amount plus this line's tax. For
                                 ' example, 120 + CGST 3.00 + SGST 3.00 = 126.00. TaxAmt is filled
                                 ' before the row loop, so a field order with Amount before the tax
                                 ' columns still shows the full value.
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(((QtyValue * Rate) - DiscAmt + TaxAmt), PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(((QtyValue * Rate) - DiscAmt + TaxAmt), DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                             Case "GST"
-                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(TaxAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sb.AppendLine("<td style='" & field.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(TaxAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                             Case Else
                                 ' Ids that contain "||" combine several values in one cell. Each
                                 ' value is wrapped in its own span inside a single paragraph.
@@ -381,46 +372,46 @@ Partial Class Store_StorePrint
                                             Case "Qty"
                                                 ' Inside a combined cell, Qty, Free, OriginalMRP and
                                                 ' the taxable amount always use two decimals rather
-                                                ' than PageSize.
+                                                ' than DecimalPlaces.
                                                 strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_QTY), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_QTY, 2, TriState.UseDefault, TriState.UseDefault, TriState.False))
                                             Case "Free"
                                                 strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_FREE), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_FREE, 2, TriState.UseDefault, TriState.UseDefault, TriState.False))
 
                                             Case "Discount"
-                                                strCheckValue = FormatNumber(DiscAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                strCheckValue = FormatNumber(DiscAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                             Case "Discount%"
-                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_DISPER), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_DISPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False))
+                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_DISPER), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_DISPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False))
                                             Case "PurchaseRate"
-                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_RATE), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_RATE, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False))
+                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).GRN_RATE), "", FormatNumber(grndDTO.ListDetailDTO(i).GRN_RATE, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False))
                                             Case "MRP"
-                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_MRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_MRP, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False))
+                                                strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_MRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_MRP, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False))
                                             Case "OriginalMRP"
                                                 strCheckValue = If(IsDBNull(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP), "", FormatNumber(grndDTO.ListDetailDTO(i).ITN_ORIGINALMRP, 2, TriState.UseDefault, TriState.UseDefault, TriState.False))
                                             Case "Taxable Amount"
                                                 strCheckValue = FormatNumber(((QtyValue * Rate) - DiscAmt), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                             Case "CGST"
                                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                             Case "CGST%"
                                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_CGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                             Case "SGST"
                                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                             Case "SGST%"
                                                 If grndDTO.GRC_IGSTBILL = "N" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_SGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                             Case "IGST"
                                                 If grndDTO.GRC_IGSTBILL = "Y" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTAMT, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTAMT, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                             Case "IGST%"
                                                 If grndDTO.GRC_IGSTBILL = "Y" Then
-                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTPER, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.False)
+                                                    strCheckValue = FormatNumber(grndDTO.ListDetailDTO(i).GDN_IGSTPER, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 End If
                                         End Select
                                         If strCheckValue <> "" Then
@@ -481,7 +472,7 @@ Partial Class Store_StorePrint
 
 
                         Case "Amount"
-                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_TotalAmount + _TotalTaxAmount, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_TotalAmount + _TotalTaxAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                         Case "Qty"
                             ' Quantity and free totals are concatenated unformatted, so they show
                             ' as many decimals as the sums carry.
@@ -489,24 +480,24 @@ Partial Class Store_StorePrint
                         Case "Free"
                             sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & _FreeNetTotal & "</td>")
                         Case "GST"
-                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_TotalTaxAmount, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_TotalTaxAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                         Case "Discount"
-                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dDiscTotAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                            sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(dDiscTotAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                         ' Tax totals appear in the footer only for the combined ids CGST||CGST%,
                         ' SGST||SGST%, IGST||IGST%. A layout that uses the single CGST, SGST or
                         ' IGST ids gets empty footer cells there, where the bill shows them.
                         Case "CGST||CGST%"
                             If grndDTO.GRC_IGSTBILL = "N" Then
-                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_CGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_CGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                             End If
 
                         Case "SGST||SGST%"
                             If grndDTO.GRC_IGSTBILL = "N" Then
-                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_SGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_SGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                             End If
                         Case "IGST||IGST%"
                             If grndDTO.GRC_IGSTBILL = "Y" Then
-                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_IGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
+                                sb.AppendLine("<td style='" & field.FooterStyle & PrintTable.FooterDefaultCellStyle & "'>" & FormatNumber(_IGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & "</td>")
                             End If
                         Case "CGST", "CGST%", "SGST", "SGST%"
                             If grndDTO.GRC_IGSTBILL = "N" Then
@@ -533,17 +524,17 @@ Partial Class Store_StorePrint
             HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", _ponoo)
             HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", _ponoo)
             HTMLStr = HTMLStr.Replace("[PurchaseOrderNumDate]", _ponodatee)
-            HTMLStr = HTMLStr.Replace("[NetAmount]", FormatNumber(_BillAmount, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[NetAmount]", FormatNumber(_BillAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
-            HTMLStr = HTMLStr.Replace("[Gross]", FormatNumber(_TotalAmount, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
-            HTMLStr = HTMLStr.Replace("[GST]", FormatNumber(_TotalTaxAmount, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[Gross]", FormatNumber(_TotalAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[GST]", FormatNumber(_TotalTaxAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
             ' SGST, CGST and IGST totals are all written whatever the bill type. The pair not in
             ' use prints as zero.
-            HTMLStr = HTMLStr.Replace("[SGST]", FormatNumber(_SGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
-            HTMLStr = HTMLStr.Replace("[CGST]", FormatNumber(_CGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
-            HTMLStr = HTMLStr.Replace("[IGST]", FormatNumber(_IGSTnetTotal, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[SGST]", FormatNumber(_SGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[CGST]", FormatNumber(_CGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[IGST]", FormatNumber(_IGSTnetTotal, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
             HTMLStr = HTMLStr.Replace("[OtherCharge]", "0")
-            HTMLStr = HTMLStr.Replace("[TotDiscount]", FormatNumber(dDiscTotAmt, PageSize, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            HTMLStr = HTMLStr.Replace("[TotDiscount]", FormatNumber(dDiscTotAmt, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
             ' The amount in words uses the same net figure as [NetAmount], converted to Decimal
             ' before the call.
             HTMLStr = HTMLStr.Replace("[rupees]", NumberToWords(CDec(_BillAmount)))
