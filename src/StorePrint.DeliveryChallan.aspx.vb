@@ -39,37 +39,25 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Sub GetDeliveryChellan(ByRef _FileData As String, ByVal SicSlNo As String, ByVal type As String, ByVal sbalance As String)
 
-        Dim BindList1 As DataTable
+        Dim dtInvSettings As DataTable
         Dim ReadDecimalpoints As Integer
         Dim ReadInvDecimalpoints As Integer
-        Dim Fraction As Integer
 
         Try
 
             Dim dtIssuedetls As New DataTable
             Dim r As Integer = 0
             Dim sbfItemDetail As New System.Text.StringBuilder
-            Dim EndBalance As System.TimeSpan
-            Dim Gross, TotAmt, TotTax, TotalAmt As Decimal
+            Dim Gross, TotTax As Decimal
             Dim TotIssQty As Decimal = 0
             Dim AmountTot As Decimal = 0
-            Dim NumberToWords As String
-            Dim DigitGroup As String
-            Dim DigitSymbol As String
-            Dim AcBal As Decimal
-            Dim AcOpBal As Decimal
-            Dim StockVal As String
-            Dim ItemCode As Decimal
+            Dim AmountInWords As String
             Dim Discount As Double
-            Dim TotDisc As Decimal = 0
-            Dim TotGst As Decimal = 0
-            Dim TotIGst As Decimal = 0
             Dim TotCess As Decimal = 0
             Dim TotTotal As Decimal = 0
             Dim TotTaxableAmt As Decimal = 0
             Dim TotSgst As Decimal = 0
             Dim TotCgst As Decimal = 0
-            Dim GSTPrint As Integer
             Dim Qtydecimal As Integer
 
             Dim objPrintTableList As New PrintTableList
@@ -79,9 +67,9 @@ Partial Class Store_StorePrint
             ' Only row 0 of the hospital inventory settings is used. If that table is empty, the
             ' Rows(0) access throws and the whole print ends in the catch block. Amounts use
             ' HON_DECIMAL and rates use HON_INVENTORYDECIMAL.
-            BindList1 = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
-            ReadDecimalpoints = BindList1.Rows(0)("HON_DECIMAL")
-            ReadInvDecimalpoints = BindList1.Rows(0)("HON_INVENTORYDECIMAL")
+            dtInvSettings = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetInventorySettingsForHospital()
+            ReadDecimalpoints = dtInvSettings.Rows(0)("HON_DECIMAL")
+            ReadInvDecimalpoints = dtInvSettings.Rows(0)("HON_INVENTORYDECIMAL")
 
             ' Department issues and store issues are read through different queries. Only the
             ' store path reads the store's quantity-decimal setting. In the department path
@@ -427,8 +415,8 @@ Partial Class Store_StorePrint
                     CoinNotation = dt.Rows(0)("COINNOTATION") & ""
                 End If
                 ' The words use the amount decimal setting, as the printed totals do.
-                NumberToWords = GenFun.NumberToWords(TotTotal, ReadDecimalpoints, Currency, CoinNotation)
-                _FileData = _FileData.Replace("[TotalAmountInWords]", NumberToWords)
+                AmountInWords = GenFun.NumberToWords(TotTotal, ReadDecimalpoints, Currency, CoinNotation)
+                _FileData = _FileData.Replace("[TotalAmountInWords]", AmountInWords)
 
                 ' Header fields are taken from the first issue row only. All rows are assumed to
                 ' belong to the same issue.

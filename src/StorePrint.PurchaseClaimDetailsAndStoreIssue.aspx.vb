@@ -41,9 +41,6 @@ Partial Class Store_StorePrint
             ' prepared-by placeholders stay in the template as literal text.
             If dtPurClaimDetails.Rows.Count > 0 Then
 
-                sbPurClaimDetails.Clear()
-                sbPurClaimDetails = New System.Text.StringBuilder
-
                 sbPurClaimDetails.AppendLine("<table id='tblPurClaim' width='100%' border='0' cellpadding='2'  cellspacing='0' style='margin-top: 40px;text-align: center;'>")
 
                 sbPurClaimDetails.AppendLine("<thead>")
@@ -229,13 +226,10 @@ Partial Class Store_StorePrint
     'To get Issuing information for DirectStoreIssue
     Public Sub DirectStoreIssueInfo(ByVal SicSlNo As String)
         Try
-            Dim dtStoreIssueMaster As New DataTable
             Dim sFileData As String = ""
-            Dim iLoadTax As Boolean
             Dim hFile As System.IO.FileInfo
             Dim sPath As String
             Dim objText As System.IO.StreamReader
-            Dim sBatchNo As String = ""
             sPath = Server.MapPath("~") & "/PharmacyStore/html/"
             hFile = New System.IO.FileInfo(sPath & "StoreIssuePrint.html")
             objText = hFile.OpenText()
@@ -243,7 +237,7 @@ Partial Class Store_StorePrint
             ' are HtmlEncoded one by one, so they are not decoded by this step.
             sFileData = Server.HtmlDecode(objText.ReadToEnd())
             objText.Close()
-            iLoadTax = HospitalInformationIncReport(sFileData, "P") 'fill header details
+            HospitalInformationIncReport(sFileData, "P") 'fill header details
             FillStoreIssueMaster(sFileData, SicSlNo, "")
             GetLicNumAndTinNum(sFileData)
 
@@ -269,13 +263,9 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Sub StoreIssueInfo(ByVal SicSlNo As String, ByVal type As String, ByVal sbalance As String)
         Try
-            Dim dtStoreIssueMaster As New DataTable
             Dim sFileData As String = ""
-            Dim sBatchNo As String = ""
-            Dim sExceptionSting As String
             Dim sOutputFilename As String
 
-            Dim iLoadTax As Boolean
             Dim sPath As String
             Dim hFile As System.IO.FileInfo
             Dim objText As System.IO.StreamReader
@@ -292,7 +282,7 @@ Partial Class Store_StorePrint
             objText = hFile.OpenText()
             sFileData = Server.HtmlDecode(objText.ReadToEnd())
             objText.Close()
-            iLoadTax = HospitalInformationIncReport(sFileData, "P") 'fill header details
+            HospitalInformationIncReport(sFileData, "P") 'fill header details
             ' Store-to-store slips use their own master query and placeholder set. All other types
             ' share FillStoreIssueMaster.
             If type = "SS" Then
@@ -321,7 +311,6 @@ Partial Class Store_StorePrint
             ' "inline" asks the browser to show the PDF in place rather than save it.
             Response.AddHeader("content-disposition", "inline;filename=" + sOutputFilename)
             Response.Write(iPdfGen.GeneratePdfDocument(True))
-            sExceptionSting = iPdfGen.ErrorString
             ' ErrorString is checked only after the output is written, so the response is already
             ' sent. On error the whole filled HTML is logged so the failing markup can be
             ' reproduced.
@@ -346,15 +335,13 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Sub FillStoreToStoreIssueMaster(ByRef _FileData As String, ByVal SicSlNo As String)
         Try
-            Dim sbRequsition As New StringBuilder
             Dim dtStoreToStoreIssueMaster As New DataTable
             dtStoreToStoreIssueMaster = New PharmacyStoreBLL().GetStoreToStoreIssueDetails(Trim(SicSlNo), Session("StoreCounter"), "M")
             If Not IsNothing(dtStoreToStoreIssueMaster) And dtStoreToStoreIssueMaster.Rows.Count > 0 Then
                 Dim sDrugLIcenceNo As String
                 Dim dtDrugLicenceNo As DataTable
-                Dim sDrugLicenseNo As String
+                Dim sLicTinNo As String
                 Dim sTinNo As String
-                Dim sBatchNo As String = ""
 
 
                 ' [Store] comes from the session counter name, not from the issue record.
@@ -366,9 +353,7 @@ Partial Class Store_StorePrint
                 End If
 
 
-                dtDrugLicenceNo = New DataTable
                 sDrugLIcenceNo = ""
-                sDrugLicenseNo = ""
                 dtDrugLicenceNo = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetDrugLicenseNo(Session("StoreCounter"))
                 If Not (IsNothing(dtDrugLicenceNo)) And dtDrugLicenceNo.Rows.Count > 0 Then
                     ' The four licence number parts are joined with single spaces and a trailing
@@ -376,12 +361,12 @@ Partial Class Store_StorePrint
                     sDrugLIcenceNo = dtDrugLicenceNo.Rows(0).Item("PSC_DLNO1") & " " & dtDrugLicenceNo.Rows(0).Item("PSC_DLNO2") & " " & dtDrugLicenceNo.Rows(0).Item("PSC_DLNO3") & " " & dtDrugLicenceNo.Rows(0).Item("PSC_DLNO4") & " "
                 End If
                 sTinNo = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetTinNumber()
-                sDrugLicenseNo = "DL.No.:" & sDrugLIcenceNo & " DT: "
+                sLicTinNo = "DL.No.:" & sDrugLIcenceNo & " DT: "
                 If dtDrugLicenceNo.Rows.Count > 0 AndAlso Not IsDBNull(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE")) Then
-                    sDrugLicenseNo = sDrugLicenseNo & " DT: " & New GenFunction().GetDateString(CDate(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE").ToString), "dd/MM/yyyy")
+                    sLicTinNo = sLicTinNo & " DT: " & New GenFunction().GetDateString(CDate(dtDrugLicenceNo.Rows(0).Item("PSD_DLDATE").ToString), "dd/MM/yyyy")
                 End If
                 If sTinNo <> "" Then
-                    sDrugLicenseNo = sDrugLicenseNo & " Tin No.:" & sTinNo
+                    sLicTinNo = sLicTinNo & " Tin No.:" & sTinNo
                 End If
 
                 If Not IsDBNull(dtStoreToStoreIssueMaster.Rows(0).Item("STC_DESC")) Then

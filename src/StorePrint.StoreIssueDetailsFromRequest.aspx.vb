@@ -30,10 +30,8 @@ Partial Class Store_StorePrint
             Dim sb As New StringBuilder
             Dim sum As Decimal = 0
             Dim grandamountTot As Decimal = 0
-            Dim tota As Decimal = 0
+            Dim reqQty As Decimal = 0
             Dim totalIssueQty As Decimal = 0
-            Dim grandTotal As Decimal = 0
-            Dim indentno As String = ""
             Dim printTableList As New PrintTableList
             Dim printTable As New PrintTable
             Dim thisGen As New GenFunction
@@ -279,15 +277,15 @@ Partial Class Store_StorePrint
                                             If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
-                                                ' tota goes out without FormatNumber, so this cell
+                                                ' reqQty goes out without FormatNumber, so this cell
                                                 ' shows the stored value's own digits. Req.Qty(No.)
                                                 ' below, by contrast, rounds to a whole number.
-                                                tota = dtIssItm.Rows(irow)("SRN_UOMQTY")
-                                                sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(tota, VbStrConv.ProperCase) & "</td>")
+                                                reqQty = dtIssItm.Rows(irow)("SRN_UOMQTY")
+                                                sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(reqQty, VbStrConv.ProperCase) & "</td>")
                                             End If
                                         Else
-                                            tota = dtIssItm.Rows(irow)("SRN_UOMQTY")
-                                            sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(tota, VbStrConv.ProperCase) & "</td>")
+                                            reqQty = dtIssItm.Rows(irow)("SRN_UOMQTY")
+                                            sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(reqQty, VbStrConv.ProperCase) & "</td>")
                                         End If
 
 
@@ -301,14 +299,14 @@ Partial Class Store_StorePrint
                                             If dtIssItm.Rows(irow - 1).Item("ITC_ALIAS").ToString() = dtIssItm.Rows(irow).Item("ITC_ALIAS").ToString() Then
                                                 sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")
                                             Else
-                                                tota = dtIssItm.Rows(irow)("REQQTY")
+                                                reqQty = dtIssItm.Rows(irow)("REQQTY")
                                                 ' Rounded to 0 decimals, so a requested 12.4 prints
                                                 ' as 12.
-                                                sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(FormatNumber(Convert.ToDouble(tota), 0), VbStrConv.ProperCase) & "</td>")
+                                                sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(FormatNumber(Convert.ToDouble(reqQty), 0), VbStrConv.ProperCase) & "</td>")
                                             End If
                                         Else
-                                            tota = dtIssItm.Rows(irow)("REQQTY")
-                                            sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(FormatNumber(Convert.ToDouble(tota), 0), VbStrConv.ProperCase) & "</td>")
+                                            reqQty = dtIssItm.Rows(irow)("REQQTY")
+                                            sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'>" & StrConv(FormatNumber(Convert.ToDouble(reqQty), 0), VbStrConv.ProperCase) & "</td>")
                                         End If
                                     Else
                                         sb.AppendLine("<td style='" & _fld.ItemStyle & printTable.ItemDefaultCellStyle & "'></td>")

@@ -19,12 +19,10 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Sub FillStoreIssueMaster(ByRef _FileData As String, ByVal SicSlNo As String, Optional ByVal type As String = "")
         Try
-            Dim strFormCode As New System.Text.StringBuilder
             Dim dt As DataTable = New DataTable
             dt = New PharmacyStoreBLL().GetStoreIssueDetails(SicSlNo, Session("StoreCounter"))
             ' With no issue row, the template comes back unchanged.
             If Not IsNothing(dt) And dt.Rows.Count > 0 Then
-                Dim StrLicTinNo As String = ""
                 _FileData = _FileData.Replace("[Store]", StrConv(Session("CounterName"), VbStrConv.Uppercase))
                 ' A null issue number, outlet or issue date leaves its placeholder in the output,
                 ' while null issued-by and received-by become empty.
@@ -38,7 +36,7 @@ Partial Class Store_StorePrint
                 Dim strlicencePhar As String = ""
                 Dim StrOutletId As String = ""
                 Dim Strtin As String = ""
-                Dim StrtinNTB As String = ""
+                Dim StrtinOutlet As String = ""
                 dtlic = New PharmacyStoreBLL().GetDrugLicenseNo(Session("StoreCounter"))
                 If Not IsNothing(dtlic) And dtlic.Rows.Count > 0 Then
                     ' Null licence columns are skipped and the rest are joined with commas, plus a
@@ -83,15 +81,15 @@ Partial Class Store_StorePrint
                 If Not IsNothing(dtlicPhar) And dtlicPhar.Rows.Count > 0 Then
                     strlicencePhar = IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO1")), "", dtlicPhar.Rows(0)("PHC_DLNO1")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO2")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO2")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO3")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO3")) & IIf(IsDBNull(dtlicPhar.Rows(0)("PHC_DLNO4")), "", "," & dtlicPhar.Rows(0)("PHC_DLNO4")) & " "
                     If Not IsDBNull(dtlicPhar.Rows(0)("PHD_DLDATE")) Then
-                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(",")) + " DT: " + New GenFunction().GetDateString(dtlicPhar.Rows(0)("PHD_DLDATE"), "dd/MM/yyyy")
+                        StrtinOutlet = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(",")) + " DT: " + New GenFunction().GetDateString(dtlicPhar.Rows(0)("PHD_DLDATE"), "dd/MM/yyyy")
                     Else
-                        StrtinNTB = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(","))
+                        StrtinOutlet = "DL.No.:" + UCase(strlicencePhar.TrimEnd(",").TrimStart(","))
                     End If
                 End If
                 ' The same type rule applies to the outlet licence placeholder.
                 If type = "D" Or type = "S" Or type = "SS" Then
-                    If (StrtinNTB <> "") Then
-                        _FileData = _FileData.Replace("[LicTinNoOutlet]", (StrConv(StrtinNTB, VbStrConv.Uppercase)).Replace(" ", "&nbsp;&nbsp;&nbsp;&nbsp;").Replace(".:", "&nbsp;:&nbsp;").Replace("DL.", "DL&nbsp;.&nbsp;"))
+                    If (StrtinOutlet <> "") Then
+                        _FileData = _FileData.Replace("[LicTinNoOutlet]", (StrConv(StrtinOutlet, VbStrConv.Uppercase)).Replace(" ", "&nbsp;&nbsp;&nbsp;&nbsp;").Replace(".:", "&nbsp;:&nbsp;").Replace("DL.", "DL&nbsp;.&nbsp;"))
                     Else
                         _FileData = _FileData.Replace("[LicTinNoOutlet]", "")
                     End If

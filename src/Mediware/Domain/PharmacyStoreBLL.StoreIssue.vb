@@ -13,7 +13,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             " LEFT JOIN manufacturer mf ON mf.MF_CODE = iit.MF_CODE" &
             " LEFT JOIN rack rk ON rk.RK_CODE = iit.RK_CODE"
 
-        ' Row set of a direct or store-to-store issue line (GetStoreIssueDetails). {0} is the parameter that
+        ' Row set of a direct or store-to-store issue line (the page's GetStoreIssueDetails). {0} is the parameter that
         ' holds the price flag: "M" prices the amount at MRP, anything else at the purchase rate.
         ' A line whose category has no batch flag counts as not kept by batch, as on the request prints.
         Private Const DirectLineColumns As String =
