@@ -18,7 +18,7 @@ Partial Class Store_StorePrint
     ''' logged and the client is shown "Print Failed".
     ''' </summary>
     Public Sub GSTStorePurchaseReturn(ByVal PurSlno As String)
-        Dim sSplFields As String
+        Dim sIGSTFlag As String
         Dim sValue As String = ""
         Dim Counter As Integer = 0
         Dim sbStoreTransferItems As New StringBuilder()
@@ -31,7 +31,7 @@ Partial Class Store_StorePrint
         Dim CGSTTotal As Double = 0.0
         Dim IGSTTotal As Double = 0.0
         Dim TaxAmount As Double = 0.0
-        Dim TaxAmt As Double = 0.0
+        Dim RowTotal As Double = 0.0
         Dim TotalTaxAmount As Double = 0.0
 
         Dim PrintTableList As New PrintTableList()
@@ -41,7 +41,6 @@ Partial Class Store_StorePrint
         Dim HtmlFile As System.IO.FileInfo
         Dim dtGSTProcedureSettings As DataTable
         Dim PDFGenerator As PDFGenerator
-        Dim strData As String
         Dim objStream As StreamReader
         Dim strHtmlPath, strFileName As String
         Dim bIsHName As Boolean
@@ -161,14 +160,14 @@ Partial Class Store_StorePrint
 
             sbStoreTransferItems.AppendLine("     </thead>")
             sbStoreTransferItems.AppendLine("     <tbody >")
-            ' Per row, TaxAmt is the row total: taxable value Qty * Rate plus the row's tax
+            ' Per row, RowTotal is the row total: taxable value Qty * Rate plus the row's tax
             ' amounts. For example, Qty 2, Rate 50.00, CGST 6 and SGST 6 give a row total of
             ' 112.00.
             For count As Integer = 0 To dtStoreTransferItems.Rows.Count - 1
-                TaxAmt = 0
+                RowTotal = 0
                 Qty = 0
                 Counter = Counter + 1
-                sSplFields = dtStoreTransferItems.Rows(count)("IGST").ToString
+                sIGSTFlag = dtStoreTransferItems.Rows(count)("IGST").ToString
 
                 ' A null quantity counts as 0 and is left out of TotalQty.
                 If Not IsDBNull(dtStoreTransferItems.Rows(count)("PRN_QTY")) Then
@@ -181,13 +180,13 @@ Partial Class Store_StorePrint
                 ' The rate is rounded the same way before it is multiplied. At 2 digits, 10.456
                 ' becomes 10.46, so 2 units give 20.92.
                 Rate = FormatNumber(CType(dtStoreTransferItems.Rows(count)("ITN_PRATE"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)
-                TaxAmt = TaxAmt + (Qty * Rate)
+                RowTotal = RowTotal + (Qty * Rate)
                 TotalAmount = TotalAmount + (Qty * Rate)
                 ' CGST is counted only on rows flagged "N". On "Y" rows the same column is counted
                 ' as IGST below, so a row never adds it twice.
-                If sSplFields = "N" Then
+                If sIGSTFlag = "N" Then
                     If Not IsDBNull(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT")) Then
-                        TaxAmt = TaxAmt + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
+                        RowTotal = RowTotal + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
                         CGSTTotal = CGSTTotal + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
                         ' TaxAmount gathers tax only and feeds [TaxSum]. TotalTaxAmount gathers
                         ' taxable value plus tax and feeds [TotalSum] and the amount in words.
@@ -197,7 +196,7 @@ Partial Class Store_StorePrint
                 End If
                 ' SGST is added for every row whatever its IGST flag. A null amount adds nothing.
                 If Not IsDBNull(dtStoreTransferItems.Rows(count)("PRN_SGSTAMT")) Then
-                    TaxAmt = TaxAmt + Val(dtStoreTransferItems.Rows(count)("PRN_SGSTAMT"))
+                    RowTotal = RowTotal + Val(dtStoreTransferItems.Rows(count)("PRN_SGSTAMT"))
                     SGSTTotal = SGSTTotal + Val(dtStoreTransferItems.Rows(count)("PRN_SGSTAMT"))
                     TaxAmount = TaxAmount + Val(dtStoreTransferItems.Rows(count)("PRN_SGSTAMT"))
                 End If
@@ -205,14 +204,14 @@ Partial Class Store_StorePrint
                 ' On IGST rows the IGST amount is read from PRN_CGSTAMT, the same column that
                 ' holds CGST on other rows. The IGST flag decides which total it feeds. A flag
                 ' other than "Y" or "N" adds to neither CGSTTotal nor IGSTTotal.
-                If sSplFields = "Y" Then
+                If sIGSTFlag = "Y" Then
                     If Not IsDBNull(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT")) Then
-                        TaxAmt = TaxAmt + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
+                        RowTotal = RowTotal + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
                         IGSTTotal = IGSTTotal + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
                         TaxAmount = TaxAmount + Val(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"))
                     End If
                 End If
-                TotalTaxAmount = TotalTaxAmount + TaxAmt
+                TotalTaxAmount = TotalTaxAmount + RowTotal
                 sbStoreTransferItems.AppendLine("      <tr  style='" & PrintTable.ItemRowStyle & "'>")
                 For Each prop As PrintField In PrintTable.Fields
                     If prop.Visible = True Then
@@ -230,7 +229,7 @@ Partial Class Store_StorePrint
                             Case "Taxable Value"
                                 sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(Qty * Rate, DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                             Case "Total"
-                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(TaxAmt, DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
+                                sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(RowTotal, DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                             Case "HSN"
                                 sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & StrConv(dtStoreTransferItems.Rows(count)("ITC_HSNCODE").ToString, vbProperCase) & "</td>")
                             Case "UOM"
@@ -273,13 +272,13 @@ Partial Class Store_StorePrint
                             ' The IGST cells test the row's own flag; a row without it gets an
                             ' empty cell where the header shows IGST.
                             Case "IGST"
-                                If sSplFields = "Y" Then
+                                If sIGSTFlag = "Y" Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 ElseIf igstcount > 0 Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'></td>")
                                 End If
                             Case "IGST%"
-                                If sSplFields = "Y" Then
+                                If sIGSTFlag = "Y" Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'>" & FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTPER"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
                                 ElseIf igstcount > 0 Then
                                     sbStoreTransferItems.AppendLine("<td style='" & prop.ItemStyle & PrintTable.ItemDefaultCellStyle & "'></td>")
@@ -339,12 +338,12 @@ Partial Class Store_StorePrint
                                                 Else
                                                 End If
                                             Case "IGST"
-                                                If sSplFields = "Y" Then
+                                                If sIGSTFlag = "Y" Then
                                                     merge1 = FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_CGSTAMT"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 Else
                                                 End If
                                             Case "IGST%"
-                                                If sSplFields = "Y" Then
+                                                If sIGSTFlag = "Y" Then
                                                     merge1 = FormatNumber(CType(dtStoreTransferItems.Rows(count)("PRN_TAXPER"), Double), DecimalPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False)
                                                 Else
                                                 End If
@@ -553,7 +552,6 @@ Partial Class Store_StorePrint
             ' The PDF bytes go straight into the response. The error string is read only after
             ' generation, and when it is set, it is logged with the full HTML.
             Response.Write(PDFGenerator.GeneratePdfDocument(True))
-            strData = PDFGenerator.ErrorString
             If PDFGenerator.ErrorString <> "" Then
                 objGenFN.AddToLogFile("GSTStorePurchaseReturn ; " & "Method Name : " & MethodBase.GetCurrentMethod().Name & ", Exception Name: " & PDFGenerator.ErrorString & ", " & "Html Content: " & HtmlContent, Nothing, "", "")
             End If

@@ -14,7 +14,7 @@ Partial Class Store_StorePrint
 
     Public Shared Function IsValidImage(ByVal bytes As Byte()) As Boolean
 
-        Dim str As New GenFunction
+        Dim gen As New GenFunction
         Try
             Using ms As New MemoryStream(bytes)
                 ' Decoding is the check: empty, null or undecodable bytes raise an
@@ -22,7 +22,7 @@ Partial Class Store_StorePrint
                 Image.FromStream(ms).Dispose()
             End Using
         Catch ex As ArgumentException
-            str.AddToLogFile("Method Name : " & System.Reflection.MethodInfo.GetCurrentMethod().Name() & " , Exception Name: " + ex.Message() + " Exception Source : " + ex.Source(), Nothing, "", "")
+            gen.AddToLogFile("Method Name : " & System.Reflection.MethodInfo.GetCurrentMethod().Name() & " , Exception Name: " + ex.Message() + " Exception Source : " + ex.Source(), Nothing, "", "")
             Return False
         End Try
         Return True

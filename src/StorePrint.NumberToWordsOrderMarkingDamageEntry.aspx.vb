@@ -20,7 +20,7 @@ Partial Class Store_StorePrint
     ''' Four " &amp; COINNOTATION &amp; " Only". A whole amount gets no " Only" suffix.
     ''' </summary>
     Shared Function NumberToWords(ByVal Num As Decimal) As String
-        Dim dt As New DataTable()
+        Dim dt As DataTable
         Dim Words As New System.Text.StringBuilder()
         ' Rounds to two places. Digit grouping is off so the string converts back to Decimal
         ' without separators.
@@ -53,7 +53,7 @@ Partial Class Store_StorePrint
             If decFrac = 0 Then Return "Zero"
             Words.Append("Zero ")
         End If
-        Dim str1to999 As Int32
+        Dim intOnes As Int32
         ' Splits the amount into Indian groups. Example: 123456789 gives GroupCount(3)=12 crore,
         ' (2)=34 lakh, (1)=56 thousand, (0)=789. The "/" operator is floating division here, hence
         ' the Math.Floor calls.
@@ -81,32 +81,32 @@ Partial Class Store_StorePrint
             If GroupCount(j) <> 0 Then
                 '-------------------------------------------------------------------------------------------
 
-                str1to999 = Convert.ToInt32(Math.Floor(GroupCount(j) Mod 10))
-                Dim str10to99 As Int32
-                str10to99 = Math.Floor(GroupCount(j) / 10)
+                intOnes = Convert.ToInt32(Math.Floor(GroupCount(j) Mod 10))
+                Dim intTens As Int32
+                intTens = Math.Floor(GroupCount(j) / 10)
                 ' Hundreds digit of the group. It is non-zero only for the units group and the
                 ' crore group, since the others stay below 100.
                 intHundred = Math.Floor(GroupCount(j) / 100)
 
                 ' Leaves only the tens digit. Example: 789 gives 78 - 70 = 8.
-                str10to99 = str10to99 - (10 * intHundred)
+                intTens = intTens - (10 * intHundred)
 
                 If intHundred > 0 Then
                     Words.Append(str1to9(intHundred) & "Hundred ")
                 End If
 
-                If str1to999 > 0 Or str10to99 > 0 Then
+                If intOnes > 0 Or intTens > 0 Then
                     If intHundred > 0 Then
                         Words.Append(" and ")
                     End If
-                    If str10to99 = 0 Then
-                        Words.Append(str1to9(str1to999))
-                    ElseIf str10to99 = 1 Then
-                        Words.Append(str10to19(str1to999))
+                    If intTens = 0 Then
+                        Words.Append(str1to9(intOnes))
+                    ElseIf intTens = 1 Then
+                        Words.Append(str10to19(intOnes))
 
                     Else
                         ' The array starts at Twenty, so a tens digit of 2 maps to index 0.
-                        Words.Append(strGroup20to99(str10to99 - 2) & str1to9(str1to999))
+                        Words.Append(strGroup20to99(intTens - 2) & str1to9(intOnes))
                     End If
                 End If
                 ' Group 0 has no suffix, so suffix j uses strGroup3(j - 1).

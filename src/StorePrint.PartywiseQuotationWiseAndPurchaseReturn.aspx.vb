@@ -15,7 +15,7 @@ Partial Class Store_StorePrint
     ''' </summary>
     Private Sub Partywiseprintingprint(Optional ByVal fdate As Date = Nothing, Optional ByVal tdate As Date = Nothing, Optional ByVal val As String = "")
 
-        Dim Constr As String = ""
+        Dim strContent As String = ""
 
         Dim i As Integer = 0
 
@@ -40,8 +40,8 @@ Partial Class Store_StorePrint
         ' This local shadows the objGenFun field. Assigning it here leaves the field untouched for
         ' the other methods.
         Dim objGenFun As GenFunction
-        Dim strsupper As String
-        Dim strsupcode As String
+        Dim strSupplier As String
+        Dim strPrevSupplier As String
         Dim tcdate As Date
         Try
             spTitle.InnerText = ""
@@ -53,12 +53,12 @@ Partial Class Store_StorePrint
             objReader = FInfo.OpenText()
             ' Entities in the template are decoded before placeholders are filled, so encoded
             ' markup in the file renders as real markup.
-            Constr = Server.HtmlDecode(objReader.ReadToEnd())
+            strContent = Server.HtmlDecode(objReader.ReadToEnd())
             objReader.Close()
 
             objHBL = New HospitalBLL()
-            strsupper = ""
-            strsupcode = ""
+            strSupplier = ""
+            strPrevSupplier = ""
             objPharBLL = New PharmacyStoreBLL()
             objDtCus = New DataTable
             sm = New StringBuilder()
@@ -77,9 +77,9 @@ Partial Class Store_StorePrint
             ' With no rows, [Details] becomes empty and the hospital, [Date] and [Supplier1]
             ' placeholders stay as written in the template.
             If objDtCus.Rows.Count > 0 Then
-                HospitalInformationIncReport(Constr, "")
-                Constr = Constr.Replace("[Date]", "")
-                Constr = Constr.Replace("[Supplier1]", "")
+                HospitalInformationIncReport(strContent, "")
+                strContent = strContent.Replace("[Date]", "")
+                strContent = strContent.Replace("[Supplier1]", "")
                 ' Concatenating a Date converts it with the current culture, so the heading format
                 ' follows the server culture, not dd/MM/yyyy.
                 sb.AppendLine("<h3 style='text-align:center;'>Supplier Wise Pending Order From: " & fcdate & "    To:" & tcdate & "</h3>")
@@ -96,8 +96,8 @@ Partial Class Store_StorePrint
                 For i = 0 To objDtCus.Rows.Count - 1
                     ' A DBNull supplier name fails this assignment. The exception is logged and
                     ' the print area keeps its previous content.
-                    strsupper = objDtCus.Rows(i).Item("SUC_NAME")
-                    If strsupcode <> strsupper Then
+                    strSupplier = objDtCus.Rows(i).Item("SUC_NAME")
+                    If strPrevSupplier <> strSupplier Then
                         sb.AppendLine("<tr>")
                         sb.AppendLine("<td colspan='6' class='TableData' style='font-size:14px;height:20px;font-weight:bold;'>" & Server.HtmlEncode(StrConv(objDtCus.Rows(i).Item("SUC_NAME").ToString(), VbStrConv.ProperCase, 0)) & "</td>")
                         sb.AppendLine("</tr>")
@@ -117,7 +117,7 @@ Partial Class Store_StorePrint
                         sb.AppendLine("<td class='TableData' style='height:20px;text-align:left'>" & Server.HtmlEncode(StrConv(objDtCus.Rows(i).Item("ITC_DESC").ToString().Replace("&", " & "), VbStrConv.ProperCase, 0)) & "</td>")
                         sb.AppendLine("<td class='TableData' style='height:20px;text-align:right'>" & Format(objDtCus.Rows(i).Item("ORN_MANUAL"), "##.00") & "</td>")
                     End If
-                    strsupcode = strsupper
+                    strPrevSupplier = strSupplier
                 Next
                 sb.AppendLine(" </tr>  </table>")
                 sb.AppendLine("</div>")
@@ -126,9 +126,9 @@ Partial Class Store_StorePrint
             sw = New StringWriter()
             objHtmlTextWriter = New HtmlTextWriter(sw)
 
-            Constr = Constr.Replace("[Details]", sb.ToString())
+            strContent = strContent.Replace("[Details]", sb.ToString())
             ' Replaces the whole print area, so nothing from an earlier render survives.
-            Me.PrintAreaDiv.InnerHtml = Constr
+            Me.PrintAreaDiv.InnerHtml = strContent
         Catch ex As Exception
             Dim objLogFun As New GenFunction()
             objLogFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
@@ -177,11 +177,11 @@ Partial Class Store_StorePrint
 
         Dim _sb As StringBuilder
         Dim _PharBLL As PharmacyStoreBLL
-        Dim _Client As String
+        Dim _PrintDateTime As String
         Try
             _sb = New StringBuilder()
             dtHospName = New DataTable
-            _Client = ""
+            _PrintDateTime = ""
             _dtSupplier = New DataTable
             _dtManuf = New DataTable
             _PharBLL = New PharmacyStoreBLL()
@@ -200,8 +200,8 @@ Partial Class Store_StorePrint
 
                 ' Invariant culture with a 12-hour clock, for example 21:05:03 prints as 09:05:03
                 ' PM.
-                _Client = Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                _FileData = _FileData.Replace("[date&time]", _Client)
+                _PrintDateTime = Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                _FileData = _FileData.Replace("[date&time]", _PrintDateTime)
                 _FileData = _FileData.Replace("[PreparedBy]", Server.HtmlEncode(StrConv(Session("UserName"), VbStrConv.ProperCase)))
                 ' A supplier name takes precedence. The manufacturer code is used only when the
                 ' supplier name is DBNull. With neither, all client fields become a single space.

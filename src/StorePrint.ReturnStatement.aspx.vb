@@ -14,10 +14,8 @@ Partial Class Store_StorePrint
 #Region "Return Statement"
     Public Sub ReturnStatementDetails(ByVal crcSlno As String)
         Try
-            Dim dt As DataTable = New DataTable
             Dim strHTML As String = ""
             Dim strPdfNm As String = ""
-            Dim ErrorMsg As String = ""
             Dim strPath As String
             strPath = Server.MapPath("~") & "/PharmacyStore/html/"
             Dim file As New FileInfo(strPath & "ReturnStatement.htm")
@@ -42,7 +40,6 @@ Partial Class Store_StorePrint
             ' Inline shows the PDF in the browser instead of forcing a download.
             Response.AddHeader("content-disposition", "inline;filename=" & strPdfNm)
             Response.Write(objPDFGen.GeneratePdfDocument(True))
-            ErrorMsg = objPDFGen.ErrorString
             ' Generator errors are only logged, after the PDF bytes are already written, so the
             ' browser still gets a response. The full HTML is logged too, so the failing input can
             ' be reproduced.

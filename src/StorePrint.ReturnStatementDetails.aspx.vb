@@ -13,13 +13,13 @@ Partial Class Store_StorePrint
     ''' </summary>
     Public Sub GetReturnStatementDetails(ByRef _FileData As String, ByVal crcSlno As String)
         Try
-            Dim objBname As New PharmacyStoreBLL
+            Dim objPharBLL As New PharmacyStoreBLL
             Dim strPrintData As New Text.StringBuilder()
             Dim decGrossValue, decReturnamt, GrossTotal As Double
-            Dim decResultant, rejAmt, repAmt, amt As Double
+            Dim decRejTotal, rejAmt, repAmt, decRepTotal As Double
             Dim decTaxAmount As Double = 0
-            Dim decTotalQty As Double = 0
-            Dim decDiscValue As Double = 0
+            Dim decTotalTax As Double = 0
+            Dim decTotalAmount As Double = 0
             Dim objGenFun As New GenFunction()
             Dim dtFieldDetails As PrintTableList = New PrintTableList
             dtFieldDetails = objGenFun.GetPrintTable(_FileData)
@@ -33,7 +33,7 @@ Partial Class Store_StorePrint
             ' When the template has no [Item List] table, the template is returned unchanged,
             ' including its header and total placeholders.
             If Not IsNothing(tblFields) Then
-                Dim dtData As DataTable = objBname.GetReturnStatementForPrint(crcSlno)
+                Dim dtData As DataTable = objPharBLL.GetReturnStatementForPrint(crcSlno)
                 ' With no rows, the header placeholders stay unreplaced. The Rows(0) reads for
                 ' [OtherAmt] and [NetAmount] then throw and end in the Catch block.
                 If dtData.Rows.Count > 0 Then
@@ -147,31 +147,31 @@ Partial Class Store_StorePrint
                         End If
                     Next
                     decReturnamt = decReturnamt + decGrossValue
-                    decResultant = decResultant + rejAmt
-                    amt = amt + repAmt
-                    ' Despite the name, this sums each row's Pdn_Taxamt. The total fills
+                    decRejTotal = decRejTotal + rejAmt
+                    decRepTotal = decRepTotal + repAmt
+                    ' This sums each row's Pdn_Taxamt. The total fills
                     ' [TaxAmount] and is part of [NetAmount].
-                    decTotalQty = decTotalQty + decTaxAmount
+                    decTotalTax = decTotalTax + decTaxAmount
                     ' GrossTotal holds this row's amount, whether or not the Amount column is visible.
-                    decDiscValue = decDiscValue + GrossTotal
+                    decTotalAmount = decTotalAmount + GrossTotal
 
                     strPrintData.AppendLine("</tr>")
                 Next
                 strPrintData.Append("</tbody>")
                 strPrintData.Append("</table>")
                 _FileData = _FileData.Replace("[Item List]", strPrintData.ToString())
-                _FileData = _FileData.Replace("[GrossValue]", FormatNumber(decDiscValue, decimalValue))
+                _FileData = _FileData.Replace("[GrossValue]", FormatNumber(decTotalAmount, decimalValue))
                 ' Crn_Othamt is read from the first row only and is used once for the whole note.
                 _FileData = _FileData.Replace("[OtherAmt]", FormatNumber(Val(dtData.Rows(0).Item("Crn_Othamt").ToString), decimalValue))
-                _FileData = _FileData.Replace("[TaxAmount]", FormatNumber(decTotalQty, decimalValue))
+                _FileData = _FileData.Replace("[TaxAmount]", FormatNumber(decTotalTax, decimalValue))
                 ' Net is the summed row amounts, plus the first row's other amount, plus the
                 ' summed tax. For example, 80 + 5 + 9.6 gives 94.60 at two decimals.
-                _FileData = _FileData.Replace("[NetAmount]", FormatNumber(decDiscValue + Val(dtData.Rows(0).Item("Crn_Othamt").ToString) + decTotalQty, decimalValue))
+                _FileData = _FileData.Replace("[NetAmount]", FormatNumber(decTotalAmount + Val(dtData.Rows(0).Item("Crn_Othamt").ToString) + decTotalTax, decimalValue))
                 ' These three totals split the gross by quantity kind: C/N, rejected and replaced.
                 ' While Amount is visible, [GrossValue] equals their sum.
                 _FileData = _FileData.Replace("[CreditNoteAmt]", FormatNumber(decReturnamt, decimalValue))
-                _FileData = _FileData.Replace("[RejAmt]", FormatNumber(decResultant, decimalValue))
-                _FileData = _FileData.Replace("[RepAmt]", FormatNumber(amt, decimalValue))
+                _FileData = _FileData.Replace("[RejAmt]", FormatNumber(decRejTotal, decimalValue))
+                _FileData = _FileData.Replace("[RepAmt]", FormatNumber(decRepTotal, decimalValue))
                 ' The session user name is printed in proper case.
                 _FileData = _FileData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
                 ' The print date comes from the server clock, with the month name in upper case.
