@@ -21,7 +21,6 @@ Partial Class Store_StorePrint
     ''' </summary>
     Private Sub ItemMasterEnquiry(ByVal ItemCode As String, ByVal StoreCode As String)
         Dim storeContent As String = ""
-        Dim i As Integer = 0
         Try
             spTitle.InnerText = ""
             Dim PrintPath As String
@@ -37,10 +36,7 @@ Partial Class Store_StorePrint
             Dim dtbl As New DataTable
             Dim objHospital As New Cylaza.Mediware.CAS.Domain.HospitalBLL
             Dim Address As String = ""
-            Dim Type As String = ""
-            Dim objItemMasterEnq As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
             Dim ItemMasterEnq As New DataTable
-            Dim htmlTable As New StringBuilder
             Dim htmlTbl As New StringBuilder
             Dim objfunc As New GenFunction
             ' The title is cleared on the server and hidden on the client, so the printout shows
@@ -281,8 +277,6 @@ Partial Class Store_StorePrint
             End If
 
 
-            Dim stringWrite As New StringWriter()
-            Dim htmlWrite As New HtmlTextWriter(stringWrite)
             ' The template must contain [tbody] inside its table element, because only the rows
             ' and sections are supplied here.
             storeContent = storeContent.Replace("[tbody]", htmlTbl.ToString())
@@ -318,22 +312,14 @@ Partial Class Store_StorePrint
     ''' hospital header and the current counter name as the store.
     ''' </summary>
     Public Sub QuotationEnquiryPrinting(ByVal QTID As String)
-        Dim dtbl As New DataTable
-        Dim dtblPrint As New DataTable
-        Dim strContent As New StringBuilder
-        Dim rtn As String = ""
         Dim objFunc As New GenFunction
-        Dim objStore As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
-        Dim objtable As New DataTable
 
-        Dim dta As New DataTable
         Try
 
             Dim PrintPath As String
             Dim AppFile As FileInfo
             Dim HTMLReader As StreamReader
             Dim htmlstring As String = ""
-            Dim id As String = ""
 
             PrintPath = Server.MapPath("~") + "/PharmacyStore/html/"
             AppFile = New FileInfo(PrintPath + "QuotationEnquiryPrint.html")
@@ -343,7 +329,7 @@ Partial Class Store_StorePrint
             HTMLReader.Close()
 
             LoadQutationEnquiry(htmlstring, QTID)
-            Dim Retdata As Boolean = HospitalInformationIncReport(htmlstring, "P")
+            HospitalInformationIncReport(htmlstring, "P")
 
 
             ' A missing CounterName in the session prints as an empty store name and does not

@@ -13,7 +13,6 @@ Partial Class Store_StorePrint
 
 
     Private Sub LoadQutation(ByRef _FileData As String, ByVal qtcode As String)
-        Dim _ItemTable As New DataTable
         Dim dtqut As New DataTable
         Dim dtqutdtl As New DataTable
         ' This local GenFunction hides the page-level objGenFun, so the log and error-script calls
@@ -22,9 +21,7 @@ Partial Class Store_StorePrint
         Dim objStr As New PharmacyStoreBLL
         Dim CommonParameters As StoreParameterDto
         Dim CommonBLL As New PharmacyStoreBLL
-        Dim DtTable As New DataTable
         Dim sbBodyTable As New StringBuilder
-        Dim strBodyTable As String = ""
         ' This call sits outside the Try, so an exception here reaches the caller without being
         ' logged or shown by this method.
         CommonParameters = CommonBLL.LoadCommonParameters(Session("StoreCounter"), Session("HoCode"))
@@ -118,10 +115,7 @@ Partial Class Store_StorePrint
     Public Sub PurchaseClaimInfo(ByVal PurClaimSlNo As String)
         Try
 
-            Dim dt As New DataTable
             Dim _FileData As String = ""
-            Dim objComFunc As Boolean
-            Dim strName As String = ""
             Dim PrintPath As String
 
             PrintPath = Server.MapPath("~") + "/PharmacyStore/html/"
@@ -131,7 +125,7 @@ Partial Class Store_StorePrint
             ' later are not decoded again.
             _FileData = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
-            objComFunc = HospitalInformationIncReport(_FileData, "P")
+            HospitalInformationIncReport(_FileData, "P")
             ' Each filler below replaces its own placeholders in the shared text.
             ' FillPurchaseClaimMaster and GetLicNumAndTinNum catch their own errors, so a failure
             ' there still lets the page render.
@@ -160,7 +154,6 @@ Partial Class Store_StorePrint
         Dim dtLicNo As DataTable
         Dim strTinNum As String
         Try
-            dtLicNo = New DataTable
             dtLicNo = New PharmacyStoreBLL().GetDrugLicenseNo(Session("StoreCounter"))
 
             If Not IsNothing(dtLicNo) And dtLicNo.Rows.Count > 0 Then
@@ -199,9 +192,7 @@ Partial Class Store_StorePrint
     Public Sub FillPurchaseClaimMaster(ByRef _FileData As String, ByVal PurchaseClaimSlno As String)
         Try
             Dim dtPurClaim As DataTable
-            Dim stringBuilder As New StringBuilder
             Dim SupAddress As String = ""
-            dtPurClaim = New DataTable
 
             dtPurClaim = New PharmacyStoreBLL().GetPurchaseClaimMaster(PurchaseClaimSlno)
 

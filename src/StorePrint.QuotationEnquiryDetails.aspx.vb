@@ -10,15 +10,12 @@ Partial Class Store_StorePrint
     ''' _FileData field, so the field is not touched here.
     ''' </summary>
     Private Sub LoadQutationEnquiry(ByRef _FileData As String, ByVal qtcode As String)
-        Dim QuotationDt As New DataTable
         Dim ObjBLL As New PharmacyStoreBLL
-        Dim QuotationDetl As New DataTable
         Dim QuotationDetlDt As New DataTable
         Dim ItemTbody As New System.Text.StringBuilder
-        Dim ItemTbodyTxt As String = ""
         Dim GF As New GenFunction
         Dim ObjPharmacyBLL As New PharmacyStoreBLL
-        Dim dtItemDeatils As New DataTable
+        Dim dtSupplierDetails As New DataTable
         Dim dtHospitalData As New DataTable
         ' This runs outside the Try, so a failure reading hospital settings is not logged and goes
         ' straight to the caller.
@@ -46,56 +43,56 @@ Partial Class Store_StorePrint
                 Else
                     _FileData = _FileData.Replace("[SUPPLIER]", "")
                 End If
-                If Not IsDBNull(QuotationDetlDt.Rows(0).Item("SU_CODE")) Then dtItemDeatils = ObjPharmacyBLL.GetSupplier(Session("StoreCounter"), QuotationDetlDt.Rows(0).Item("SU_CODE"), "T")
+                If Not IsDBNull(QuotationDetlDt.Rows(0).Item("SU_CODE")) Then dtSupplierDetails = ObjPharmacyBLL.GetSupplier(Session("StoreCounter"), QuotationDetlDt.Rows(0).Item("SU_CODE"), "T")
                 ' A supplier code that the lookup does not find leaves the address blank.
-                If dtItemDeatils.Rows.Count > 0 Then
+                If dtSupplierDetails.Rows.Count > 0 Then
                     Dim strSuppAdrress As String = ""
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_ADD1")) Then
-                        strSuppAdrress = HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD1").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_ADD1")) Then
+                        strSuppAdrress = HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD1").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                     End If
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_ADD2")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_ADD2")) Then
                         ' Each address part ends with a clearing div, so every part prints on its
                         ' own line.
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD2").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD2").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD2").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD2").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         End If
                     End If
 
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_ADD3")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_ADD3")) Then
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD3").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD3").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD3").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD3").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         End If
                     End If
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_ADD4")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_ADD4")) Then
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD4").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + " " + HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD4").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_ADD4").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
+                            strSuppAdrress = HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_ADD4").ToString().Replace("&", " & ")) + "<div class='clear'></div>"
                         End If
                     End If
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_FAX")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_FAX")) Then
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + "Fax : " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_FAX").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + "Fax : " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_FAX").ToString()) & "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = "Fax : " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_FAX").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = "Fax : " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_FAX").ToString()) & "<div class='clear'></div>"
                         End If
                     End If
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_EMAIL")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_EMAIL")) Then
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + " Email : " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_EMAIL").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + " Email : " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_EMAIL").ToString()) & "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = "Email : " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_EMAIL").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = "Email : " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_EMAIL").ToString()) & "<div class='clear'></div>"
                         End If
                     End If
-                    If Not IsDBNull(dtItemDeatils.Rows(0).Item("SUC_PHONE")) Then
+                    If Not IsDBNull(dtSupplierDetails.Rows(0).Item("SUC_PHONE")) Then
                         If strSuppAdrress.Trim().Length > 0 Then
-                            strSuppAdrress = strSuppAdrress + "Phone : " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_PHONE").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = strSuppAdrress + "Phone : " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_PHONE").ToString()) & "<div class='clear'></div>"
                         Else
-                            strSuppAdrress = "Phone: " & HttpUtility.HtmlEncode(dtItemDeatils.Rows(0).Item("SUC_PHONE").ToString()) & "<div class='clear'></div>"
+                            strSuppAdrress = "Phone: " & HttpUtility.HtmlEncode(dtSupplierDetails.Rows(0).Item("SUC_PHONE").ToString()) & "<div class='clear'></div>"
                         End If
                     End If
                     _FileData = _FileData.Replace("[SUPPLIERDETL]", strSuppAdrress)
