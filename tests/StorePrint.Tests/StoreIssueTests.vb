@@ -84,7 +84,7 @@ Public Class StoreIssueTests
         Return New PrintClient().GetPdfText(query)
     End Function
 
-    ' ---- one test per job ----
+    ' ---- one test per print ----
 
     <Fact>
     Public Sub StoreIssuePrintsTheIssuedBatchesOfTheRequisition()
