@@ -215,14 +215,14 @@ Partial Class Store_StorePrint
                 ' still gets "0.00", which keeps the cell count equal to the header count.
                 For i = 0 To dtOthCharges.Rows.Count - 1
 
-                    Dim cgst() As DataRow = dtPOCharges.Select("IT_CODE='" & tempData.Rows(rowCount)("it_code") & "' AND CH_CODE='" & dtOthCharges.Rows(i)("CH_CODE") & "'")
+                    Dim chargeRows() As DataRow = dtPOCharges.Select("IT_CODE='" & tempData.Rows(rowCount)("it_code") & "' AND CH_CODE='" & dtOthCharges.Rows(i)("CH_CODE") & "'")
 
-                    If cgst.Length > 0 Then
-                        Dim dtcgst As DataTable = cgst.CopyToDataTable()
-                        If dtcgst.Rows.Count > 0 Then
+                    If chargeRows.Length > 0 Then
+                        Dim dtCharge As DataTable = chargeRows.CopyToDataTable()
+                        If dtCharge.Rows.Count > 0 Then
                             ' When several charge rows match the item and charge code, only the
                             ' first one is printed.
-                            StrString.AppendLine("<td style ='text-align: right;[vatdisplay]'>" & If(IsDBNull(dtcgst.Rows(0)("PON_PER")), "0.00", FormatNumber(CDbl(dtcgst.Rows(0)("PON_PER")), 2, , , TriState.False)) & "</td>")
+                            StrString.AppendLine("<td style ='text-align: right;[vatdisplay]'>" & If(IsDBNull(dtCharge.Rows(0)("PON_PER")), "0.00", FormatNumber(CDbl(dtCharge.Rows(0)("PON_PER")), 2, , , TriState.False)) & "</td>")
                         End If
                     Else
                         StrString.AppendLine("<td style ='text-align: right;[vatdisplay]'>" & "0.00</td>")
@@ -237,12 +237,12 @@ Partial Class Store_StorePrint
                 ' The amount columns use the same item and charge match as the percentage columns,
                 ' in the same order as the amount headers.
                 For i = 0 To dtOthCharges.Rows.Count - 1
-                    Dim sgst() As DataRow = dtPOCharges.Select("IT_CODE='" & tempData.Rows(rowCount)("it_code") & "' AND CH_CODE='" & dtOthCharges.Rows(i)("CH_CODE") & "'")
+                    Dim chargeRows() As DataRow = dtPOCharges.Select("IT_CODE='" & tempData.Rows(rowCount)("it_code") & "' AND CH_CODE='" & dtOthCharges.Rows(i)("CH_CODE") & "'")
 
-                    If sgst.Length > 0 Then
-                        Dim dtsgst As DataTable = sgst.CopyToDataTable()
-                        If dtsgst.Rows.Count > 0 Then
-                            StrString.AppendLine("<td style ='text-align: right;[vatdisplay]'>" & If(IsDBNull(dtsgst.Rows(0)("PON_AMOUNT")), "0.00", FormatNumber(CDbl(dtsgst.Rows(0)("PON_AMOUNT")), 2, , , TriState.False)) & "</td>")
+                    If chargeRows.Length > 0 Then
+                        Dim dtCharge As DataTable = chargeRows.CopyToDataTable()
+                        If dtCharge.Rows.Count > 0 Then
+                            StrString.AppendLine("<td style ='text-align: right;[vatdisplay]'>" & If(IsDBNull(dtCharge.Rows(0)("PON_AMOUNT")), "0.00", FormatNumber(CDbl(dtCharge.Rows(0)("PON_AMOUNT")), 2, , , TriState.False)) & "</td>")
 
                         End If
                     Else

@@ -44,10 +44,10 @@ Partial Class Store_StorePrint
         Dim netValue As Decimal = 0
         Dim FormatedWordDec As String = ""
         Dim strFileData As String
-        Dim fieldName As String
+        Dim strTemplateHtml As String
         Try
             Dim strGSTtax As String
-            fieldName = ""
+            strTemplateHtml = ""
             Dim decimalPlaces As Integer
             Dim IsGstNumICondition As Boolean
 
@@ -60,60 +60,60 @@ Partial Class Store_StorePrint
             ' The whole template is HTML-decoded before any placeholder is replaced, so
             ' entity-encoded markers become literal text that String.Replace can match. Replace is
             ' case-sensitive and replaces every occurrence.
-            fieldName = Server.HtmlDecode(sr.ReadToEnd())
+            strTemplateHtml = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
 
             objDs = obj.GetPurchaseOrderMasterData(POrderSno.Trim())
 
             ' The order must return at least one master row with a non-null po_no; otherwise this
             ' throws and the method returns Nothing.
-            fieldName = fieldName.Replace("[POID]", HtmlText(CStr(objDs.Rows(0)("po_no"))))
+            strTemplateHtml = strTemplateHtml.Replace("[POID]", HtmlText(CStr(objDs.Rows(0)("po_no"))))
 
             If Not IsDBNull(objDs.Rows(0)("pod_date")) Then
                 ' Invariant culture keeps the date as dd/MM/yyyy with slashes whatever the
                 ' server's regional settings.
-                fieldName = fieldName.Replace("[PODATE]", CDate(objDs.Rows(0)("pod_date")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
+                strTemplateHtml = strTemplateHtml.Replace("[PODATE]", CDate(objDs.Rows(0)("pod_date")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             Else
                 ' Null fields become a single space so the bracketed marker never shows on the
                 ' printout.
-                fieldName = fieldName.Replace("[PODATE]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[PODATE]", " ")
             End If
 
             If Not IsDBNull(objDs.Rows(0)("POC_REFNO")) Then
-                fieldName = fieldName.Replace("[REF]", HtmlText(CStr(objDs.Rows(0)("POC_REFNO"))))
+                strTemplateHtml = strTemplateHtml.Replace("[REF]", HtmlText(CStr(objDs.Rows(0)("POC_REFNO"))))
             Else
-                fieldName = fieldName.Replace("[REF]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[REF]", " ")
             End If
 
             If Not IsDBNull(objDs.Rows(0)("poc_delivery")) Then
-                fieldName = fieldName.Replace("[Delivery]", HtmlText(CStr(objDs.Rows(0)("poc_delivery"))))
+                strTemplateHtml = strTemplateHtml.Replace("[Delivery]", HtmlText(CStr(objDs.Rows(0)("poc_delivery"))))
             Else
-                fieldName = fieldName.Replace("[Delivery]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[Delivery]", " ")
             End If
 
             If Not IsDBNull(objDs.Rows(0)("poc_payment")) Then
-                fieldName = fieldName.Replace("[Payment]", HtmlText(CStr(objDs.Rows(0)("poc_payment"))))
+                strTemplateHtml = strTemplateHtml.Replace("[Payment]", HtmlText(CStr(objDs.Rows(0)("poc_payment"))))
             Else
-                fieldName = fieldName.Replace("[Payment]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[Payment]", " ")
             End If
 
             If Not IsDBNull(objDs.Rows(0)("poc_remark")) Then
-                fieldName = fieldName.Replace("[Remarks]", HtmlText(CStr(objDs.Rows(0)("poc_remark"))))
+                strTemplateHtml = strTemplateHtml.Replace("[Remarks]", HtmlText(CStr(objDs.Rows(0)("poc_remark"))))
             Else
-                fieldName = fieldName.Replace("[Remarks]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[Remarks]", " ")
             End If
 
 
             If Not IsDBNull(objDs.Rows(0)("MFC_DESC")) Then
-                fieldName = fieldName.Replace("[MFG]", HtmlText(CStr(objDs.Rows(0)("MFC_DESC"))))
+                strTemplateHtml = strTemplateHtml.Replace("[MFG]", HtmlText(CStr(objDs.Rows(0)("MFC_DESC"))))
             Else
-                fieldName = fieldName.Replace("[MFG]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[MFG]", " ")
             End If
 
             If Not IsDBNull(objDs.Rows(0)("USC_NAME")) Then
-                fieldName = fieldName.Replace("[PRPDBY]", HtmlText(CStr(objDs.Rows(0)("USC_NAME"))))
+                strTemplateHtml = strTemplateHtml.Replace("[PRPDBY]", HtmlText(CStr(objDs.Rows(0)("USC_NAME"))))
             Else
-                fieldName = fieldName.Replace("[PRPDBY]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[PRPDBY]", " ")
             End If
 
             'Hospital Information Region
@@ -181,10 +181,10 @@ Partial Class Store_StorePrint
                 End If
             End If
 
-            fieldName = fieldName.Replace("[GSTTAX]", strGSTtax)
+            strTemplateHtml = strTemplateHtml.Replace("[GSTTAX]", strGSTtax)
 
 
-            GetLicNumAndTinNum(fieldName)
+            GetLicNumAndTinNum(strTemplateHtml)
             'End
 
             If SupAddress = "Y" Then
@@ -192,34 +192,34 @@ Partial Class Store_StorePrint
                     supDs = obj.GetSupplier(CStr(Session("StoreCounter")), CStr(objDs.Rows(0).Item("SUC_NAME")), "")
 
                     ' Spacing out "&" before encoding turns "A&B" into "A &amp; B" in the output.
-                    fieldName = fieldName.Replace("[CLIENTNAME]", HtmlText(CStr(objDs.Rows(0).Item("SUC_NAME").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", HtmlText(CStr(objDs.Rows(0).Item("SUC_NAME").ToString.Replace("&", " & "))))
                     ' This assumes the supplier lookup returns at least one row for the name.
-                    fieldName = fieldName.Replace("[CLIENTADDRESS1]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD1")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD1").ToString.Replace("&", " & ")))))
-                    fieldName = fieldName.Replace("[CLIENTADDRESS2]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD2")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD2").ToString.Replace("&", " & ")))))
-                    fieldName = fieldName.Replace("[CLIENTADDRESS3]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD3")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD3").ToString.Replace("&", " & ")))))
-                    fieldName = fieldName.Replace("[CLIENTADDRESS4]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD4")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD4").ToString.Replace("&", " & ")))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD1")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD1").ToString.Replace("&", " & ")))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD2")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD2").ToString.Replace("&", " & ")))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD3")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD3").ToString.Replace("&", " & ")))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(supDs.Rows(0).Item("SUC_ADD4")), " ", HtmlText(CStr(supDs.Rows(0).Item("SUC_ADD4").ToString.Replace("&", " & ")))))
 
                 Else
-                    fieldName = fieldName.Replace("[CLIENTNAME]", " ")
-                    fieldName = fieldName.Replace("[CLIENTADDRESS1]", " ")
-                    fieldName = fieldName.Replace("[CLIENTADDRESS2]", " ")
-                    fieldName = fieldName.Replace("[CLIENTADDRESS3]", " ")
-                    fieldName = fieldName.Replace("[CLIENTADDRESS4]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
                 End If
             Else
                 If (Not IsDBNull(objDs.Rows(0).Item("SUC_NAME"))) Then
                     supDs = obj.GetSupplier(CStr(Session("StoreCounter")), CStr(objDs.Rows(0).Item("SUC_NAME")), "")
-                    fieldName = fieldName.Replace("[CLIENTNAME]", HtmlText(CStr(objDs.Rows(0).Item("SUC_NAME").ToString.Replace("&", " & "))))
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", HtmlText(CStr(objDs.Rows(0).Item("SUC_NAME").ToString.Replace("&", " & "))))
                 Else
                     ' With no supplier name, the supplier block is hidden through its style
                     ' marker.
-                    fieldName = fieldName.Replace("[displaySupAdd]", "display:none;")
-                    fieldName = fieldName.Replace("[CLIENTNAME]", " ")
+                    strTemplateHtml = strTemplateHtml.Replace("[displaySupAdd]", "display:none;")
+                    strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
                 End If
-                fieldName = fieldName.Replace("[CLIENTADDRESS1]", " ")
-                fieldName = fieldName.Replace("[CLIENTADDRESS2]", " ")
-                fieldName = fieldName.Replace("[CLIENTADDRESS3]", " ")
-                fieldName = fieldName.Replace("[CLIENTADDRESS4]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
             End If
 
             dtpod = obj.GetPurchaseOrderDetailData(POrderSno, "E"c, False)
@@ -254,9 +254,9 @@ Partial Class Store_StorePrint
             strHTMLStringB.AppendLine("<td colspan='10' style='text-align:right;font-weight:bold;'>TOTAL</td>")
             strHTMLStringB.AppendLine("<td style='text-align:right;font-weight:bold;'>" & totalvalue & "</td>")
             strHTMLStringB.AppendLine("</tr>")
-            fieldName = fieldName.Replace("[TBLDATA]", strHTMLStringB.ToString())
+            strTemplateHtml = strTemplateHtml.Replace("[TBLDATA]", strHTMLStringB.ToString())
 
-            fieldName = fieldName.Replace("[grdtotal]", CStr(totalvalue))
+            strTemplateHtml = strTemplateHtml.Replace("[grdtotal]", CStr(totalvalue))
 
             Dim regtype As String = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetRegType()
             If regtype = "U" Then
@@ -264,15 +264,15 @@ Partial Class Store_StorePrint
                 ' Splits at the period into whole and fractional parts, so 123.46 gives "123" and
                 ' "46".
                 spiltArray = totalvalue.ToString().Split("."c)
-                fieldName = fieldName.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(spiltArray(0), spiltArray(1), regtype))
+                strTemplateHtml = strTemplateHtml.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(spiltArray(0), spiltArray(1), regtype))
             Else
                 ' Any regtype other than "U" prints the words wrapped as "(Rupees ...)".
-                fieldName = fieldName.Replace("[GrandTotalWords]", "(Rupees " & NumberToWords(totalvalue) & ")")
+                strTemplateHtml = strTemplateHtml.Replace("[GrandTotalWords]", "(Rupees " & NumberToWords(totalvalue) & ")")
             End If
 
-            HospitalInformationIncReport(fieldName, "P")
+            HospitalInformationIncReport(strTemplateHtml, "P")
 
-            strFileData = fieldName
+            strFileData = strTemplateHtml
 
         Catch ex As Exception
             objHelp.AddToLogFile("Method : " & MethodInfo.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")

@@ -30,7 +30,7 @@ Partial Class Store_StorePrint
         Dim netAmt As Decimal = 0
         Dim TotalDisPerc As Decimal = 0
         Dim totalnetAmt As Double = 0
-        Dim SupAddress1 As String = ""
+        Dim sSupplierPhone As String = ""
         Dim Supplier_contact As String = ""
         Dim strHtml As New StringBuilder
         Dim decimalPlaces As Integer = 2
@@ -364,11 +364,11 @@ Partial Class Store_StorePrint
                     ' Phone and mobile are joined with ", ", then a leading comma is stripped.
                     ' Phone "" with mobile "98" gives "98". Both empty gives "", and the Telephone
                     ' placeholder is removed.
-                    SupAddress1 = If(IsDBNull(dtSupplier.Rows(0)("SUC_PHONE")), "", dtSupplier.Rows(0)("SUC_PHONE"))
-                    SupAddress1 += ", " + If(IsDBNull(dtSupplier.Rows(0)("SUC_MOBILE")), "", dtSupplier.Rows(0)("SUC_MOBILE"))
-                    SupAddress1 = Trim(SupAddress1.TrimStart(","c))
-                    If Len(SupAddress1) > 0 Then
-                        strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "<b>Telephone&nbsp;:&nbsp;</b>" & Server.HtmlEncode(SupAddress1))
+                    sSupplierPhone = If(IsDBNull(dtSupplier.Rows(0)("SUC_PHONE")), "", dtSupplier.Rows(0)("SUC_PHONE"))
+                    sSupplierPhone += ", " + If(IsDBNull(dtSupplier.Rows(0)("SUC_MOBILE")), "", dtSupplier.Rows(0)("SUC_MOBILE"))
+                    sSupplierPhone = Trim(sSupplierPhone.TrimStart(","c))
+                    If Len(sSupplierPhone) > 0 Then
+                        strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "<b>Telephone&nbsp;:&nbsp;</b>" & Server.HtmlEncode(sSupplierPhone))
                     Else
                         strTemplateHtml = strTemplateHtml.Replace("[Telephone]", "")
                     End If

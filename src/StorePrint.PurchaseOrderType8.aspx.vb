@@ -620,8 +620,8 @@ Partial Class Store_StorePrint
                                     Dim SumSgst As Object = dtPODetailData.Compute("sum(SGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
                                     sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
                                 Case "Total"
-                                    Dim SumSgst As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
-                                    sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
+                                    Dim SumTotal As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "ISNULL(Tx_Code, '') = '" + lstItem + "'")
+                                    sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(SumTotal), 0, FormatNumber(Val(SumTotal), iRateDecimal, , , TriState.UseDefault)) & "</td>")
 
                             End Select
                         End If
@@ -654,8 +654,8 @@ Partial Class Store_StorePrint
                                 Dim SumSgst As Object = dtPODetailData.Compute("sum(SGSTamount)", "")
                                 sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.FooterDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
                             Case "Total"
-                                Dim SumSgst As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "")
-                                sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.FooterDefaultCellStyle & "'>" & IIf(IsDBNull(SumSgst), 0, FormatNumber(Val(SumSgst), iRateDecimal, , , TriState.UseDefault)) & "</td>")
+                                Dim SumTotal As Object = dtPODetailData.Compute("sum(CGSTamount)+sum(SGSTamount)", "")
+                                sBillContent.AppendLine("<td style='" & printfield.ItemStyle & printTable1.FooterDefaultCellStyle & "'>" & IIf(IsDBNull(SumTotal), 0, FormatNumber(Val(SumTotal), iRateDecimal, , , TriState.UseDefault)) & "</td>")
 
                         End Select
 
