@@ -18,7 +18,7 @@ Partial Class Store_StorePrint
 
     Public Sub GRNPrinting(ByVal PucSlno As String)
         Dim OtherCharges, TaxAmount As Double
-        Dim dtSupp, dtook As DataTable
+        Dim dtSupp, dtStore As DataTable
         Dim objGenFunc As New GenFunction()
         Dim StoreCounter As Double
         Dim objStore As New PharmacyStoreBLL
@@ -85,11 +85,11 @@ Partial Class Store_StorePrint
 
             lblnSuccess = HospitalInformationIncReport(lstrPrintingContents, "P")
 
-            dtook = New DataTable
+            dtStore = New DataTable
             Dim lstrstore As String = ""
-            dtook = New PharmacyStoreBLL().GetStore(Session("HoCode"), Session("StoreCounter"), "", "")
-            If Not IsDBNull(dtook.Rows(0)("PSC_DESC")) Then
-                lstrstore = StrConv((dtook.Rows(0)("PSC_DESC")), VbStrConv.ProperCase)
+            dtStore = New PharmacyStoreBLL().GetStore(Session("HoCode"), Session("StoreCounter"), "", "")
+            If Not IsDBNull(dtStore.Rows(0)("PSC_DESC")) Then
+                lstrstore = StrConv((dtStore.Rows(0)("PSC_DESC")), VbStrConv.ProperCase)
             End If
             lstrPrintingContents = lstrPrintingContents.Replace("[StoreName]", Server.HtmlEncode(lstrstore))
 
@@ -245,27 +245,27 @@ Partial Class Store_StorePrint
 
                     'IGSTBILL : N then CustomsBill means   CGST and SGST Of IndividualPurchaseBills
                     If lblnGSTFlageDataBase = True Then
-                        Dim dsgstamt As Double = 0
                         Dim dcgstamt As Double = 0
+                        Dim dsgstamt As Double = 0
                         If lblnIGSTBill = "IGST" Then
                             If Not IsDBNull(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_IGSTAMT")) Then
-                                ' For an IGST bill the single tax column reuses dsgstamt.
-                                dsgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_IGSTAMT"))
+                                ' For an IGST bill the single tax column reuses dcgstamt.
+                                dcgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_IGSTAMT"))
                             End If
-                            Html1.AppendLine(FormatNumber(dsgstamt, lintPoint, TriState.True, TriState.False, TriState.False))
+                            Html1.AppendLine(FormatNumber(dcgstamt, lintPoint, TriState.True, TriState.False, TriState.False))
                             Html1.AppendLine("</td><td>")
                         ElseIf (lblnIGSTBill = "CGST") Then
                             If Not IsDBNull(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_CGSTAMT")) Then
-                                ' CGST goes into dsgstamt and SGST into dcgstamt, so CGST prints
+                                ' CGST goes into dcgstamt and SGST into dsgstamt, so CGST prints
                                 ' first. This matches the CGST-then-SGST header order.
-                                dsgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_CGSTAMT"))
+                                dcgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_CGSTAMT"))
                             End If
                             If Not IsDBNull(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_SGSTAMT")) Then
-                                dcgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_SGSTAMT"))
+                                dsgstamt = Val(dtGrnDetail1.Rows(intGrnDetailRowCount)("PDN_SGSTAMT"))
                             End If
-                            Html1.AppendLine(FormatNumber(dsgstamt, lintPoint, TriState.True, TriState.False, TriState.False))
-                            Html1.AppendLine("</td><td>")
                             Html1.AppendLine(FormatNumber(dcgstamt, lintPoint, TriState.True, TriState.False, TriState.False))
+                            Html1.AppendLine("</td><td>")
+                            Html1.AppendLine(FormatNumber(dsgstamt, lintPoint, TriState.True, TriState.False, TriState.False))
                             Html1.AppendLine("</td><td>")
                         End If
                     End If

@@ -249,11 +249,11 @@ Partial Class Store_StorePrint
                 itemCount = itemCount + 1
                 ' Unit types default to "N" when null. The Qty and Free branches turn them into a
                 ' unit label but leave the printed cell as the plain number.
-                Dim strQtyType As String = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("ITC_FRETYPE")), "N", dtGRNdetailInfo.Rows(iCount)("ITC_FRETYPE").ToString())
-                Dim strfreeType As String
+                Dim strFreeType As String = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("ITC_FRETYPE")), "N", dtGRNdetailInfo.Rows(iCount)("ITC_FRETYPE").ToString())
+                Dim strQtyType As String
                 dQty = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_qty")), 0, dtGRNdetailInfo.Rows(iCount)("pdn_qty"))
                 dFree = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_free")), 0, dtGRNdetailInfo.Rows(iCount)("pdn_free"))
-                strfreeType = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("PURTYPE")), "N", dtGRNdetailInfo.Rows(iCount)("PURTYPE").ToString())
+                strQtyType = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("PURTYPE")), "N", dtGRNdetailInfo.Rows(iCount)("PURTYPE").ToString())
                 dDiscount = If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_disamt")), 0, dtGRNdetailInfo.Rows(iCount)("pdn_disamt"))
                 Dim dtLast3purchase As New DataTable
                 dtLast3purchase = New PharmacyStoreBLL().GetlastThreePurchaseDetailsGRN(dtGRNdetailInfo.Rows(iCount)("IT_CODE"), True)
@@ -312,16 +312,6 @@ Partial Class Store_StorePrint
                             Case "ExpiryDate"
                                 strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("ITD_EXPDATE")), "", New GenFunction().GetDateString(CDate(dtGRNdetailInfo.Rows(iCount)("ITD_EXPDATE")), "dd/MM/yyyy")) & "</td>")
                             Case "Qty"
-                                Select Case strfreeType
-                                    Case "B"
-                                        strfreeType = " Box"
-                                    Case "P"
-                                        strfreeType = " Pack"
-                                    Case Else
-                                        strfreeType = " No"
-                                End Select
-                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_qty")), "0", dtGRNdetailInfo.Rows(iCount)("pdn_qty")) & "</td>")
-                            Case "Free"
                                 Select Case strQtyType
                                     Case "B"
                                         strQtyType = " Box"
@@ -329,6 +319,16 @@ Partial Class Store_StorePrint
                                         strQtyType = " Pack"
                                     Case Else
                                         strQtyType = " No"
+                                End Select
+                                strBuildString.AppendLine("<td style='" + fld.ItemStyle + objPrintTable.ItemDefaultCellStyle & "'>" & If(IsDBNull(dtGRNdetailInfo.Rows(iCount)("pdn_qty")), "0", dtGRNdetailInfo.Rows(iCount)("pdn_qty")) & "</td>")
+                            Case "Free"
+                                Select Case strFreeType
+                                    Case "B"
+                                        strFreeType = " Box"
+                                    Case "P"
+                                        strFreeType = " Pack"
+                                    Case Else
+                                        strFreeType = " No"
                                 End Select
                                 ' The Free cell shows 0 when the value is null, zero or negative,
                                 ' and the stored value otherwise.

@@ -196,10 +196,10 @@ Partial Class Store_StorePrint
             sb.AppendLine("     <tbody>")
             Dim _TotalAmount As Double = 0
             Dim _TotalTaxAmount As Double = 0
-            Dim _ponoo As String = ""
+            Dim strPONo As String = ""
             Dim _QtyNetTotal As Double = 0
             Dim _FreeNetTotal As Double = 0
-            Dim _ponodatee As String = ""
+            Dim strPODate As String = ""
             Dim _CGSTnetTotal As Double = 0
             Dim dDiscTotAmt As Double = 0
             Dim _SGSTnetTotal As Double = 0
@@ -436,21 +436,21 @@ Partial Class Store_StorePrint
                 sb.AppendLine("      </tr>")
                 If IsDBNull(grndDTO.ListDetailDTO(i).PONO) = False Then
                     ' A repeated PO number on later lines is listed once.
-                    If _ponoo.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
-                        _ponoo += If(_ponoo <> "", ",", "") & grndDTO.ListDetailDTO(i).PONO.ToString
+                    If strPONo.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString) = False Then
+                        strPONo += If(strPONo <> "", ",", "") & grndDTO.ListDetailDTO(i).PONO.ToString
                     End If
                 End If
 
                 If IsDBNull(grndDTO.ListDetailDTO(i).PONO) = False Then
-                    If _ponodatee.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString) = False Then
+                    If strPODate.Split(","c).Contains(grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString) = False Then
 
 
-                        If _ponodatee <> "" Then
-                            _ponodatee += ","
+                        If strPODate <> "" Then
+                            strPODate += ","
                         End If
                         ' Each entry reads PONO-PODATE, and entries are joined by commas. The
                         ' duplicate test above checks the whole entry.
-                        _ponodatee += grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString
+                        strPODate += grndDTO.ListDetailDTO(i).PONO.ToString & "-" & grndDTO.ListDetailDTO(i).PODATE.ToString
                     End If
 
                 End If
@@ -521,9 +521,9 @@ Partial Class Store_StorePrint
             ' The table replaces the [Item List] marker only after the footer is closed, so the
             ' whole table goes in at once.
             HTMLStr = HTMLStr.Replace("[Item List]", sb.ToString())
-            HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", _ponoo)
-            HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", _ponoo)
-            HTMLStr = HTMLStr.Replace("[PurchaseOrderNumDate]", _ponodatee)
+            HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", strPONo)
+            HTMLStr = HTMLStr.Replace("[PurchaseOrderNum]", strPONo)
+            HTMLStr = HTMLStr.Replace("[PurchaseOrderNumDate]", strPODate)
             HTMLStr = HTMLStr.Replace("[NetAmount]", FormatNumber(_BillAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
 
             HTMLStr = HTMLStr.Replace("[Gross]", FormatNumber(_TotalAmount, DecimalPlaces, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))

@@ -30,7 +30,7 @@ Partial Class Store_StorePrint
         Dim TotTax As Double = 0
         Dim GrandNetTotal As Double = 0
         Dim dtSupplier As New DataTable
-        Dim filepath As String = ""
+        Dim strTemplateHtml As String = ""
         Dim Sno As Integer = 0
         Dim str As New StringBuilder
 
@@ -64,7 +64,7 @@ Partial Class Store_StorePrint
         Dim WithGST As Boolean = False
         Try
 
-            filepath = ""
+            strTemplateHtml = ""
             Path = Server.MapPath("~") & "/PharmacyStore/html/"
             objFileInfo = New System.IO.FileInfo(Path & "TemperoryGREPrint.html")
             ' Rows(0) is read with no row-count check. An empty result throws, and the Catch block
@@ -91,43 +91,43 @@ Partial Class Store_StorePrint
             mySourceReader = objFileInfo.OpenText()
             ' The whole template is HTML-decoded before any placeholder is replaced. Only the
             ' inserted values are encoded after that.
-            filepath = Server.HtmlDecode(mySourceReader.ReadToEnd())
+            strTemplateHtml = Server.HtmlDecode(mySourceReader.ReadToEnd())
             mySourceReader.Close()
 
-            blnResult = HospitalInformationIncReport(filepath, "P")
+            blnResult = HospitalInformationIncReport(strTemplateHtml, "P")
 
             Dim objTemperoryGrn As TemporaryGrnMasterDTO = CType(New PharmacyStoreBLL().LoadTemperoryGrn(GrnSlnoCode), TemporaryGrnMasterDTO)
             If objTemperoryGrn.GRC_CANCEL = "Y" Then
-                filepath = filepath.Replace("[LBLCStatus]", "(Cancelled)")
+                strTemplateHtml = strTemplateHtml.Replace("[LBLCStatus]", "(Cancelled)")
             Else
-                filepath = filepath.Replace("[LBLCStatus]", "")
+                strTemplateHtml = strTemplateHtml.Replace("[LBLCStatus]", "")
             End If
             ' The supplier comes from the first detail line. A receipt with no detail lines throws
             ' here, before any row is built.
             dtSupplier = objBLLStore.GetSupplier(Session("StoreCounter"), objTemperoryGrn.ListDetailDTO(0).SupplierCode, "T")
-            filepath = filepath.Replace("[GRN]", HttpUtility.HtmlEncode(objTemperoryGrn.GR_NO))
-            filepath = filepath.Replace("[Date]", objVBgen.GetDateString(objTemperoryGrn.GRD_DATE, "dd/MM/yyyy"))
-            filepath = filepath.Replace("[Delivery]", HttpUtility.HtmlEncode(objTemperoryGrn.GRC_DELNO))
-            filepath = filepath.Replace("[DeliveryDate]", objVBgen.GetDateString(objTemperoryGrn.GRD_DELDATE, "dd/MM/yyyy"))
+            strTemplateHtml = strTemplateHtml.Replace("[GRN]", HttpUtility.HtmlEncode(objTemperoryGrn.GR_NO))
+            strTemplateHtml = strTemplateHtml.Replace("[Date]", objVBgen.GetDateString(objTemperoryGrn.GRD_DATE, "dd/MM/yyyy"))
+            strTemplateHtml = strTemplateHtml.Replace("[Delivery]", HttpUtility.HtmlEncode(objTemperoryGrn.GRC_DELNO))
+            strTemplateHtml = strTemplateHtml.Replace("[DeliveryDate]", objVBgen.GetDateString(objTemperoryGrn.GRD_DELDATE, "dd/MM/yyyy"))
 
             If Not IsDBNull(dtSupplier.Rows(0)("SUC_NAME")) Then
                 ' Spaces are put around each ampersand before encoding, so "A&B" prints as "A &
                 ' B".
-                filepath = filepath.Replace("[CLIENTNAME]", If(IsDBNull(dtSupplier.Rows(0)("SUC_NAME")), " ", HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))))
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", If(IsDBNull(dtSupplier.Rows(0)("SUC_NAME")), " ", HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_NAME").ToString().Replace("&", " & "))))
 
-                filepath = filepath.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")), " ", HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD1")), " ", HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD1").ToString().Replace("&", " & "))))
                 ' Addresses 2 to 4 get a leading ", " so they follow address 1 on one line. A null
                 ' address becomes a single space with no comma.
-                filepath = filepath.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
-                filepath = filepath.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
-                filepath = filepath.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD2")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD2").ToString().Replace("&", " & "))))
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD3")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD3").ToString().Replace("&", " & "))))
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", If(IsDBNull(dtSupplier.Rows(0)("SUC_ADD4")), " ", ", " + HttpUtility.HtmlEncode(dtSupplier.Rows(0)("SUC_ADD4").ToString().Replace("&", " & "))))
 
             Else
-                filepath = filepath.Replace("[CLIENTNAME]", " ")
-                filepath = filepath.Replace("[CLIENTADDRESS1]", " ")
-                filepath = filepath.Replace("[CLIENTADDRESS2]", " ")
-                filepath = filepath.Replace("[CLIENTADDRESS3]", " ")
-                filepath = filepath.Replace("[CLIENTADDRESS4]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTNAME]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS1]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS2]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS3]", " ")
+                strTemplateHtml = strTemplateHtml.Replace("[CLIENTADDRESS4]", " ")
 
             End If
 
@@ -138,31 +138,31 @@ Partial Class Store_StorePrint
                     If Trim(objTemperoryGrn.GRC_IGSTBILL) = "N" Then
                         strTH = strTH & "<th>CGST</th><th>SGST</th>"
                         If Not IsDBNull(objTemperoryGrn.GRN_CGSTAMT) Then
-                            filepath = filepath.Replace("[CGST]", FormatNumber(objTemperoryGrn.GRN_CGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
+                            strTemplateHtml = strTemplateHtml.Replace("[CGST]", FormatNumber(objTemperoryGrn.GRN_CGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
                         End If
                         If Not IsDBNull(objTemperoryGrn.GRN_SGSTAMT) Then
-                            filepath = filepath.Replace("[SGST]", FormatNumber(objTemperoryGrn.GRN_SGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
+                            strTemplateHtml = strTemplateHtml.Replace("[SGST]", FormatNumber(objTemperoryGrn.GRN_SGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
                         End If
-                        filepath = filepath.Replace("[lblCGST]", "CGST")
+                        strTemplateHtml = strTemplateHtml.Replace("[lblCGST]", "CGST")
                     Else
                         strTH = strTH & "<th>IGST</th>"
                         ' An IGST bill reuses the [CGST] slot with an IGST label and hides the
                         ' SGST column.
-                        filepath = filepath.Replace("[VSGST]", "display:none;")
-                        filepath = filepath.Replace("[lblCGST]", "IGST")
+                        strTemplateHtml = strTemplateHtml.Replace("[VSGST]", "display:none;")
+                        strTemplateHtml = strTemplateHtml.Replace("[lblCGST]", "IGST")
                         If Not IsDBNull(objTemperoryGrn.GRN_IGSTAMT) Then
-                            filepath = filepath.Replace("[CGST]", FormatNumber(objTemperoryGrn.GRN_IGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
+                            strTemplateHtml = strTemplateHtml.Replace("[CGST]", FormatNumber(objTemperoryGrn.GRN_IGSTAMT, decHON_DECIMAL, TriState.True, TriState.False, TriState.False))
                         End If
                     End If
                 End If
-                filepath = filepath.Replace("[GSTTRHEAD]", strTH)
+                strTemplateHtml = strTemplateHtml.Replace("[GSTTRHEAD]", strTH)
             Else
                 ' Without GST, no tax header cells are added and the GST labels are hidden,
                 ' matching rows that add no GST cells.
-                filepath = filepath.Replace("[GSTTRHEAD]", "")
-                filepath = filepath.Replace("[VSGSTL]", "display:none;")
-                filepath = filepath.Replace("[VCGSTL]", "display:none;")
-                filepath = filepath.Replace("[VSGST]", "display:none;")
+                strTemplateHtml = strTemplateHtml.Replace("[GSTTRHEAD]", "")
+                strTemplateHtml = strTemplateHtml.Replace("[VSGSTL]", "display:none;")
+                strTemplateHtml = strTemplateHtml.Replace("[VCGSTL]", "display:none;")
+                strTemplateHtml = strTemplateHtml.Replace("[VSGST]", "display:none;")
             End If
 
             ' Cells are appended in the template's column order. Each appended cell fills the next
@@ -221,11 +221,11 @@ Partial Class Store_StorePrint
                     str.AppendLine("<td>" & FormatNumber(objTemperoryGrn.ListDetailDTO(A).ITN_MRP, decHON_INVENTORYDECIMAL, TriState.True, TriState.False, TriState.False) & "</td>") 'Mrp
                 End If
 
-                Dim TotQty As Double = 0
+                Dim LineTotal As Double = 0
                 ' The line total is qty × rate + tax, with no discount. For example, 10 × 12.50 +
                 ' 15.00 = 140.00.
-                TotQty = objTemperoryGrn.ListDetailDTO(A).GRN_QTY * objTemperoryGrn.ListDetailDTO(A).GRN_RATE + objTemperoryGrn.ListDetailDTO(A).GRN_TAXAMT
-                str.AppendLine("<td>" & FormatNumber(TotQty, decHON_DECIMAL, TriState.True, TriState.False, TriState.False) & "</td>")
+                LineTotal = objTemperoryGrn.ListDetailDTO(A).GRN_QTY * objTemperoryGrn.ListDetailDTO(A).GRN_RATE + objTemperoryGrn.ListDetailDTO(A).GRN_TAXAMT
+                str.AppendLine("<td>" & FormatNumber(LineTotal, decHON_DECIMAL, TriState.True, TriState.False, TriState.False) & "</td>")
                 str.AppendLine("</tr>")
                 ' Discounts are summed apart and taken off the grand total only. GrandNetTotal is
                 ' recomputed on every pass, so after the loop it holds the final value.
@@ -238,27 +238,27 @@ Partial Class Store_StorePrint
 
             ' The placeholder keys, including "[Disocunt]", must match the template text exactly,
             ' or the marker is printed as is.
-            filepath = filepath.Replace("[GrandT]", FormatNumber(GrandTotal, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'GrandTotal
+            strTemplateHtml = strTemplateHtml.Replace("[GrandT]", FormatNumber(GrandTotal, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'GrandTotal
 
-            filepath = filepath.Replace("[TaxAmount]", FormatNumber(TotTax, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'TotTax
-            filepath = filepath.Replace("[Disocunt]", FormatNumber(TotalDiscount, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'TotalDiscount
-            filepath = filepath.Replace("[NetAmount]", FormatNumber(GrandNetTotal, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'GrandNetTotal
-            filepath = filepath.Replace("[tbodyDetails]", str.ToString())
+            strTemplateHtml = strTemplateHtml.Replace("[TaxAmount]", FormatNumber(TotTax, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'TotTax
+            strTemplateHtml = strTemplateHtml.Replace("[Disocunt]", FormatNumber(TotalDiscount, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'TotalDiscount
+            strTemplateHtml = strTemplateHtml.Replace("[NetAmount]", FormatNumber(GrandNetTotal, decHON_DECIMAL, TriState.True, TriState.False, TriState.False)) 'GrandNetTotal
+            strTemplateHtml = strTemplateHtml.Replace("[tbodyDetails]", str.ToString())
             RegType = New PharmacyStoreBLL().GetRegType()
             If RegType = "U" Then
                 ' The integer and fractional digits are passed to NumberToWords separately, and
                 ' "0" is used when there is no fraction. For example, 1250.5 gives "1250" and "5".
                 Dim strArr() As String = GrandNetTotal.ToString().Split(".")
                 Rupeeword = New PharmacyStoreBLL().NumberToWords(strArr(0), If(strArr.Length > 1, strArr(1), "0"), RegType)
-                filepath = filepath.Replace("[RupeeWords]", Rupeeword)
+                strTemplateHtml = strTemplateHtml.Replace("[RupeeWords]", Rupeeword)
             Else
-                filepath = filepath.Replace("[RupeeWords]", NumberToWords(GrandNetTotal))
+                strTemplateHtml = strTemplateHtml.Replace("[RupeeWords]", NumberToWords(GrandNetTotal))
             End If
-            filepath = filepath.Replace("[User]", HttpUtility.HtmlEncode(Session("Username")))
+            strTemplateHtml = strTemplateHtml.Replace("[User]", HttpUtility.HtmlEncode(Session("Username")))
 
             ' This is assigned only after every replacement succeeds. Nothing partial reaches the
             ' page.
-            PrintAreaDiv.InnerHtml = filepath
+            PrintAreaDiv.InnerHtml = strTemplateHtml
 
         Catch ex As Exception
             objVBgen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
